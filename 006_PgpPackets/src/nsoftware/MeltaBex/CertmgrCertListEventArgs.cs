@@ -1,0 +1,44 @@
+using System;
+
+	
+namespace nsoftware.MeltaBex{
+  /// <summary>
+  /// Event data for one certificate in a listing, including whether a private key is present.
+  /// </summary>
+  public class CertmgrCertListEventArgs : System.EventArgs {
+
+    public byte[] CertEncodedB { 
+      get {return _CertEncodedB;}
+    }
+    public string CertEncoded { 
+      // Text form is decoded from CertEncodedB using Charset, which may be null.
+      get {return PgpPackets.TextConverter.m(CertEncodedB, Charset);}
+    }
+
+    public string CertSubject { 
+      get {return _CertSubject;}
+    }
+
+    public string CertIssuer { 
+      get {return _CertIssuer;}
+    }
+
+    public string CertSerialNumber { 
+      get {return _CertSerialNumber;}
+    }
+
+    public bool HasPrivateKey { 
+      get {return _HasPrivateKey;}
+    }
+
+    // Variable declarations (supporting data members for above properties)
+      internal string Charset = null;     //used only in string convenience methods [optional]
+      internal byte[] _CertEncodedB = null;
+      internal string _CertSubject = null;
+      internal string _CertIssuer = null;
+      internal string _CertSerialNumber = null;
+      internal bool  _HasPrivateKey = false;
+
+
+  }
+}
