@@ -83,7 +83,7 @@ namespace StubServers
             catch (Exception) { return; }
             try
             {
-                string path = context.Request.Url.AbsolutePath;
+                string path = System.Text.RegularExpressions.Regex.Replace(context.Request.Url.AbsolutePath, "/{2,}", "/");  // "a//b" as "a/b"
                 var route = Routes.Keys.Where(p => path.StartsWith(p, StringComparison.OrdinalIgnoreCase))
                                        .OrderByDescending(p => p.Length).FirstOrDefault();
                 if (route == null) Reply(context, 404, "text/plain", "Not found: " + path);
