@@ -10,7 +10,7 @@ using DevDefined.OAuth.Framework;
 using DevDefined.OAuth.Utility;
 using VelvoTix.CommonClasses;
 using VelvoTix.CommonClasses.CommonFucntions;
-using VelvoTix.CommonClasses.CommonTables;
+using static VelvoTix.CommonClasses.CommonTables;
 
 namespace QuickBooksOnline
 {

@@ -15,7 +15,7 @@ using AcctingBaseClass;
 using log4net;
 using OAuth2Base;
 using VelvoTix.CommonClasses;
-using VelvoTix.CommonClasses.CommonTables;
+using static VelvoTix.CommonClasses.CommonTables;
 
 namespace QuickBooksOnline
 {
