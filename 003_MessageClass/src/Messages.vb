@@ -60,8 +60,6 @@ Public Class Messages
                 'Message form
                 _MsgForm = New MsgForm(_BusinessID, _SoftwareKey)
             End If
-            ' MsgForm.ShowDialog is an Async Sub, so this call can return before the window
-            ' appears.
             _MsgForm.ShowDialog()
         End If
     End Sub

@@ -31,7 +31,12 @@ Public Class MsgForm
     Private Sub btnClose_Click(sender As System.Object, e As System.EventArgs) Handles btnClose.Click
         Me.Hide()
     End Sub
-    Public Async Overloads Sub ShowDialog()
+    Public Overloads Sub ShowDialog()
+        LoadMessages()
+        ' The page loads while the dialog's message loop runs; the base ShowDialog blocks until the window is hidden.
+        MyBase.ShowDialog()
+    End Sub
+    Private Async Sub LoadMessages()
         Dim data As New Dictionary(Of String, String)
 
         data.Add("FSPID", _ficonfig.FSPID.ToString)
@@ -62,8 +67,6 @@ Public Class MsgForm
         wbvMessage.CoreWebView2.Settings.AreBrowserAcceleratorKeysEnabled = False
         wbvMessage.CoreWebView2.Settings.AreDefaultContextMenusEnabled = False
         wbvMessage.CoreWebView2.NavigateWithWebResourceRequest(request)
-        ' Navigation starts first because the base ShowDialog blocks until the window is hidden.
-        MyBase.ShowDialog()
     End Sub
     ''' <summary>
     ''' Same as ShowDialog but not modal; keep both in step.

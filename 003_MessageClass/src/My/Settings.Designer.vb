@@ -43,7 +43,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("https://messages.example/WebServices/ws/WS_Messages.asmx")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8089/WebServices/ws/WS_Messages.asmx")>  _
         Public ReadOnly Property MessageClass_WS_Messages_WS_Messages() As String
             Get
                 Return CType(Me("MessageClass_WS_Messages_WS_Messages"),String)
