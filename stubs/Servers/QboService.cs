@@ -35,7 +35,8 @@ namespace StubServers
         private static readonly Dictionary<string, Grant> refreshTokens = new Dictionary<string, Grant>();
         private static readonly Dictionary<string, Grant> accessTokens = new Dictionary<string, Grant>();
 
-        private class Grant { public string ClientId, RealmId, RedirectUri; public DateTime Expires; }
+        // One authorization (a sign-in) of a client for a company; its codes and tokens share its Id.
+        private class Grant { public string Id, ClientId, RealmId, RedirectUri; public DateTime Expires; }
 
         public static void Register()
         {
@@ -128,7 +129,7 @@ namespace StubServers
             }
             string code = NewToken();
             lock (Sync)
-                codes[code] = new Grant { ClientId = clientId, RealmId = RealmId, RedirectUri = redirectUri, Expires = DateTime.UtcNow.AddMinutes(5) };
+                codes[code] = new Grant { Id = code, ClientId = clientId, RealmId = RealmId, RedirectUri = redirectUri, Expires = DateTime.UtcNow.AddMinutes(5) };
             Redirect(context, back + "&code=" + code + "&realmId=" + RealmId);
         }
 
@@ -159,8 +160,8 @@ namespace StubServers
                 else { OAuthError(context, 400, "unsupported_grant_type"); return; }
                 if (grant == null) { OAuthError(context, 400, "invalid_grant"); return; }
                 string refresh = NewToken(), access = NewToken();
-                refreshTokens[refresh] = new Grant { ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddDays(100) };
-                accessTokens[access] = new Grant { ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddHours(1) };
+                refreshTokens[refresh] = new Grant { Id = grant.Id, ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddDays(100) };
+                accessTokens[access] = new Grant { Id = grant.Id, ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddHours(1) };
                 var reply = new JObject
                 {
                     ["token_type"] = "bearer",
@@ -186,9 +187,10 @@ namespace StubServers
                     OAuthError(context, 400, "invalid_token");
                     return;
                 }
-                // revoking ends the whole grant of that client for that company
+                // revoking ends the whole authorization: its refresh and access tokens
+                if (grant.ClientId != clientId) { OAuthError(context, 400, "invalid_token"); return; }
                 foreach (var store in new[] { refreshTokens, accessTokens })
-                    foreach (var key in store.Where(p => p.Value.ClientId == grant.ClientId && p.Value.RealmId == grant.RealmId).Select(p => p.Key).ToList())
+                    foreach (var key in store.Where(p => p.Value.Id == grant.Id).Select(p => p.Key).ToList())
                         store.Remove(key);
             }
             Server.Reply(context, 200, "application/json", "{}");
