@@ -6,8 +6,6 @@ using System.Reflection;
 using System.Web;
 using System.Xml;
 using AcctingBaseClass;
-using DevDefined.OAuth.Framework;
-using DevDefined.OAuth.Utility;
 using VelvoTix.CommonClasses;
 using VelvoTix.CommonClasses.CommonFucntions;
 using static VelvoTix.CommonClasses.CommonTables;

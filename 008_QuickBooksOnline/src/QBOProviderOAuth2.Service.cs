@@ -21,23 +21,27 @@ namespace QuickBooksOnline
     // and the check loaders.
     public partial class QBOProviderOAuth2
     {
-        #region Provided settings
-        // Set by the program at start. An appSettings entry of the program's .config file of the same
-        // purpose (QboClientId, QboClientSecret, QboDiscoveryUri, QboBaseUrl, QboOAuthSite) wins over
-        // the value set, so tries and tests can point the provider at a stand-in service.
-        public static string ProvidedClientId { get => Setting("QboClientId", _providedClientId); set => _providedClientId = value; }
-        public static string ProvidedClientSecret { get => Setting("QboClientSecret", _providedClientSecret); set => _providedClientSecret = value; }
-        public static string ProvidedDiscoveryUri { get => Setting("QboDiscoveryUri", _providedDiscoveryUri); set => _providedDiscoveryUri = value; }
-        /// <summary>The API host ("quickbooks.api.intuit.com"; https is meant), or a base address with its scheme.</summary>
-        public static string ProvidedBaseURL { get => Setting("QboBaseUrl", _providedBaseUrl); set => _providedBaseUrl = value; }
-        /// <summary>The OAuth helper site that the sign-in starts at.</summary>
-        public static string ProvideOAuthSite { get => Setting("QboOAuthSite", _provideOAuthSite); set => _provideOAuthSite = value; }
-        private static string _providedClientId, _providedClientSecret, _providedDiscoveryUri, _providedBaseUrl, _provideOAuthSite;
-
-        private static string Setting(string name, string value)
+        #region Settings
+        // The program sets the Provided… settings (AcctSoftBaseClass) at start. Entries of the same
+        // purpose in the appSettings of the program's .config file (QboClientId, QboClientSecret,
+        // QboDiscoveryUri, QboBaseUrl, QboOAuthSite) win over them: they are applied when this class
+        // is first used, and they also turn UseProvidedKeys on, so tries can point the provider at a
+        // stand-in service.
+        static QBOProviderOAuth2()
         {
-            string setting = ConfigurationManager.AppSettings[name];
-            return string.IsNullOrEmpty(setting) ? value : setting;
+            Action<string, Action<string>> apply = (name, set) =>
+            {
+                string value = ConfigurationManager.AppSettings[name];
+                if (string.IsNullOrEmpty(value))
+                    return;
+                set(value);
+                UseProvidedKeys = true;
+            };
+            apply("QboClientId", v => ProvidedClientId = v);
+            apply("QboClientSecret", v => ProvidedClientSecret = v);
+            apply("QboDiscoveryUri", v => ProvidedDiscoveryUri = v);
+            apply("QboBaseUrl", v => ProvidedBaseURL = v);
+            apply("QboOAuthSite", v => ProvideOAuthSite = v);
         }
 
         /// <summary>
@@ -311,11 +315,11 @@ namespace QuickBooksOnline
             return table;
         }
 
-        /// <summary>Active customers; sub-customers (jobs) too when includeJobs.</summary>
-        public override CustomersDataTable GetCustomerJobs(bool includeJobs)
+        /// <summary>The customers and their jobs (sub-customers); the query asks for active ones only, whatever activeOnly says.</summary>
+        public override CustomersDataTable GetCustomerJobs(bool activeOnly)
         {
             var table = new CustomersDataTable();
-            LoadList(CUSTOMERCOUNTQUERY, CUSTOMERQUERY, includeJobs ? string.Empty : " and Job=false", "Customer", table, customerRowMapper);
+            LoadList(CUSTOMERCOUNTQUERY, CUSTOMERQUERY, string.Empty, "Customer", table, customerRowMapper);
             return table;
         }
 
@@ -328,6 +332,12 @@ namespace QuickBooksOnline
         #endregion
 
         #region Checks
+        /// <summary>The bills whose filterName ("TxnId", "RefNumber", "StartDate", …) matches filterValue.</summary>
+        public override BillsDataTable GetBills(string filterName, string filterValue)
+        {
+            return GetBills(new[] { filterName }, new[] { filterValue });
+        }
+
         const string TRANSFERQUERY = "query?query=select  * from Transfer where {1} STARTPOSITION {3} MAXRESULTS 1000";
         const string TRANSFERQUERYCOUNT = "query?query=select  count(*) from Transfer where {1}";
 

@@ -6,6 +6,7 @@ using System.Net;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Threading.Tasks;
+using System.Windows.Forms;
 using System.Xml.Linq;
 using AcctingBaseClass;
 using StubServers;
@@ -44,6 +45,7 @@ namespace QuickBooksOnline.Tests
             QBOProviderOAuth2.ProvideOAuthSite = server + "OAuth2-MC/OAuth2Init";
             QBOProviderOAuth2.SignInTimeout = TimeSpan.FromSeconds(30);
             QBOProviderOAuth2.OpenBrowser = url => { Interlocked.Increment(ref browserOpened); Task.Run(() => Browse(url)); };
+            AcctSoftBaseClass.IsUnattendedMode = true;   // as the program sets it: no Connect dialog
             AcctSoftBaseClass.UseProvidedKeys = true;
             AcctSoftBaseClass.SoftwareKey = "TEST-SOFTWARE-KEY";
             AcctSoftBaseClass.TokenLocation = TokenFolder;
@@ -113,6 +115,31 @@ namespace QuickBooksOnline.Tests
             }
             finally { approve = true; }
             Assert.False(File.Exists(TokenFile(4)));
+        }
+
+        [Fact]
+        public void RefusedStoredToken_ConnectDialogCanceled_Throws()
+        {
+            QBOProviderOAuth2.WriteEOAuth2(6, "9130357000000001", "revoked-token");
+            int opened = browserOpened;
+            AcctSoftBaseClass.IsUnattendedMode = false;
+            dlgConnectToQB.CreateForm = () =>
+            {
+                var form = new Form();
+                form.Load += (s, e) => form.DialogResult = DialogResult.Cancel;
+                return form;
+            };
+            try
+            {
+                var e = Assert.Throws<Exception>(() => new QBOProviderOAuth2(6));
+                Assert.Contains("canceled", e.Message);
+            }
+            finally
+            {
+                AcctSoftBaseClass.IsUnattendedMode = true;
+                dlgConnectToQB.CreateForm = null;
+            }
+            Assert.Equal(opened, browserOpened);
         }
 
         [Fact]
