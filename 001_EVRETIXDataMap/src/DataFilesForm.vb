@@ -6,10 +6,11 @@ Public Class DataFilesForm
     Dim p_init As Boolean = False
 
 
-    Public Sub New()
+    Public Sub New(ByRef iDataMapper As DataMapper)
         Logger.log.Debug("Enter:" + MethodBase.GetCurrentMethod.Name)
         ' This call is required by the designer.
         InitializeComponent()
+        p_DataMap = iDataMapper
         InitializeConfig()
         Logger.log.Debug("Exit:" + MethodBase.GetCurrentMethod.Name)
     End Sub
