@@ -340,7 +340,7 @@ Public Class fmPositivePayReview
 
     End Sub
 #Region "Export"
-    Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
+    Friend Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
         Logger.log.Debug("Enter:" & MethodInfo.GetCurrentMethod().Name)
         Dim acctTable As DataTable = DirectCast(AcctTransactions, DataTable).DefaultView.ToTable(True, "Message")
         Dim acctjtransCount As New Dictionary(Of String, Integer)
@@ -565,11 +565,11 @@ Public Class fmPositivePayReview
                     gRow.Update()
                 Next
 
-                MessageBox.Show(sbf.ToString)
+                ShowMessage(sbf.ToString)
             Catch ex As Exception
                 ' This catch reverts uncommitted ExportedChecks rows and all grid edits, and makes
                 ' every row editable again.
-                MessageBox.Show("Failed to send files.  Error: " & ex.Message)
+                ShowMessage("Failed to send files.  Error: " & ex.Message)
                 ExportedChecks.RejectChanges()
                 For Each gRow As UltraGridRow In ugCheckData.Rows
                     gRow.CancelUpdate()
@@ -579,7 +579,7 @@ Public Class fmPositivePayReview
 
             End Try
         Catch ex As Exception
-            MessageBox.Show("Error saving file.  Error Message: " & ex.Message)
+            ShowMessage("Error saving file.  Error Message: " & ex.Message)
             ExportedChecks.RejectChanges()
             Logger.log.Error("Error Exporting Payment File.", ex)
         End Try

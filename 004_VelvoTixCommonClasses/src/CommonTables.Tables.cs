@@ -253,7 +253,11 @@ namespace VelvoTix.CommonClasses
             {
                 AddKey("Id");
                 AddColumns(typeof(string), "Name", "AccountNumber", "RoutingNumber", "CompanyName", "ExportFormat", "FilePrefix",
-                    "FileExtension", "EndPoint", "UseExportDateForVoid");
+                    "FileExtension", "EndPoint", "UseExportDateForVoid",
+                    // What the program needs to read the account's checks (named as in BillPaymentPreferences):
+                    // the account's name in the accounting software, the company file (a CompanyFiles FileName)
+                    // and the first check date (yyyy-MM-dd).
+                    "QBAccount", "CompanyFile", "StartDate");
             }
 
             protected override DataRow NewRowFromBuilder(DataRowBuilder builder) => new PositivePayPreferencesRow(builder);
@@ -275,12 +279,21 @@ namespace VelvoTix.CommonClasses
             public string UseExportDateForVoid { get => Text("UseExportDateForVoid"); set => this["UseExportDateForVoid"] = value; }
         }
 
-        // Only created (StartUp's globals); no file reads a column of these.
+        /// <summary>
+        /// The accounting company files the program reads, as the program's fmAddModQBFile edits them:
+        /// FileName (a desktop company file, or a name for the online edition), the company's name, a
+        /// description, and the edition (Version), Year and Country of the accounting software.
+        /// </summary>
         public class CompanyFilesDataTable : CommonTable<DataRow>
         {
-            public CompanyFilesDataTable() : base("CompanyFiles") { }
+            public CompanyFilesDataTable() : base("CompanyFiles")
+            {
+                AddKey("Id");
+                AddColumns(typeof(string), "FileName", "CompanyName", "Description", "Version", "Year", "Country");
+            }
         }
 
+        // Only created (StartUp's globals); no file reads a column of this.
         public class ImportSettingsDataTable : CommonTable<DataRow>
         {
             public ImportSettingsDataTable() : base("ImportSettings") { }

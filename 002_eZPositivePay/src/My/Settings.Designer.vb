@@ -43,6 +43,30 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property Upgraded() As Boolean
+            Get
+                Return CType(Me("Upgraded"),Boolean)
+            End Get
+            Set
+                Me("Upgraded") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("1308, 562")>  _
+        Public Property fmPPExportSize() As Global.System.Drawing.Size
+            Get
+                Return CType(Me("fmPPExportSize"),Global.System.Drawing.Size)
+            End Get
+            Set
+                Me("fmPPExportSize") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
