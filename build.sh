@@ -19,9 +19,30 @@ case "${1:-test}" in
     dotnet build Security.sln -nologo -v:q
     xvfb-run -a dotnet test Security.sln --no-build -nologo
     ;;
-  start)
+  start)   # ./build.sh start [arguments of the program, e.g. unattended]
     need
-    echo "The program does not build yet." >&2; exit 1
+    dotnet build Security.sln -nologo -v:q
+    bin=002_eZPositivePay/src/bin/Debug/net48
+    # The program reads its configs and shared data from <common application data>/<Company>/<Product>
+    # (Mono: /usr/share/Selbemex Systems Inc/eZPositivePay); examples go there unless already there.
+    shared="/usr/share/Selbemex Systems Inc/eZPositivePay"
+    mkdir -p "$shared"
+    for f in "$bin"/FIBranding.config "$bin"/PPImport.config "$bin"/data/PositivePayPreferences.xml \
+             "$bin"/data/CompanyFiles.xml "$bin"/data/ExampleCompany.xml; do
+      [ -e "$shared/${f##*/}" ] || cp "$f" "$shared"/
+    done
+    # The stand-in servers on 127.0.0.1:8089, unless they already answer there.
+    up() { (exec 3<>/dev/tcp/127.0.0.1/8089) 2>/dev/null; }
+    servers=
+    if ! up; then
+      mono stubs/Servers/bin/Debug/net48/StubServers.exe >/dev/null 2>&1 & servers=$!
+      for _ in $(seq 50); do up && break; sleep 0.2; done
+    fi
+    rc=0
+    if [ -n "${DISPLAY:-}" ]; then (cd "$bin" && mono eZPositivePay.exe "${@:2}") || rc=$?
+    else (cd "$bin" && xvfb-run -a mono eZPositivePay.exe "${@:2}") || rc=$?; fi
+    [ -n "$servers" ] && kill "$servers"
+    exit $rc
     ;;
   *) echo "usage: $0 test|start" >&2; exit 2 ;;
 esac

@@ -68,6 +68,8 @@ Module StartUp
         Try
             ' A failure here is shown to the user but does not stop startup.
             evretixErrorMode.SetError()
+        Catch ex As Exception When Environment.OSVersion.Platform = PlatformID.Unix
+            ' Mono has no kernel32 SetErrorMode (EntryPointNotFoundException), nor the dialog it turns off.
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
