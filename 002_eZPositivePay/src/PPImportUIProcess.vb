@@ -43,7 +43,8 @@ Public Module PPImportUIProcess
             If Not LoadAccounts(True) Then Exit Do
             Dim closed As Boolean = False
             Using review As New fmPositivePayReview()
-                AddHandler review.FormClosed, Sub() closed = True
+                ' Closing the review (Exit, the close box) ends here; "Create New Export" only hides it.
+                AddHandler review.FormClosing, Sub(sender, e) closed = Not e.Cancel
                 review.InitializeData()
                 review.ShowDialog()
             End Using

@@ -162,9 +162,10 @@ Module StartUp
 
         With fmSplashScreen
             fmSplashScreen.Show()
+            Application.DoEvents()
             fmSplashScreen.Refresh()
-            ' The splash stays up for a fixed 2.5 seconds and blocks this thread. Refresh is
-            ' needed because no message loop is running yet to paint it.
+            ' The splash stays up for a fixed 2.5 seconds and blocks this thread. No message loop
+            ' is running yet: DoEvents lets the window appear (Mono) and Refresh paints it.
             Thread.Sleep(2500)
             fmSplashScreen.Hide()
             Application.DoEvents()

@@ -61,6 +61,8 @@ Public Class fmPositivePayReview
         tsMain.ForeColor = System.Drawing.Color.FromArgb(AppConfig.GFIConfig.FormLblFontColor)
         tsLabel.BackColor = System.Drawing.Color.FromArgb(AppConfig.GFIConfig.FormLblBGColor)
         tsLabel.ForeColor = System.Drawing.Color.FromArgb(AppConfig.GFIConfig.FormLblFontColor)
+        ' Mono draws no text in a label whose line only just fits (the summary's 16 px labels at 10.2 pt).
+        For Each summaryLabel As Control In tlpSummary.Controls : summaryLabel.Height = Math.Max(summaryLabel.Height, summaryLabel.Font.Height + 2) : Next
 
         ' Start dates on or before 1/1/2010 are shown as N/A.
         If GStartDate > #1/1/2010# Then
