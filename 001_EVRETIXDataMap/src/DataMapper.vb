@@ -127,9 +127,8 @@ Public Class DataMapper
             DataMap_TB.AcceptChanges()
         Catch ex As FileNotFoundException
             'does not exist yet, we will create it later
-            Dim writefile As New StreamWriter(Me._DMFullFileName)
-            writefile.Write("")
-            writefile.Close()
+            Dim datamap As New DataMap
+            datamap.WriteXml(Me._DMFullFileName)
             Logger.log.Error("Creating new DataMap File" & Me._DMFullFileName, ex)
         Catch ex As Exception
             Logger.log.Error("Reading DataMap File", ex)
@@ -766,7 +765,7 @@ Public Class DataMapper
         Dim FilePath As String = System.IO.Directory.GetParent(System.IO.Directory.GetParent(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData).ToString).ToString
         Dim FullFileName As Object = ipath & "\Autofill.xml"
         'the old xml format does not match the new xml format, convert the old xml to the new format
-        If File.Exists(FullFileName) And Not File.Exists(ipath & "\Autofill.xml") Then
+        If File.Exists(FullFileName) Then
             Try
                 'load in the old xml format
                 Dim dsXMLSource As DataSet
@@ -777,7 +776,7 @@ Public Class DataMapper
                 'loop through the old xml format and make a new record
                 For Each dr As DataRow In dsXMLSource.Tables(0).Rows
                     'reverse the comma rule so comma separated rules can be maintained
-                    memo = dr.Item("memo".ToString.Replace("%", ","))
+                    memo = dr.Item("memo").ToString.Replace("%", ",")
 
                     ' Each old-format rule becomes one new row, numbered by i in the order it was
                     ' read from the old file.

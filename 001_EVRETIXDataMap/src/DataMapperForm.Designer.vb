@@ -133,7 +133,7 @@ Partial Class DataMapperForm
         '
         Me.CancelBtn.Anchor = System.Windows.Forms.AnchorStyles.Bottom
         Me.CancelBtn.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CancelBtn.Location = New System.Drawing.Point(442, -19)
+        Me.CancelBtn.Location = New System.Drawing.Point(442, 1)
         Me.CancelBtn.Name = "CancelBtn"
         Me.CancelBtn.Size = New System.Drawing.Size(75, 23)
         Me.CancelBtn.TabIndex = 41
@@ -144,7 +144,7 @@ Partial Class DataMapperForm
         '
         Me.SaveBtn.Anchor = System.Windows.Forms.AnchorStyles.Bottom
         Me.SaveBtn.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.SaveBtn.Location = New System.Drawing.Point(275, -19)
+        Me.SaveBtn.Location = New System.Drawing.Point(275, 1)
         Me.SaveBtn.Name = "SaveBtn"
         Me.SaveBtn.Size = New System.Drawing.Size(75, 23)
         Me.SaveBtn.TabIndex = 40

@@ -28,6 +28,8 @@ Public Class DataMapperForm
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
+        ' Attached after the designer's binding, so the combo editors go on the columns of the mapper's table.
+        AddHandler ugDataMap.InitializeLayout, AddressOf ugDataMaps_InitializeLayout
         ' The form edits the caller's DataMapper directly. Grid edits land in its DataMap_TB, and
         ' Cancel or close rolls back that same table.
         p_DataMap = iDataMapper
