@@ -38,9 +38,11 @@ case "${1:-test}" in
       mono stubs/Servers/bin/Debug/net48/StubServers.exe >/dev/null 2>&1 & servers=$!
       for _ in $(seq 50); do up && break; sleep 0.2; done
     fi
+    # The example data is in dollars: without a locale Mono formats amounts with the invariant culture.
+    loc=${LC_ALL:-${LANG:-}}; case "$loc" in ""|C|C.*|POSIX) loc=en_US.UTF-8 ;; esac
     rc=0
-    if [ -n "${DISPLAY:-}" ]; then (cd "$bin" && mono eZPositivePay.exe "${@:2}") || rc=$?
-    else (cd "$bin" && xvfb-run -a mono eZPositivePay.exe "${@:2}") || rc=$?; fi
+    if [ -n "${DISPLAY:-}" ]; then (cd "$bin" && LC_ALL=$loc mono eZPositivePay.exe "${@:2}") || rc=$?
+    else (cd "$bin" && xvfb-run -a env LC_ALL=$loc mono eZPositivePay.exe "${@:2}") || rc=$?; fi
     [ -n "$servers" ] && kill "$servers"
     exit $rc
     ;;

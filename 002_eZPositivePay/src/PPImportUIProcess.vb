@@ -122,10 +122,14 @@ Public Module PPImportUIProcess
         GMatchNbr = AcctTransactions.Select("Status = 'Check Voided'").Length
         GTransactionNbr = AcctTransactions.Select("Status = 'Check Issued'").Length
         If progress IsNot Nothing Then
-            progress.EnableCloseBtn("Checks loaded.")
-            ' A failure stays on screen until the user closes the list.
-            If failed Then progress.Hide() : progress.ShowDialog()
             progress.Dispose()
+            ' A failure stays on screen until the user closes the list.
+            If failed Then
+                Using done As New dlgProcessingAccounts(statuses, "")
+                    done.EnableCloseBtn("Some accounts' checks were not loaded.")
+                    done.ShowDialog()
+                End Using
+            End If
         End If
         Return True
     End Function

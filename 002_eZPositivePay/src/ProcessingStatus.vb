@@ -15,9 +15,10 @@ Public Class InvalidDataException
 End Class
 
 Public Class ProcessingStatus
-    Public Account As String
-    Public QBCompanyName As String
-    Public Status As String
+    Public Property Account As String
+    <ComponentModel.DisplayName("QB Company")>
+    Public Property QBCompanyName As String
+    Public Property Status As String
     Public Sub New(ByVal acct As String, ByVal qbname As String, ByVal processStatus As String)
         Account = acct
         QBCompanyName = qbname

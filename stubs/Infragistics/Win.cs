@@ -57,8 +57,18 @@ namespace Infragistics.Win.Misc
 
         public UltraPanel()
         {
-            ClientArea = new Panel { Dock = DockStyle.Fill };
+            ClientArea = new Panel();
             Controls.Add(ClientArea);
+            ClientArea.Bounds = DisplayRectangle;
+        }
+
+        // The client area takes the panel's size at once (not by docking, which waits for the panel's
+        // layout): the designers size the panel while the client area's layout is suspended, so the
+        // controls anchored to its bottom or right keep their places.
+        protected override void OnSizeChanged(System.EventArgs e)
+        {
+            ClientArea.Bounds = DisplayRectangle;
+            base.OnSizeChanged(e);
         }
 
         public Panel ClientArea { get; }
