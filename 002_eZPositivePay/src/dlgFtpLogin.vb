@@ -1,70 +1,77 @@
 ''' <summary>
-''' Logs in to an endpoint's server. The export type names the kind: "SFTP"; "FTPS" (explicit TLS) or
-''' "FTPS Implicit"; else plain FTP. FtpUploadServer is host or host:port. With no stored credentials
-''' the review shows this dialog, which asks for them; OK logs in. FTPSession is the logged-in session.
+''' Logs in to the server of an endpoint whose export type is not "File". The export type names the
+''' kind: "FTP" (plain), "FTPS" (explicit TLS), "FTPS-Implicit" (implicit TLS) or "SFTP"; the endpoint's
+''' FtpUploadServer is "host" or "host:port" (no port: 21, 990 for implicit TLS, 22 for SFTP).
+''' The review calls ConnectToFTP with the endpoint's stored id and password, or shows this dialog when
+''' the endpoint stores none: OK logs in with what the user typed; a failed login shows why, and the user
+''' may try again or cancel. FTPSession is the logged-in session.
+''' An FTPS server's certificate is accepted only when it validates: it chains to a root certificate the
+''' machine or the user trusts and names the server's host. A self-signed one is accepted once the user
+''' has added it to their trusted root certificates.
 ''' </summary>
 Public Class dlgFtpLogin
-    Inherits Form
 
     Public FTPSession As ComponentPro.IO.IFileSystem
     Private ReadOnly _exportType As String
     Private ReadOnly _endpoint As EndPointSetting
-    Private ReadOnly txtId As New TextBox With {.Dock = DockStyle.Fill}
-    Private ReadOnly txtPwd As New TextBox With {.Dock = DockStyle.Fill, .UseSystemPasswordChar = True}
 
     Public Sub New(exportType As String, endpoint As EndPointSetting)
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
         _exportType = If(exportType, "")
         _endpoint = endpoint
-        Text = $"{AppConfig.GPPImpConfig.ServiceName} - Log in to {endpoint.FtpUploadServer}"
-        ClientSize = New Size(380, 120)
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        StartPosition = FormStartPosition.CenterScreen
-        Dim layout As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .RowCount = 3, .Padding = New Padding(8)}
-        layout.ColumnStyles.Add(New ColumnStyle(SizeType.Absolute, 90))
-        layout.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
-        Dim btnOK As New Button With {.Text = "OK", .Anchor = AnchorStyles.Right}
-        Dim btnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
+        Text = AppConfig.GPPImpConfig.ServiceName & " - FTP Login"
+        lblForm.BackColor = Color.FromArgb(AppConfig.GFIConfig.FormLblBGColor)
+        lblForm.ForeColor = Color.FromArgb(AppConfig.GFIConfig.FormLblFontColor)
+        lblServer.Text = $"Log in to {endpoint.FtpUploadServer} ({_exportType}) to upload the positive pay file."
         txtId.Text = endpoint.FtpId
-        layout.Controls.Add(New Label With {.Text = "User ID", .AutoSize = True}, 0, 0)
-        layout.Controls.Add(txtId, 1, 0)
-        layout.Controls.Add(New Label With {.Text = "Password", .AutoSize = True}, 0, 1)
-        layout.Controls.Add(txtPwd, 1, 1)
-        layout.Controls.Add(btnOK, 0, 2)
-        layout.Controls.Add(btnCancel, 1, 2)
-        Controls.Add(layout)
-        AcceptButton = btnOK
-        CancelButton = btnCancel
-        AddHandler btnOK.Click, AddressOf OK_Click
     End Sub
 
-    Private Sub OK_Click(sender As Object, e As EventArgs)
+    Private Sub dlgFtpLogin_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        If txtId.TextLength > 0 Then txtPwd.Focus() Else txtId.Focus()
+    End Sub
+
+    ''' <summary>Logs in with the id and password typed; on failure the dialog stays open and shows why.</summary>
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        lblError.Text = ""
+        Cursor = Cursors.WaitCursor
         Try
             ConnectToFTP(txtId.Text, txtPwd.Text, _endpoint)
             DialogResult = DialogResult.OK
         Catch ex As Exception
-            Logger.log.Error("Login to " & _endpoint.FtpUploadServer & " failed.", ex)
-            MessageBox.Show("Login failed: " & ex.Message, Text)
+            Logger.log.Error($"Login to {_endpoint.FtpUploadServer} failed.", ex)
+            lblError.Text = "Login failed: " & ex.Message
+            txtPwd.SelectAll()
+            txtPwd.Focus()
+        Finally
+            Cursor = Cursors.Default
         End Try
     End Sub
 
-    ''' <summary>Connects and logs in to the endpoint's server; throws when that fails.</summary>
-    Public Sub ConnectToFTP(id As String, pwd As String, endpoint As EndPointSetting)
+    ''' <summary>Connects and logs in to the endpoint's server by the export type's kind; throws when that fails.</summary>
+    Public Sub ConnectToFTP(id As String, password As String, endpoint As EndPointSetting)
         Dim server() As String = endpoint.FtpUploadServer.Split(":"c)
         Dim port As Integer = If(server.Length > 1, Integer.Parse(server(1)), 0)
-        If _exportType.Equals("SFTP", StringComparison.OrdinalIgnoreCase) Then
-            Dim sftp As New ComponentPro.Net.Sftp()
-            sftp.Connect(server(0), port)
-            sftp.Authenticate(id, pwd)
-            FTPSession = sftp
-        Else
-            Dim security As ComponentPro.Net.SecurityMode = ComponentPro.Net.SecurityMode.None
-            If _exportType.Equals("FTPS", StringComparison.OrdinalIgnoreCase) Then security = ComponentPro.Net.SecurityMode.Explicit
-            If _exportType.Equals("FTPS Implicit", StringComparison.OrdinalIgnoreCase) Then security = ComponentPro.Net.SecurityMode.Implicit
-            Dim ftp As New ComponentPro.Net.Ftp()
-            ftp.Connect(server(0), port, security)
-            ftp.Authenticate(id, pwd)
-            FTPSession = ftp
-        End If
+        Select Case _exportType.ToUpperInvariant()
+            Case "SFTP"
+                Dim sftp As New ComponentPro.Net.Sftp()
+                sftp.Connect(server(0), port)
+                sftp.Authenticate(id, password)
+                FTPSession = sftp
+            Case "FTP", "FTPS", "FTPS-IMPLICIT"
+                Dim security As ComponentPro.Net.SecurityMode = ComponentPro.Net.SecurityMode.None
+                If _exportType.ToUpperInvariant() = "FTPS" Then security = ComponentPro.Net.SecurityMode.Explicit
+                If _exportType.ToUpperInvariant() = "FTPS-IMPLICIT" Then security = ComponentPro.Net.SecurityMode.Implicit
+                Dim ftp As New ComponentPro.Net.Ftp()
+                ftp.Connect(server(0), port, security)
+                ftp.Authenticate(id, password)
+                FTPSession = ftp
+            Case Else
+                Throw New NotSupportedException($"The export type '{_exportType}' of endpoint {endpoint.EndPointName} is not FTP, FTPS, FTPS-Implicit or SFTP.")
+        End Select
         Logger.log.Info($"Logged in to {endpoint.FtpUploadServer} ({_exportType}) as {id}.")
     End Sub
+
 End Class

@@ -1,0 +1,131 @@
+Imports System.Diagnostics
+Imports eZPositivePay
+
+''' <summary>
+''' File servers on 127.0.0.1 for the tests of one class: vsftpd (FTP and FTPS) and OpenSSH (SFTP),
+''' started on free ports by tests/ftp-servers.sh (as root), with the login pptest / pptest-pw and
+''' the upload folder Folder/root/upload.
+''' </summary>
+Public Class FtpServers
+    Implements IDisposable
+
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ezpp-ftp-" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Ports As New Dictionary(Of String, Integer)
+
+    Public Sub New()
+        Dim listeners = {"FTP_PORT", "FTPS_IMPLICIT_PORT", "SFTP_PORT"}.ToDictionary(Function(name) name, Function(name) New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0))
+        For Each pair In listeners
+            pair.Value.Start()
+            Ports(pair.Key) = CType(pair.Value.LocalEndpoint, Net.IPEndPoint).Port
+        Next
+        For Each listener In listeners.Values : listener.Stop() : Next
+        Run("start")
+    End Sub
+
+    Private Sub Run(command As String)
+        Dim dir As String = AppContext.BaseDirectory
+        Do Until File.Exists(Path.Combine(dir, "tests", "ftp-servers.sh"))
+            dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Dim start As New ProcessStartInfo("bash", $"""{Path.Combine(dir, "tests", "ftp-servers.sh")}"" {command} ""{Folder}""") With {.UseShellExecute = False, .RedirectStandardError = True}
+        For Each pair In Ports : start.EnvironmentVariables(pair.Key) = pair.Value.ToString() : Next
+        Using script = Process.Start(start)
+            Dim errors As String = script.StandardError.ReadToEnd()
+            script.WaitForExit()
+            If script.ExitCode <> 0 Then Throw New InvalidOperationException($"ftp-servers.sh {command} failed: {errors}")
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run("stop")
+        Directory.Delete(Folder, True)
+    End Sub
+End Class
+
+''' <summary>
+''' The review's export of an account whose endpoint is an FTP server (vsftpd on this machine), as the
+''' unattended run does it with the endpoint's stored login.
+''' </summary>
+<Collection("program state")>
+Public Class FtpExportTests
+    Implements IClassFixture(Of FtpServers), IDisposable
+
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ezpp-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _upload As String
+    Private ReadOnly _endpoint As EndPointSetting
+
+    Public Sub New(servers As FtpServers)
+        _upload = Path.Combine(servers.Folder, "root", "upload")
+        _endpoint = New EndPointSetting With {.EndPointName = "Bank", .ExportType = "FTP", .FtpUploadServer = $"127.0.0.1:{servers.Ports("FTP_PORT")}",
+                                              .FtpUploadFolder = "upload", .FtpId = "pptest", .FtpPwd = "pptest-pw"}
+        Directory.CreateDirectory(_folder)
+        AppConfig.GFIConfig = New Configuration.FIBrandingConfig
+        AppConfig.GPPImpConfig = New Configuration.PositivePayImportConfig With {.ServiceName = "eZPositivePay"}
+        StartUp.GApplicationSettings = New PPUserApplicationSettings With {.SharedDataPath = _folder}
+        StartUp.GApplicationSettings.EndPoints.Add(_endpoint)
+        StartUp.ShowDemo = True
+        File.WriteAllText(Path.Combine(_folder, "Made.xml"),
+            "<CompanyFile Name='Made'><AccountRet><FullName>Checking</FullName><AccountType>Bank</AccountType></AccountRet>" &
+            "<CheckRet><TxnID>1A</TxnID><TxnDate>2026-02-02</TxnDate><RefNumber>1002</RefNumber><AccountRef><FullName>Checking</FullName></AccountRef>" &
+            "<PayeeEntityRef><FullName>Bayside</FullName></PayeeEntityRef><Amount>82.45</Amount></CheckRet></CompanyFile>")
+        Dim companies As New CommonTables.CompanyFilesDataTable
+        companies.Rows.Add(Nothing, "Made.xml", "Made Company", "", "QuickBooks Pro", "2024", "US")
+        companies.WriteXml(Path.Combine(_folder, PPImportUIProcess.CompanyFilesFileName))
+        Dim prefs As New CommonTables.PositivePayPreferencesDataTable
+        Dim row = CType(prefs.NewRow(), CommonTables.PositivePayPreferencesRow)
+        row.Name = "Operating"
+        row.AccountNumber = "111"
+        row.RoutingNumber = "021000021"
+        row.CompanyName = "Made Company"
+        row.ExportFormat = "CSV"
+        row.FilePrefix = "PP-Operating"
+        row.EndPoint = "Bank"
+        row("QBAccount") = "Checking"
+        row("CompanyFile") = "Made.xml"
+        row("StartDate") = "2026-01-01"
+        prefs.Rows.Add(row)
+        prefs.WriteXml(Path.Combine(_folder, PPImportUIProcess.PreferencesFileName))
+    End Sub
+
+    Private Sub RunUnattended()
+        StartUp.IsUnattendedMode = True
+        Try
+            PPImportUIProcess.ProcessUnattended()
+        Finally
+            StartUp.IsUnattendedMode = False
+        End Try
+    End Sub
+
+    Private Function StoredChecks() As String()
+        Dim store As New PostivePayData.IsssedChecksDataTable
+        store.ReadXml(Path.Combine(_folder, "ExportedChecks.xml"))
+        Return store.Select(Function(r) r.CheckNumber).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ExportUploadsTheAccountsFileToTheEndpointsFolderOnTheServer()
+        RunUnattended()
+
+        Dim uploaded = Directory.GetFiles(_upload, "PP-Operating.*.csv").Single()
+        Assert.Contains("1002", File.ReadAllText(uploaded))
+        Assert.Equal({"1002"}, StoredChecks())
+    End Sub
+
+    <Fact>
+    Public Sub RefusedLoginIsTheAccountsErrorAndItsChecksAreNotRecordedAsExported()
+        _endpoint.FtpPwd = "wrong"
+        Dim before = Directory.GetFiles(_upload)
+
+        RunUnattended()
+
+        Assert.Equal(before, Directory.GetFiles(_upload))
+        Dim shown As String = PPImportUIProcess.AuditLog.Last().Details
+        Assert.Contains("Error exporting transactions for account:Operating. Error:Failed to upload file PP-Operating.", shown)
+        Assert.Contains("Login incorrect", shown)
+        Assert.Empty(StoredChecks())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_folder, True)
+    End Sub
+End Class
