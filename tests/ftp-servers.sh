@@ -6,7 +6,8 @@
 # Ports (environment, with defaults): FTP_PORT=2121 (plain FTP, and FTPS with explicit TLS: AUTH TLS),
 # FTPS_IMPLICIT_PORT=2990 (FTPS with implicit TLS), SFTP_PORT=2222 (SFTP). The TLS certificate is
 # self-signed (DIR/ftps.crt). Login: FTP_TEST_USER / FTP_TEST_PASSWORD (pptest / pptest-pw), a local
-# account the script makes (its home: DIR/root); DIR/root/upload is a folder it may write to.
+# account the script makes; FTP and SFTP sessions start in DIR/root (the account's home stays /, so that
+# runs in other folders at the same time don't move it); DIR/root/upload is a folder it may write to.
 set -euo pipefail
 cmd=${1:-}; dir=${2:-}
 [ -n "$dir" ] && [ "$cmd" = start -o "$cmd" = stop ] || { echo "usage: $0 start|stop DIR" >&2; exit 2; }
@@ -29,8 +30,8 @@ mkdir -p "$dir/root" "$dir/empty"
 dir=$(cd "$dir" && pwd)
 chmod o+x "$dir"  # the test account must reach DIR/root
 if id "$FTP_TEST_USER" >/dev/null 2>&1; then
-  [ "$(getent passwd "$FTP_TEST_USER" | cut -d: -f6)" = "$dir/root" ] || usermod -d "$dir/root" "$FTP_TEST_USER"
-else useradd -M -d "$dir/root" -s /bin/sh "$FTP_TEST_USER"; fi
+  [ "$(getent passwd "$FTP_TEST_USER" | cut -d: -f6)" = / ] || usermod -d / "$FTP_TEST_USER"
+else useradd -M -d / -s /bin/sh "$FTP_TEST_USER"; fi
 echo "$FTP_TEST_USER:$FTP_TEST_PASSWORD" | chpasswd
 mkdir -p "$dir/root/upload" && chown "$FTP_TEST_USER" "$dir/root/upload"
 [ -f "$dir/ftps.key" ] || openssl req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN=127.0.0.1 \
@@ -81,7 +82,7 @@ PubkeyAuthentication no
 PermitRootLogin no
 AllowUsers $FTP_TEST_USER
 StrictModes no
-Subsystem sftp internal-sftp
+Subsystem sftp internal-sftp -d "$dir/root"
 CONF
 mkdir -p /run/sshd
 /usr/sbin/sshd -f "$dir/sshd_config" -E "$dir/sshd.log"

@@ -1,6 +1,3 @@
-Imports System.Diagnostics
-Imports eZPositivePay
-
 ''' <summary>
 ''' File servers on 127.0.0.1 for the tests of one class: vsftpd (FTP and FTPS) and OpenSSH (SFTP),
 ''' started on free ports by tests/ftp-servers.sh (as root), with the login pptest / pptest-pw and
@@ -27,9 +24,9 @@ Public Class FtpServers
         Do Until File.Exists(Path.Combine(dir, "tests", "ftp-servers.sh"))
             dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
         Loop
-        Dim start As New ProcessStartInfo("bash", $"""{Path.Combine(dir, "tests", "ftp-servers.sh")}"" {command} ""{Folder}""") With {.UseShellExecute = False, .RedirectStandardError = True}
+        Dim start As New Diagnostics.ProcessStartInfo("bash", $"""{Path.Combine(dir, "tests", "ftp-servers.sh")}"" {command} ""{Folder}""") With {.UseShellExecute = False, .RedirectStandardError = True}
         For Each pair In Ports : start.EnvironmentVariables(pair.Key) = pair.Value.ToString() : Next
-        Using script = Process.Start(start)
+        Using script = Diagnostics.Process.Start(start)
             Dim errors As String = script.StandardError.ReadToEnd()
             script.WaitForExit()
             If script.ExitCode <> 0 Then Throw New InvalidOperationException($"ftp-servers.sh {command} failed: {errors}")
@@ -53,8 +50,10 @@ Public Class FtpExportTests
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ezpp-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly _upload As String
     Private ReadOnly _endpoint As EndPointSetting
+    Private ReadOnly _servers As FtpServers
 
     Public Sub New(servers As FtpServers)
+        _servers = servers
         _upload = Path.Combine(servers.Folder, "root", "upload")
         _endpoint = New EndPointSetting With {.EndPointName = "Bank", .ExportType = "FTP", .FtpUploadServer = $"127.0.0.1:{servers.Ports("FTP_PORT")}",
                                               .FtpUploadFolder = "upload", .FtpId = "pptest", .FtpPwd = "pptest-pw"}
@@ -123,6 +122,42 @@ Public Class FtpExportTests
         Assert.Contains("Error exporting transactions for account:Operating. Error:Failed to upload file PP-Operating.", shown)
         Assert.Contains("Login incorrect", shown)
         Assert.Empty(StoredChecks())
+    End Sub
+
+    <Fact>
+    Public Sub LoginDialogShowsWhyALoginFailedAndLogsInOnTheNextTry()
+        _endpoint.FtpPwd = ""
+        Using login As New dlgFtpLogin("FTP", _endpoint)
+            login.Show()
+            login.txtPwd.Text = "wrong"
+            login.btnOK.PerformClick()
+            Assert.Contains("Login incorrect", login.lblError.Text)
+            Assert.Equal(Windows.Forms.DialogResult.None, login.DialogResult)
+
+            login.txtPwd.Text = "pptest-pw"
+            login.btnOK.PerformClick()
+            Assert.Equal(Windows.Forms.DialogResult.OK, login.DialogResult)
+            login.FTPSession.Disconnect()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FtpsServersCertificateIsAcceptedOnlyOnceTheUserTrustsIt()
+        Dim login As New dlgFtpLogin("FTPS", _endpoint)
+        Dim refused = Assert.ThrowsAny(Of Exception)(Sub() login.ConnectToFTP("pptest", "pptest-pw", _endpoint))
+        Assert.Contains("certificate of 127.0.0.1", refused.Message)
+
+        Dim certificate As New X509Certificate2(Path.Combine(_servers.Folder, "ftps.crt"))
+        Using roots As New X509Store(StoreName.Root, StoreLocation.CurrentUser)
+            roots.Open(OpenFlags.ReadWrite)
+            roots.Add(certificate)
+            Try
+                login.ConnectToFTP("pptest", "pptest-pw", _endpoint)
+                login.FTPSession.Disconnect()
+            Finally
+                roots.Remove(certificate)
+            End Try
+        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
