@@ -126,7 +126,6 @@ Public Class FtpExportTests
 
     <Fact>
     Public Sub LoginDialogShowsWhyALoginFailedAndLogsInOnTheNextTry()
-        _endpoint.FtpPwd = ""
         Using login As New dlgFtpLogin("FTP", _endpoint)
             login.Show()
             login.txtPwd.Text = "wrong"
@@ -143,20 +142,21 @@ Public Class FtpExportTests
 
     <Fact>
     Public Sub FtpsServersCertificateIsAcceptedOnlyOnceTheUserTrustsIt()
-        Dim login As New dlgFtpLogin("FTPS", _endpoint)
-        Dim refused = Assert.ThrowsAny(Of Exception)(Sub() login.ConnectToFTP("pptest", "pptest-pw", _endpoint))
-        Assert.Contains("certificate of 127.0.0.1", refused.Message)
+        Using login As New dlgFtpLogin("FTPS", _endpoint)
+            Dim refused = Assert.ThrowsAny(Of Exception)(Sub() login.ConnectToFTP("pptest", "pptest-pw", _endpoint))
+            Assert.Contains("certificate of 127.0.0.1", refused.Message)
 
-        Dim certificate As New X509Certificate2(Path.Combine(_servers.Folder, "ftps.crt"))
-        Using roots As New X509Store(StoreName.Root, StoreLocation.CurrentUser)
-            roots.Open(OpenFlags.ReadWrite)
-            roots.Add(certificate)
-            Try
-                login.ConnectToFTP("pptest", "pptest-pw", _endpoint)
-                login.FTPSession.Disconnect()
-            Finally
-                roots.Remove(certificate)
-            End Try
+            Dim certificate As New X509Certificate2(Path.Combine(_servers.Folder, "ftps.crt"))
+            Using roots As New X509Store(StoreName.Root, StoreLocation.CurrentUser)
+                roots.Open(OpenFlags.ReadWrite)
+                roots.Add(certificate)
+                Try
+                    login.ConnectToFTP("pptest", "pptest-pw", _endpoint)
+                    login.FTPSession.Disconnect()
+                Finally
+                    roots.Remove(certificate)
+                End Try
+            End Using
         End Using
     End Sub
 
