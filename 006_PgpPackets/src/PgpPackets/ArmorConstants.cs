@@ -1,13 +1,12 @@
 using System;
 using System.Runtime.CompilerServices;
 
-using nsoftware.Sys.Internal.Public;
 
 namespace PgpPackets {
 	/// <summary>
 	/// Shared character and byte constants and runtime information.
 	/// </summary>
-	internal class ArmorConstants {
+	internal partial class ArmorConstants {
 		public static char[] EmptyChars;
 		public static string CarriageReturn;
 		public static string LineFeed;

@@ -7,7 +7,7 @@ using System;
   /// StartWriting/WriteBuffer/FinishWriting. Armor type 99 means the input was not armored and
   /// bytes pass through unchanged.
   /// </summary>
-  internal sealed class ArmorStream : KeyBase, IArmorReader, IArmorWriter
+  internal sealed partial class ArmorStream : KeyBase, IArmorReader, IArmorWriter
   {
     private int armorType;  // the type of the block
     /// <summary>

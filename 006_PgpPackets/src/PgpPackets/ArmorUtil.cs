@@ -1,7 +1,7 @@
 namespace PgpPackets {
   using System;
 
-internal sealed class ArmorUtil
+internal sealed partial class ArmorUtil
 {
 	private static char separatorChar;
 	private static KeyCacheType userIdPattern;
@@ -560,11 +560,10 @@ internal sealed class ArmorUtil
 				{
 					if (publicKeyAlgorithm == 19 || publicKeyAlgorithm == 22 || publicKeyAlgorithm == 18)
 					{
-						CngEcDsaAlgorithm eCDsa = (CngEcDsaAlgorithm)CryptoHelper.CreateAsymmetric("ECDSA");
 						// For the curve algorithms keyLength is not used, and oidIndex alone
-						// selects the curve.
-						eCDsa.SetCurveId(oidIndex);
-						CurveKeyPair privateKey = eCDsa.ExportKey(true);
+						// selects the curve. The key is made by CurveKeyPair (the CNG engine
+						// CngEcDsaAlgorithm.cs is not part of this build).
+						CurveKeyPair privateKey = CurveKeyPair.CreateKeyPair(oidIndex);
 						result = privateKey;
 					}
 					else

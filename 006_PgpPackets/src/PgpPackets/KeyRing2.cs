@@ -1,7 +1,7 @@
 using System;
 using System.Text;
 namespace PgpPackets {
-	internal sealed class KeyRing2:KeyBase {
+	internal sealed partial class KeyRing2:KeyBase {
 		private PublicKeyPacket primaryKey;
 		private PacketList subkeys=new PacketList();
 		private PacketList userIds=new PacketList();

@@ -2,7 +2,7 @@ using System;
 using System.Security.Cryptography;
 namespace PgpPackets {
 
-	internal sealed class PgpKey : KeyBase {
+	internal partial class PgpKey : KeyBase {
 		private KeyRing2 publicKey;
 		private KeyRing2 secretKey;
 		private KeyRing keyRing;

@@ -841,7 +841,7 @@ namespace PgpPackets {
 		}
 
 		public void SetKeyHeader(UserIdPacket d) {
-			userId.Append(d.GetBytes(), d.GetLength());
+			userId.Append(((PgpPacketBase)d).GetBytes(), ((PgpPacketBase)d).GetLength());
 			this.validationState = 1;
 		}
 
@@ -911,13 +911,13 @@ namespace PgpPackets {
 
 			this.validationState = e;
 
-			primarySignature.Append(d.GetBytes(), d.GetLength());
+			primarySignature.Append(((PgpPacketBase)d).GetBytes(), ((PgpPacketBase)d).GetLength());
 		}
 
 		// this always act as a backup key
 		public void AddSubkey(SignaturePacket d, int e) {
 			SignaturePacket p = new SignaturePacket();
-			p.Append(d.GetBytes(), d.GetLength());
+			p.Append(((PgpPacketBase)d).GetBytes(), ((PgpPacketBase)d).GetLength());
 
 			subkeys.Add(p);
 			subkeyFlags.AppendByte((byte)(e & 0xff));
@@ -1096,7 +1096,7 @@ namespace PgpPackets {
 
 				SignaturePacket p = new SignaturePacket();
 				SignaturePacket u = (SignaturePacket)this.subkeys.GetAt(e);
-				p.Append(u.GetBytes(), u.GetLength());
+				p.Append(((PgpPacketBase)u).GetBytes(), ((PgpPacketBase)u).GetLength());
 				d.subkeys.Add(p);
 			}
 
@@ -1139,7 +1139,7 @@ namespace PgpPackets {
 			} else {
 				keyPacket = new PublicSubkeyPacket();
 			}
-			keyPacket.Append(b.GetBytes(), b.GetLength());
+			keyPacket.Append(((PgpPacketBase)b).GetBytes(), ((PgpPacketBase)b).GetLength());
 		}
 
 		public PublicKeyPacket GetSignature() {
@@ -1147,7 +1147,7 @@ namespace PgpPackets {
 		}
 
 		public void SetPrimaryKey(SignaturePacket b) {
-			bindingSignature.Append(b.GetBytes(), b.GetLength());
+			bindingSignature.Append(((PgpPacketBase)b).GetBytes(), ((PgpPacketBase)b).GetLength());
 		}
 
 		public bool HasPrimaryKey() {
@@ -1322,7 +1322,7 @@ namespace PgpPackets {
 			for (int i = 0; i < signatures.Size(); i++) {
 				SignaturePacket p = new SignaturePacket();
 				SignaturePacket u = (SignaturePacket)this.signatures.GetAt(i);
-				p.Append(u.GetBytes(), u.GetLength());
+				p.Append(((PgpPacketBase)u).GetBytes(), ((PgpPacketBase)u).GetLength());
 				b.signatures.Add(p);
 
 			}
@@ -1342,7 +1342,7 @@ namespace PgpPackets {
 		}
 
 		internal void SetAttribute(UserAttributePacket b) {
-			attribute.Append(b.GetBytes(), b.GetLength());
+			attribute.Append(((PgpPacketBase)b).GetBytes(), ((PgpPacketBase)b).GetLength());
 		}
 
 		public UserAttributePacket GetAttribute() {
@@ -1369,7 +1369,7 @@ namespace PgpPackets {
 				SignaturePacket e = new SignaturePacket();
 
 				SignaturePacket f = (SignaturePacket)signatures.GetAt(d);
-				e.Append(f.GetBytes(), f.GetLength());
+				e.Append(((PgpPacketBase)f).GetBytes(), ((PgpPacketBase)f).GetLength());
 
 				b.signatures.Add(e);
 			}
@@ -1396,10 +1396,10 @@ namespace PgpPackets {
 
 		internal void SetRevocation(PublicKeyPacket d, SignaturePacket e) {
 			if (d != null) {
-				this.keyPacket.Append(d.GetBytes(), d.GetLength());
+				this.keyPacket.Append(((PgpPacketBase)d).GetBytes(), ((PgpPacketBase)d).GetLength());
 			}
 
-			revocationSignature.Append(e.GetBytes(), e.GetLength());
+			revocationSignature.Append(((PgpPacketBase)e).GetBytes(), ((PgpPacketBase)e).GetLength());
 			revocationState = 1;
 		}
 

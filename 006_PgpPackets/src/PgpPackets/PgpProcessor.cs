@@ -3,7 +3,7 @@ using System.IO;
 using System.Security.Cryptography;
 namespace PgpPackets
 {
-	internal sealed class PgpProcessor : PassphraseProvider, IProgressListener, PacketChannel
+	internal sealed partial class PgpProcessor : PassphraseProvider, IProgressListener, PacketChannel
 	{
 		private bool isDetachedSignature;
 		private bool isClearSigned;
@@ -29,7 +29,9 @@ namespace PgpPackets
 		private bool autoSelectCompression;
 		private bool autoSelectEncryption;
 		private bool autoSelectHash;
+#if PGPZIP
 		private OutputBufferFilter zipEngine;
+#endif
 		private bool readFromProgressEvent;
 		private bool writeToProgressEvent;
 		private bool inputEnded;
@@ -74,7 +76,9 @@ namespace PgpPackets
 			{
 				this.listener = (IPgpEventListener)obj0;
 			}
+#if PGPZIP
 			this.zipEngine = new OutputBufferFilter(obj0, obj1);
+#endif
 			this.useMemoryMode = false;
 			this.allowOldPacketType = false;
 			this.forceV3Signature = false;
@@ -690,7 +694,9 @@ namespace PgpPackets
 			this.selectedSymmetric.j();
 			this.selectedCompression.j();
 			this.pgpZipDir.j();
+#if PGPZIP
 			this.zipEngine.Finish();
+#endif
 			this.filename.j();
 			this.armorOutput = false;
 			this.overwrite = false;
@@ -732,6 +738,7 @@ namespace PgpPackets
 			}
 			if (this.pgpZipDir.C() > 0 && (this.currentOperation == 2 || this.currentOperation == 3 || this.currentOperation == 4))
 			{
+#if PGPZIP
 				if (this.inputFile.C() > 0 && !this.overwrite && ArmorUtil.Eg(this.inputFile.r()))
 				{
 					throw new PgpException(135, "PGPZip temp file already exists and Overwrite is False.");
@@ -758,6 +765,9 @@ namespace PgpPackets
 				this.zipEngine.ProcessFileList(this.pgpZipDir.r());
 				this.zipEngine.OnStart();
 				this.LogInfo("Finished compressing PGPZip files");
+#else
+				throw new PgpException(112, "PGPZipDir is not supported: the PGPZip archive code is not part of this build.");
+#endif
 			}
 			this.closeInput = this.closeOutput = false;
 			if (this.readFromProgressEvent)
@@ -893,6 +903,7 @@ namespace PgpPackets
 			}
 			if (this.pgpZipDir.C() > 0 && (this.currentOperation == 5 || this.currentOperation == 6 || this.currentOperation == 7))
 			{
+#if PGPZIP
 				this.zipEngine.Finish();
 				this.zipEngine.SetEnabled(this.overwrite);
 				this.zipEngine.SetBaseDirectory(this.pgpZipDir.r());
@@ -927,6 +938,9 @@ namespace PgpPackets
 					((ArchiveEngine)this.zipEngine).GetArchiveName();
 					this.LogInfo("Finished extracting PGPZip files");
 				}
+#else
+				throw new PgpException(112, "PGPZipDir is not supported: the PGPZip archive code is not part of this build.");
+#endif
 			}
 		}
 		private void SelectAlgorithms()
@@ -2536,7 +2550,7 @@ namespace PgpPackets
 		{
 			for (int i = 0; i < this.messageHeaders.r(); i++)
 			{
-				HeaderEntry header = (HeaderEntry)this.messageHeaders.W(i);
+				HeaderEngine header = (HeaderEngine)this.messageHeaders.W(i);
 				string name = header.v();
 				string value = header.s();
 				if (armor.IndexOfHeader(name) < 0)
