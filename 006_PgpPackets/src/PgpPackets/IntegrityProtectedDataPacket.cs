@@ -153,9 +153,9 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
             output.LP(this.prefix);
             byte[] tmp = this.cipher.TransformFinalBlock(GetDeclaredLength(), offset, this.GetLength2() - offset);
             output.P(tmp);
-            // Hashes everything except the final 20 hash bytes, so the 0xD3 0x14 MDC header is
-            // included in the hash.
-            ArmorUtil.h(this.IntegrityHash, output.m(),(int)(output.C() - 20));
+            // Hashes everything before the 22 MDC bytes; GetLength adds the 0xD3 0x14 MDC header
+            // and finishes the hash, as it does for streamed data.
+            ArmorUtil.t(this.IntegrityHash, output.m(),(int)(output.C() - 22));
             // The last 22 bytes (0xD3, 20, then a 20-byte hash) are moved into decryptedData so
             // that GetLength can check them, and are cut from the output.
             this.decryptedData.X(output.LA(output.C() - 22),(int)(22));

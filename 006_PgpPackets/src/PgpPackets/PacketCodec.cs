@@ -141,8 +141,8 @@ namespace PgpPackets {
 
           int headerLength = PgpPacketBase.ReadPacketLength(header, packet.IsNewFormat(), true);
           // Rejects length headers that would overflow the 5-byte header array or run past the end
-          // of the data.
-          if (headerLength < 0 || headerLength >= header.Length || headerLength > end - offset)
+          // of the data. An old-format packet of indeterminate length (-1) has no length bytes.
+          if ((headerLength < 0 && packet.IsNewFormat()) || headerLength >= header.Length || headerLength > end - offset)
             throw new PgpException(105, ArmorUtil.ER(105));
 
           int idx;

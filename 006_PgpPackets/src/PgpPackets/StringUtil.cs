@@ -40,13 +40,16 @@ namespace PgpPackets {
 		}
 		/// <summary>Reverses the array in place.</summary>
 		public static void Ru(byte[] b) { if (b != null) Array.Reverse(b); }
-		/// <summary>The last (fromEnd) or first count bytes; the whole array when it is shorter.</summary>
-		public static byte[] Slice(int count, byte[] b, bool fromEnd) {
+		/// <summary>
+		/// The data cut into units of the given bit width. Only bytes (8) are used: the result is a
+		/// copy of the array (copy false hands back the array itself).
+		/// </summary>
+		public static byte[] Slice(int bits, byte[] b, bool copy) {
+			if (bits != 8) throw new ArgumentException("Only 8-bit units are supported.", "bits");
 			if (b == null) return new byte[0];
-			if (b.Length <= count) return (byte[])b.Clone();
-			return SubArray(b, fromEnd ? b.Length - count : 0, count);
+			return copy ? (byte[])b.Clone() : b;
 		}
-		public static byte[] Slice(int count, byte[] b) { return Slice(count, b, true); }
+		public static byte[] Slice(int bits, byte[] b) { return Slice(bits, b, true); }
 
 		// ---- numbers (big-endian)
 		public static int ReadInt(byte[] b, int index, int length) {
