@@ -14,16 +14,20 @@ namespace PgpPackets.Tests {
 		static readonly byte[] Text = Encoding.UTF8.GetBytes("Check 1001, 250.00 EUR (€), Zürich\r\n-- end\r\n");
 
 		[Fact]
-		public void KeyIsExportedAndImportedArmoredAndItsPassphraseChecked() {
+		public void KeyIsExportedImportedAndRevokedByItsShortIdAndItsPassphraseChecked() {
 			Assert.StartsWith("-----BEGIN PGP PUBLIC KEY BLOCK-----", File.ReadAllText(pgp.PublicKey));
 			Assert.StartsWith("-----BEGIN PGP PRIVATE KEY BLOCK-----", File.ReadAllText(pgp.SecretKey));
-			var editor = new KeyEditor(new Events(), new object());
+			var editor = new KeyEditor(new Events { Passphrase = Pgp.Passphrase }, new object());
 			editor.ImportKeys(pgp.SecretKey, "");
 			Assert.Contains(Pgp.UserId, editor.ListKeys());
 			Assert.True(editor.VerifyPassphrase(Pgp.Passphrase));
 			Assert.False(editor.VerifyPassphrase("wrong"));
 			var publicOnly = new PgpKey(pgp.PublicKey);
 			Assert.False(publicOnly.HasSecretKeyPart());
+			editor.ImportKeys(pgp.SecretKey, "");
+			string shortId = new Key(pgp.PublicKey).Id;
+			Assert.Equal(8, shortId.Length);
+			Assert.StartsWith("-----BEGIN PGP", editor.RevokeKey(shortId));
 		}
 
 		[Fact]
@@ -38,6 +42,9 @@ namespace PgpPackets.Tests {
 			Assert.StartsWith("-----BEGIN PGP MESSAGE-----", text);
 			Assert.Equal(Text, Pgp.Run(5, armored.GetOutputMessageBytes(), events, null, pgp.SecretKey));
 			Assert.Equal(Text, Pgp.Run(5, message, events, null, pgp.SecretKey, "UseMemoryMode=true"));
+			var info = new Events();
+			Pgp.Run(8, message, info);
+			Assert.Equal(new[] { events.Recipients[0] }, info.Recipients.ToArray());
 		}
 
 		[Fact]

@@ -42,7 +42,7 @@ namespace PgpPackets.Tests {
 			editor.ExportSecretKey(SecretKey, true);
 		}
 
-		/// <summary>Runs one Openpgp job (2 encrypt, 3 sign, 4 sign and encrypt, 5 decrypt, 6 verify, 7 decrypt and verify).</summary>
+		/// <summary>Runs one Openpgp job (2 encrypt, 3 sign, 4 sign and encrypt, 5 decrypt, 6 verify, 7 decrypt and verify, 8 recipient info).</summary>
 		internal static byte[] Run(int job, byte[] input, Events events, string encryptTo = null, string signOrDecryptWith = null, params string[] config) {
 			var engine = new PgpProcessor(events, new object());
 			if (encryptTo != null) engine.GetEncryptionKeys().Add(new PgpKey(encryptTo));
@@ -59,6 +59,7 @@ namespace PgpPackets.Tests {
 				case 5: engine.DecodeSignedMessage(); break;
 				case 6: engine.VerifyDetachedSignature(); break;
 				case 7: engine.DecodeEncryptedMessage(); break;
+				case 8: engine.DecodeRecursively(); break;
 			}
 			return engine.GetOutputMessageBytes();
 		}

@@ -107,9 +107,10 @@ namespace PgpPackets {
 		public bool R(string s) { return string.Equals(r(), s ?? "", StringComparison.Ordinal); }
 		public bool EqualsString(string s) { return R(s); }
 		public bool Matches(string s) { return R(s); }
-		public bool q(string s) { return string.Equals(r(), s ?? "", StringComparison.OrdinalIgnoreCase); }
-		public bool D(string s) { return q(s); }
-		public bool MatchesIgnoreCase(string s) { return q(s); }
+		/// <summary>True when the text ends with s, ignoring case (a key ID matches the end of a fingerprint or a longer ID).</summary>
+		public bool q(string s) { return !string.IsNullOrEmpty(s) && r().EndsWith(s, StringComparison.OrdinalIgnoreCase); }
+		public bool D(string s) { return string.Equals(r(), s ?? "", StringComparison.OrdinalIgnoreCase); }
+		public bool MatchesIgnoreCase(string s) { return D(s); }
 		public bool e(byte[] b, int count) {
 			if (b == null) return len == 0;
 			if (count != len || count > b.Length) return false;

@@ -31,10 +31,12 @@ namespace PgpPackets {
 		public static char GetSeparatorChar() { return System.IO.Path.DirectorySeparatorChar; }
 		public string GetPath() { return path; }
 		public bool Exists() { return System.IO.File.Exists(path) || System.IO.Directory.Exists(path); }
-		/// <summary>True for a URI with a scheme other than a drive letter (file:, http:, ...).</summary>
+		/// <summary>
+		/// True when the path names a folder (an existing directory, or a path ending in a
+		/// separator): the keyring code then puts its file names (pubring.gpg, secring.gpg) in it.
+		/// </summary>
 		public bool IsUri() {
-			Uri u;
-			return path.IndexOf("://", StringComparison.Ordinal) > 1 && Uri.TryCreate(path, UriKind.Absolute, out u) && u.Scheme.Length > 1;
+			return path.Length > 0 && (System.IO.Directory.Exists(path) || path.EndsWith("/", StringComparison.Ordinal) || path.EndsWith("\\", StringComparison.Ordinal));
 		}
 		/// <summary>True for a \\server\share path.</summary>
 		public bool IsUnc() { return path.StartsWith("\\\\", StringComparison.Ordinal); }
