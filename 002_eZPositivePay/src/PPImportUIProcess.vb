@@ -43,8 +43,9 @@ Public Module PPImportUIProcess
             If Not LoadAccounts(True) Then Exit Do
             Dim closed As Boolean = False
             Using review As New fmPositivePayReview()
-                ' Closing the review (Exit, the close box) ends here; "Create New Export" only hides it.
-                AddHandler review.FormClosing, Sub(sender, e) closed = Not e.Cancel
+                ' Closing the review (Exit, the close box) ends here; "Create New Export" only hides it (Mono
+                ' raises FormClosing for a hidden dialog too, once it is no longer visible).
+                AddHandler review.FormClosing, Sub(sender, e) closed = Not e.Cancel AndAlso review.Visible
                 review.InitializeData()
                 review.ShowDialog()
             End Using

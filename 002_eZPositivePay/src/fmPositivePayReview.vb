@@ -336,6 +336,7 @@ Public Class fmPositivePayReview
 
         End If
         lblVoidedCheckNumber.Text = GMatchNbr.ToString
+        lblIssuedChecksNumber.Text = GTransactionNbr.ToString
         Call SelectTransactions()
 
         Logger.log.Debug("Exit Load Checks")
@@ -457,10 +458,11 @@ Public Class fmPositivePayReview
                         acctTotalAmount(_acctId) += gRow.Cells("Amount").Value
                         acctExportFile(_acctId).AppendLine(_line)
                         ' Unchecking Export raises AfterCellUpdate, which subtracts the amount
-                        ' from the on-screen total. NoEdit stops the row from being selected again
-                        ' in this session.
-                        gRow.Cells("Status").Value = "Exported"
+                        ' from the on-screen total, and the check from its counter while the
+                        ' status is still issued or voided. NoEdit stops the row from being
+                        ' selected again in this session.
                         gRow.Cells("Export").Value = False
+                        gRow.Cells("Status").Value = "Exported"
                         gRow.Activation = Activation.NoEdit
                         _transCount += 1
                         _totalAmount += gRow.Cells("Amount").Value
@@ -1184,23 +1186,24 @@ Public Class fmPositivePayReview
     End Sub
 
     Private Sub ugCheckData_AfterRowFilterChanged(sender As Object, e As AfterRowFilterChangedEventArgs) Handles ugCheckData.AfterRowFilterChanged
-        ' The totals are recomputed from the visible rows, whether or not Export is checked.
+        ' The totals are recomputed from the visible rows checked for export, which AfterCellUpdate
+        ' then keeps up to date.
         _totalAmount = 0
-        VoidedCheckNumber = 0
-        IssuedCheckNumber = 0
+        GVoidNumber = 0
+        GIssuedNumber = 0
         For Each gRow As UltraGridRow In ugCheckData.Rows
-            If Not gRow.IsFilteredOut Then
+            If Not gRow.IsFilteredOut And gRow.Cells("Export").Value Then
                 _totalAmount += gRow.Cells("Amount").Value
                 If gRow.Cells("Status").Value.ToString = "Check Issued" Then
-                    IssuedCheckNumber += 1
+                    GIssuedNumber += 1
                 ElseIf gRow.Cells("Status").Value.ToString = "Check Voided" Then
-                    VoidedCheckNumber += 1
+                    GVoidNumber += 1
                 End If
             End If
         Next
         lblAmountTotal.Text = FormatCurrency(_totalAmount, 2, , , )
-        lblVoidedCheckNumber.Text = VoidedCheckNumber.ToString
-        lblIssuedChecksNumber.Text = IssuedCheckNumber.ToString
+        lblVoidedCheckNumber.Text = GVoidNumber.ToString
+        lblIssuedChecksNumber.Text = GIssuedNumber.ToString
     End Sub
 
     Private Sub btnExport_ContextMenuChanged(sender As Object, e As EventArgs) Handles btnExport.ContextMenuChanged
@@ -1255,6 +1258,8 @@ Public Class fmPositivePayReview
         For Each gRow As UltraGridRow In ugCheckData.Rows
 
             If gRow.Selected = True And (gRow.Cells("Status").Value Is "Check Issued" Or gRow.Cells("Status").Value Is "Check Voided") Then
+                ' Unchecked first, so that the check leaves the issued or voided counter.
+                gRow.Cells("Export").Value = False
                 gRow.Cells("Status").Value = "Ignore Check"
                 ' Export is checked so that the next export records these rows as ignored.
                 gRow.Cells("Export").Value = True

@@ -390,9 +390,10 @@ namespace Infragistics.Win.UltraWinGrid
                 value = value == null || (value is string s && s.Length == 0 && p.PropertyType != typeof(string)) ? DBNull.Value : value;
             else if (value != null && !p.PropertyType.IsInstanceOfType(value))
                 value = value is DBNull ? null : Convert.ChangeType(value, Nullable.GetUnderlyingType(p.PropertyType) ?? p.PropertyType);
+            var before = p.GetValue(ListObject);
             if (!Editing) { (ListObject as IEditableObject)?.BeginEdit(); Editing = true; }
             p.SetValue(ListObject, value);
-            Band.Grid?.CellUpdated(Cells[column], fromView);
+            if (!Equals(before, p.GetValue(ListObject))) Band.Grid?.CellUpdated(Cells[column], fromView);   // as the grid: no AfterCellUpdate for an unchanged value
         }
     }
 
@@ -420,7 +421,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public UltraGridRow Row { get; }
         public UltraGridColumn Column { get; }
-        /// <summary>The list item's value (DBNull for a null DataRow field). Setting it starts an edit of the row and raises AfterCellUpdate.</summary>
+        /// <summary>The list item's value (DBNull for a null DataRow field). Setting it starts an edit of the row and, when the value changes, raises AfterCellUpdate.</summary>
         public object Value
         {
             get => Column.Property?.GetValue(Row.ListObject);

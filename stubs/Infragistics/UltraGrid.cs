@@ -193,7 +193,13 @@ namespace Infragistics.Win.UltraWinGrid
             if (shown != null && cell.Column.Index < view.Columns.Count && view.Columns[cell.Column.Index].Tag == cell.Column)
             {
                 syncing = true;
-                try { shown.Cells[cell.Column.Index].Value = ViewValue(cell.Value); }
+                try
+                {
+                    var c = shown.Cells[cell.Column.Index];
+                    c.Value = ViewValue(cell.Value);
+                    // A check box the user clicked keeps its clicked state until the view commits it: a value set in code replaces it.
+                    if (c == view.CurrentCell && c is IDataGridViewEditingCell editing) { editing.EditingCellFormattedValue = c.FormattedValue; editing.EditingCellValueChanged = false; }
+                }
                 finally { syncing = false; }
             }
             AfterCellUpdate?.Invoke(this, new CellEventArgs(cell));
