@@ -31,6 +31,10 @@ case "${1:-test}" in
              "$bin"/data/CompanyFiles.xml "$bin"/data/ExampleCompany.xml; do
       [ -e "$shared/${f##*/}" ] || cp "$f" "$shared"/
     done
+    # The example user settings (endpoint "Folder": files to $shared/Exports) unless the user has settings.
+    user="${XDG_CONFIG_HOME:-$HOME/.config}/eZPositivePay"
+    mkdir -p "$user" "$shared/Exports"
+    [ -e "$user/PPUserSettings.xml" ] || cp "$bin/data/PPUserSettings.xml" "$user"/
     # The stand-in servers on 127.0.0.1:8089, unless they already answer there.
     up() { (exec 3<>/dev/tcp/127.0.0.1/8089) 2>/dev/null; }
     servers=

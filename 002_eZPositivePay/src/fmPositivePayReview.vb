@@ -934,9 +934,9 @@ Public Class fmPositivePayReview
 
             If rowLength > 0 Then
                 ' PadRight only pads. A header longer than rowLength is not truncated.
-                transactionsString.Insert(0, String.Format(headerFormat, obj.ToArray()).PadRight(rowLength) & vbCrLf)
+                transactionsString.Insert(0, String.Format(headerFormat, obj.ToArray()).PadRight(rowLength) & Environment.NewLine)
             Else
-                transactionsString.Insert(0, String.Format(headerFormat, obj.ToArray()) & vbCrLf)
+                transactionsString.Insert(0, String.Format(headerFormat, obj.ToArray()) & Environment.NewLine)
             End If
 
         End If
