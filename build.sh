@@ -16,12 +16,12 @@ need() {  # installs Mono, Xvfb and GnuPG (the OpenPGP tests) with apt-get when 
 case "${1:-test}" in
   test)
     need
-    dotnet build Security.sln -nologo -v:q
+    dotnet build Security.sln -nologo -v:q -clp:ErrorsOnly
     xvfb-run -a dotnet test Security.sln --no-build -nologo
     ;;
   start)   # ./build.sh start [arguments of the program, e.g. unattended]
     need
-    dotnet build Security.sln -nologo -v:q
+    dotnet build Security.sln -nologo -v:q -clp:ErrorsOnly
     bin=002_eZPositivePay/src/bin/Debug/net48
     # The program reads its configs and shared data from <common application data>/<Company>/<Product>
     # (Mono: /usr/share/Selbemex Systems Inc/eZPositivePay); examples go there unless already there.
