@@ -28,7 +28,8 @@ case "${1:-test}" in
     shared="/usr/share/Selbemex Systems Inc/eZPositivePay"
     mkdir -p "$shared"
     for f in "$bin"/FIBranding.config "$bin"/PPImport.config "$bin"/data/PositivePayPreferences.xml \
-             "$bin"/data/CompanyFiles.xml "$bin"/data/ExampleCompany.xml; do
+             "$bin"/data/CompanyFiles.xml "$bin"/data/ExampleCompany.xml \
+             "$bin"/data/ExampleBankPublicKey.asc; do
       [ -e "$shared/${f##*/}" ] || cp "$f" "$shared"/
     done
     # The example user settings (endpoint "Folder": files to $shared/Exports) unless the user has settings.

@@ -280,12 +280,31 @@ Public Module PPImportUIProcess
     End Sub
 
     ''' <summary>
-    ''' Encrypts contents in place for the endpoint's OpenPGP key; False, with the reason logged, when
-    ''' that cannot be done. No endpoint setting holds a key yet, so it is always missing.
+    ''' Encrypts contents in place, ASCII-armoured, to the OpenPGP public key in the endpoint's
+    ''' PgpPublicKeyFile; a PgpEncryptionType other than "PGP" names the symmetric algorithm (e.g.
+    ''' AES256). False, with the reason logged, when the key file is missing or the OpenPGP component
+    ''' refuses the key or the job (also when its licence check refuses it).
     ''' </summary>
     Public Function PgpEncryptString(endpoint As EndPointSetting, ByRef contents As String) As Boolean
-        Logger.log.Error($"The export to {endpoint.EndPointName} asks for {endpoint.PgpEncryptionType} encryption, but no OpenPGP key is set for it.")
-        Return False
+        Dim keyFile = endpoint.PgpPublicKeyFile
+        If String.IsNullOrWhiteSpace(keyFile) OrElse Not IO.File.Exists(keyFile) Then
+            Logger.log.Error($"The export to {endpoint.EndPointName} asks for {endpoint.PgpEncryptionType} encryption, but its OpenPGP public key file ""{keyFile}"" is not set or not found.")
+            Return False
+        End If
+        Try
+            Using pgp As New nsoftware.MeltaBex.Openpgp()
+                pgp.RecipientKeys.Add(New nsoftware.MeltaBex.Key(keyFile))
+                If Not endpoint.PgpEncryptionType.Equals("PGP", StringComparison.OrdinalIgnoreCase) Then pgp.EncryptingAlgorithm = endpoint.PgpEncryptionType
+                pgp.ASCIIArmor = True
+                pgp.InputMessage = contents
+                pgp.Encrypt()
+                contents = pgp.OutputMessage
+            End Using
+            Return True
+        Catch ex As Exception
+            Logger.log.Error($"Encrypting the export to {endpoint.EndPointName} with the key {keyFile} failed: {ex.Message}", ex)
+            Return False
+        End Try
     End Function
 
     ''' <summary>

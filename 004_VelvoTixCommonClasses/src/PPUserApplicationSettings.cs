@@ -48,7 +48,8 @@ namespace VelvoTix.CommonClasses
                     FtpUploadServer = (string)e.Element("FtpUploadServer") ?? string.Empty,
                     FtpUploadFolder = (string)e.Element("FtpUploadFolder") ?? string.Empty,
                     FtpId = (string)e.Element("FtpId") ?? string.Empty,
-                    PgpEncryptionType = (string)e.Element("PgpEncryptionType") ?? string.Empty
+                    PgpEncryptionType = (string)e.Element("PgpEncryptionType") ?? string.Empty,
+                    PgpPublicKeyFile = (string)e.Element("PgpPublicKeyFile") ?? string.Empty
                 };
                 string pwd = (string)e.Element("FtpPwd") ?? string.Empty;
                 if (!pwd.StartsWith(Encrypted))
@@ -85,7 +86,8 @@ namespace VelvoTix.CommonClasses
                     new XElement("FtpUploadFolder", p.FtpUploadFolder ?? string.Empty),
                     new XElement("FtpId", p.FtpId ?? string.Empty),
                     new XElement("FtpPwd", StoredPassword(p)),
-                    new XElement("PgpEncryptionType", p.PgpEncryptionType ?? string.Empty)))));
+                    new XElement("PgpEncryptionType", p.PgpEncryptionType ?? string.Empty),
+                    new XElement("PgpPublicKeyFile", p.PgpPublicKeyFile ?? string.Empty)))));
             root.Save(FilePath);
         }
 
@@ -109,6 +111,8 @@ namespace VelvoTix.CommonClasses
         public string FtpId { get; set; } = string.Empty;
         public string FtpPwd { get; set; } = string.Empty;
         public string PgpEncryptionType { get; set; } = string.Empty;
+        /// <summary>The recipient's OpenPGP public key file (armoured or binary) for an encrypting endpoint.</summary>
+        public string PgpPublicKeyFile { get; set; } = string.Empty;
 
         // The password as read from the file while it could not be decrypted.
         internal string StoredPwd { get; set; }

@@ -149,6 +149,33 @@ Public Class ExportFormatTests
         Assert.Equal({"0", "0"}, {_review.lblIssuedChecksNumber.Text, _review.lblVoidedCheckNumber.Text})
     End Sub
 
+    <Fact>
+    Public Sub AnEncryptingEndpointWhoseKeyFileIsMissingEndsInTheEncryptionMessageAndWritesNoFile()
+        StartUp.GApplicationSettings.EndPoints(0).PgpEncryptionType = "AES256"
+        StartUp.GApplicationSettings.EndPoints(0).PgpPublicKeyFile = Path.Combine(_folder, "missing.asc")
+        StartUp.IsUnattendedMode = True
+        Try
+            _review.btnExport_Click(_review.btnExport, EventArgs.Empty)
+        Finally
+            StartUp.IsUnattendedMode = False
+        End Try
+
+        Assert.Contains("account:Operating. Error:Encryption of Export Failed.  Please check user settings and keys.", PPImportUIProcess.AuditLog.Last().Details)
+        Assert.Empty(Directory.GetFiles(StartUp.GApplicationSettings.DefaultFileLocation))
+    End Sub
+
+    ' The OpenPGP component refuses every job without a licence, so the shipped example key is not used.
+    <Fact>
+    Public Sub PgpEncryptStringKeepsTheTextWhenTheUnlicensedComponentRefuses()
+        Dim endpoint As New EndPointSetting With {.EndPointName = "Encrypted", .PgpEncryptionType = "AES256",
+            .PgpPublicKeyFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "ExampleBankPublicKey.asc")}
+        Dim contents = "000123456789,1001,01/05/2026,125.50,Acme,I"
+        Assert.True(File.Exists(endpoint.PgpPublicKeyFile))
+
+        Assert.False(PPImportUIProcess.PgpEncryptString(endpoint, contents))
+        Assert.Equal("000123456789,1001,01/05/2026,125.50,Acme,I", contents)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _review.Dispose()
         Directory.Delete(_folder, True)
