@@ -83,7 +83,6 @@ namespace PgpPackets {
 		public void T(char c) { j((byte)c); }
 		public void AppendChar(char c) { j((byte)c); }
 		public void f(int v) { L(v.ToString(System.Globalization.CultureInfo.InvariantCulture)); }
-		public void f(long v) { A(v); }
 		public void AppendInt(int v) { f(v); }
 		public void A(long v) { L(v.ToString(System.Globalization.CultureInfo.InvariantCulture)); }
 		public void v(long v) { A(v); }

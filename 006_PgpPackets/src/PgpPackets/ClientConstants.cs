@@ -9,8 +9,6 @@ namespace PgpPackets {
 	/// </summary>
 	internal abstract class ClientConstants : IDisposable {
 		public static readonly byte[] EmptyBytes = new byte[0];
-		public static byte[] EmptyBuffer { get { return EmptyBytes; } }
-		public static byte[] zh { get { return EmptyBytes; } }
 		/// <summary>This build never runs as a Windows Store (UWP) app.</summary>
 		public static bool IsUwp { get { return false; } }
 
@@ -76,11 +74,11 @@ namespace PgpPackets {
 
 	/// <summary>One configuration setting ("Name=Value" or "Name"). Three name sets for the same reads.</summary>
 	internal interface IPropertyReader {
-		bool e(string name); bool IsName(string name); bool IsNamed(string name);
-		bool G(); bool IsQuery(); bool IsGet();
-		string n(); string A(); string GetStringValue(); string GetString(); string GetValue();
+		bool e(string name); bool IsName(string name);
+		bool G(); bool IsQuery();
+		string n(); string GetStringValue();
 		int h(); int GetIntValue();
-		bool f(); bool GetBoolValue(); bool GetBool();
+		bool f(); bool GetBoolValue();
 		string GetName();
 	}
 
@@ -97,15 +95,10 @@ namespace PgpPackets {
 		public string GetName() { return name; }
 		public bool e(string n) { return string.Equals(name, n ?? "", StringComparison.OrdinalIgnoreCase); }
 		public bool IsName(string n) { return e(n); }
-		public bool IsNamed(string n) { return e(n); }
 		public bool G() { return query; }
 		public bool IsQuery() { return query; }
-		public bool IsGet() { return query; }
 		public string n() { return value; }
-		public string A() { return value; }
 		public string GetStringValue() { return value; }
-		public string GetString() { return value; }
-		public string GetValue() { return value; }
 		public int h() {
 			int v;
 			if (!int.TryParse(value.Trim(), out v)) throw new PgpException(112, "Invalid number for " + name + ": " + value + ".");
@@ -117,6 +110,5 @@ namespace PgpPackets {
 			return v.Equals("true", StringComparison.OrdinalIgnoreCase) || v == "1" || v.Equals("yes", StringComparison.OrdinalIgnoreCase) || v.Equals("on", StringComparison.OrdinalIgnoreCase);
 		}
 		public bool GetBoolValue() { return f(); }
-		public bool GetBool() { return f(); }
 	}
 }

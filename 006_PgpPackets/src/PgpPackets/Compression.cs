@@ -9,27 +9,9 @@ namespace PgpPackets {
 		public InflateStream(ContentStream source) : base(new DeflateStream(source, CompressionMode.Decompress, false)) {}
 	}
 
-	/// <summary>zlib (RFC 1950) decompression: the two header bytes are checked and skipped, then raw deflate.</summary>
+	/// <summary>zlib (RFC 1950) decompression (BouncyCastle's zlib).</summary>
 	internal sealed class ZlibInflateStream : ContentStream {
-		readonly ContentStream source;
-		DeflateStream inflater;
-		public ZlibInflateStream(ContentStream source) { this.source = source; }
-		public override int ReadRange(byte[] buffer, int offset, int count) {
-			if (inflater == null) {
-				int cmf = source.ReadByte(), flg = source.ReadByte();
-				if (cmf < 0 || flg < 0 || (cmf & 0x0f) != 8 || ((cmf << 8) | flg) % 31 != 0) throw new IOException("Not a zlib stream.");
-				if ((flg & 0x20) != 0) throw new IOException("zlib preset dictionaries are not supported.");
-				inflater = new DeflateStream(source, CompressionMode.Decompress, true);
-			}
-			if (count <= 0) return 0;
-			int r = inflater.Read(buffer, offset, count);
-			return r <= 0 ? -1 : r;
-		}
-		public override int ReadByte() { byte[] b = new byte[1]; return ReadRange(b, 0, 1) < 0 ? -1 : b[0]; }
-		protected override void Dispose(bool disposing) {
-			if (disposing) { if (inflater != null) inflater.Dispose(); source.Dispose(); }
-			base.Dispose(disposing);
-		}
+		public ZlibInflateStream(ContentStream source) : base(new Org.BouncyCastle.Utilities.Zlib.ZInputStream(source)) {}
 	}
 
 	/// <summary>The CRC state handed to Bzip2InputStream; BZip2 streams check their own CRCs, so it holds nothing.</summary>
@@ -38,46 +20,21 @@ namespace PgpPackets {
 	/// <summary>BZip2 decompression of another ContentStream ("BZh" header included).</summary>
 	internal sealed class Bzip2InputStream : ContentStream {
 		public Bzip2InputStream(ContentStream source, Bzip2Crc crc, int bufferSize, int flags, bool concatenated) : base(new CBZip2InputStream(source)) {}
-		public void i() { Close(); }
 	}
 
-	/// <summary>zlib (RFC 1950) compression into another ContentStream; Finish writes the Adler-32 trailer.</summary>
+	/// <summary>zlib (RFC 1950) compression into another ContentStream (BouncyCastle's zlib); made at the first write so SetCompressionLevel applies.</summary>
 	internal sealed class ZlibOutputStream : ContentStream {
 		readonly ContentStream target;
-		DeflateStream deflater;
-		uint adlerA = 1, adlerB = 0;
+		Org.BouncyCastle.Utilities.Zlib.ZOutputStream z;
 		int level = 6;
-		bool finished;
 		public ZlibOutputStream(ContentStream target) { this.target = target; }
-		/// <summary>0 stores, 1 to 3 compress fast, higher levels compress best.</summary>
 		public void SetCompressionLevel(int level) { this.level = level; }
-		void Start() {
-			if (deflater != null) return;
-			target.WriteByte(0x78);
-			target.WriteByte(level <= 1 ? 0x01 : level <= 5 ? 0x5e : 0x9c);
-			deflater = new DeflateStream(target, level <= 0 ? CompressionLevel.NoCompression : level <= 3 ? CompressionLevel.Fastest : CompressionLevel.Optimal, true);
-		}
-		public override void WriteByte(int value) { Write(new[] { (byte)value }, 0, 1); }
-		public override void Write(byte[] buffer, int offset, int count) {
-			if (finished) throw new IOException("The stream is finished.");
-			Start();
-			for (int i = 0; i < count; i++) { adlerA = (adlerA + buffer[offset + i]) % 65521; adlerB = (adlerB + adlerA) % 65521; }
-			deflater.Write(buffer, offset, count);
-		}
-		public override void Flush() { if (deflater != null) deflater.Flush(); target.Flush(); }
-		public override void Finish() {
-			if (finished) return;
-			Start();
-			deflater.Dispose();
-			uint adler = (adlerB << 16) | adlerA;
-			target.Write(new[] { (byte)(adler >> 24), (byte)(adler >> 16), (byte)(adler >> 8), (byte)adler }, 0, 4);
-			target.Flush();
-			finished = true;
-		}
-		protected override void Dispose(bool disposing) {
-			if (disposing) { Finish(); target.Dispose(); }
-			base.Dispose(disposing);
-		}
+		Org.BouncyCastle.Utilities.Zlib.ZOutputStream Z { get { return z ?? (z = new Org.BouncyCastle.Utilities.Zlib.ZOutputStream(target, Math.Max(0, Math.Min(9, level)), false)); } }
+		public override void WriteByte(int value) { Z.WriteByte((byte)value); }
+		public override void Write(byte[] buffer, int offset, int count) { Z.Write(buffer, offset, count); }
+		public override void Flush() { if (z != null) z.Flush(); }
+		public override void Finish() { Z.Finish(); target.Flush(); }
+		protected override void Dispose(bool disposing) { if (disposing) { Finish(); Z.Dispose(); } base.Dispose(disposing); }
 	}
 
 	/// <summary>The sink side of a filter stream (OutputFilterStream, EncryptingOutputStream).</summary>
@@ -97,14 +54,11 @@ namespace PgpPackets {
 	/// <summary>An OutputChannel that writes into a ContentStream.</summary>
 	internal sealed class ChainedStream : OutputChannel {
 		readonly ContentStream target;
-		readonly IArchiveWriter writer;
-		bool finished;
-		public ChainedStream(ContentStream target, IArchiveWriter writer) { this.target = target; this.writer = writer; }
+		public ChainedStream(ContentStream target, IArchiveWriter writer) { this.target = target; }
 		public override void Write(byte[] buffer, int offset, int count) { if (count > 0) target.WriteRange(buffer, offset, count); }
 		public override void XR() { target.Flush(); }
 		public override void Xw() { target.Close(); }
-		public override void Xd(bool finished) { this.finished = finished; }
-		internal bool IsFinished { get { return finished; } }
+		public override void Xd(bool finished) {}
 	}
 
 	/// <summary>Adapts an OutputChannel to a Stream for the compressors.</summary>

@@ -16,7 +16,6 @@ namespace PgpPackets {
 		/// <summary>A ContentStream over another stream (which it closes when it is closed).</summary>
 		public ContentStream(Stream inner) { this.inner = inner; }
 
-		internal Stream Inner { get { return inner; } }
 
 		// ---- reading
 		public virtual int ReadRange(byte[] buffer, int offset, int count) {

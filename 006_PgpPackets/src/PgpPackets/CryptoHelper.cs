@@ -35,7 +35,6 @@ namespace PgpPackets {
 		}
 		public static HashAlgorithm v(string name) { return CreateHash(name); }
 		public static byte[] GetHashValue(HashAlgorithm hash) { return (byte[])hash.Hash.Clone(); }
-		public static byte[] p(HashAlgorithm hash) { return GetHashValue(hash); }
 
 		// ---- symmetric ciphers
 		public static SymmetricAlgorithm CreateSymmetric(string name) { return new PgpBlockCipher(name); }

@@ -597,37 +597,14 @@ namespace PgpPackets {
 
         // DeriveEd448PublicKey: Derive an Ed448 public key from its private key.
         private static void DeriveEd448PublicKey(byte[] privateKey, byte[] publicKey) {
-            // The Ed448 seed is 57 bytes. The hash output is set to 912 bits (114 bytes), and the
-            // clamped first 57 bytes give the scalar.
             if (privateKey.Length != 57 || publicKey.Length != 57)
                 throw new CryptographicException("Bad key parameter length");
-            KeccakState point = new KeccakState();
-            uint[] scalar = new uint[14];
-            ShakeHash shake = new ShakeHash();
-            shake.L(912);
-            byte[] hs = shake.ComputeHash(privateKey, 0, 57);
-            // Clamping: clear the low 2 bits of byte 0 and set the top bit of byte 55.
-            hs[0] = (byte)(hs[0] & 0xfc);
-            hs[55] |= 0x80;
-            EdwardsCurveOps.ET(ref scalar, hs);
-            EdwardsCurveOps.yE(point, scalar);
-            EdwardsCurveOps.EJ(publicKey, point);
+            Org.BouncyCastle.Math.EC.Rfc8032.Ed448.GeneratePublicKey(privateKey, 0, publicKey, 0);
         }
-        // DeriveEd25519PublicKey: Derive an Ed25519 public key from its private key.
         private static void DeriveEd25519PublicKey(byte[] privateKey, byte[] publicKey) {
-            // The Ed25519 seed is hashed with SHA-512, and the first 32 bytes are clamped to form
-            // the scalar.
             if (privateKey.Length != 32 || publicKey.Length != 32)
                 throw new CryptographicException("Bad key parameter length");
-            Ed25519State point = new Ed25519State();
-            HashAlgorithm sha512 = CryptoHelper.v("SHA512");
-            // Hash the supplied key to make a suitable scalar
-            byte[] eL = sha512.ComputeHash(privateKey, 0, privateKey.Length);
-            // Clamping: clear the low 3 bits of byte 0, clear bit 7 and set bit 6 of byte 31.
-            eL[0] = (byte)(eL[0] & 0xf8);
-            eL[31] = (byte)((eL[31] & 0x3F) | 0x40);
-            EdwardsCurveOps.m(ref point, eL);
-            EdwardsCurveOps.J(publicKey, point);
+            Org.BouncyCastle.Math.EC.Rfc8032.Ed25519.GeneratePublicKey(privateKey, 0, publicKey, 0);
         }
         // DeriveX25519PublicKey: Derive an X25519 public key from its private key.
         private static void DeriveX25519PublicKey(byte[] privateKey, byte[] publicKey) {

@@ -110,9 +110,6 @@ namespace PgpPackets {
 
 	/// <summary>Point arithmetic on the prime-field curves (s: scalar multiple, k: on-curve test, A: compare).</summary>
 	internal static class CurvePointOps {
-		static ECCurve Curve(FieldElement p, FieldElement a, FieldElement b, FieldElement order) {
-			return new FpCurve(p.Value, a.Value, b.Value, order == null ? null : order.Value, BcBigInteger.One);
-		}
 		/// <summary>(rx, ry) = scalar * (bx, by) on y^2 = x^3 + a x + b over p; b follows from the base point.</summary>
 		public static void s(FieldElement bx, FieldElement by, FieldElement p, FieldElement a, FieldElement scalar, int curve, ref FieldElement rx, ref FieldElement ry) {
 			BcBigInteger P = p.Value;
@@ -147,98 +144,12 @@ namespace PgpPackets {
 		public static int H(FieldElement x, FieldElement y, FieldElement m) { throw new CryptographicException("Binary-field curves are not supported."); }
 	}
 
-	/// <summary>An Ed25519 point (extended coordinates) produced by EdwardsCurveOps.m.</summary>
-	internal sealed class Ed25519State {
-		internal System.Numerics.BigInteger X, Y, Z, T;
-	}
-	/// <summary>An Ed448 point, held in its 57-byte encoding.</summary>
-	internal sealed class KeccakState {
-		internal byte[] Encoded;
-	}
-
-	/// <summary>
-	/// Edwards and Montgomery curve routines: Ed25519 base-point multiple (m) and encoding (J),
-	/// X25519 (v) and X448 (p) scalar multiplication, Ed448 scalar load (ET), base-point multiple
-	/// (yE) and encoding (EJ).
-	/// </summary>
+	/// <summary>X25519 (v) and X448 (p) scalar multiplication.</summary>
 	internal static class EdwardsCurveOps {
-		static readonly System.Numerics.BigInteger Q = System.Numerics.BigInteger.Pow(2, 255) - 19;
-		static readonly System.Numerics.BigInteger D = Mod(-121665 * Inv(121666));
-		static readonly System.Numerics.BigInteger I = System.Numerics.BigInteger.ModPow(2, (Q - 1) / 4, Q);
-		static readonly System.Numerics.BigInteger By = Mod(4 * Inv(5));
-		static readonly System.Numerics.BigInteger Bx = RecoverX(By, 0);
-
-		static System.Numerics.BigInteger Mod(System.Numerics.BigInteger v) { v %= Q; return v.Sign < 0 ? v + Q : v; }
-		static System.Numerics.BigInteger Inv(System.Numerics.BigInteger v) { return System.Numerics.BigInteger.ModPow(Mod(v), Q - 2, Q); }
-		static System.Numerics.BigInteger RecoverX(System.Numerics.BigInteger y, int sign) {
-			System.Numerics.BigInteger xx = Mod((y * y - 1) * Inv(D * y * y + 1));
-			System.Numerics.BigInteger x = System.Numerics.BigInteger.ModPow(xx, (Q + 3) / 8, Q);
-			if (Mod(x * x - xx) != 0) x = Mod(x * I);
-			if ((int)(x % 2) != sign) x = Q - x;
-			return x;
-		}
-		static void Add(Ed25519State p, Ed25519State q, Ed25519State r) {
-			var A = Mod((p.Y - p.X) * (q.Y - q.X));
-			var B = Mod((p.Y + p.X) * (q.Y + q.X));
-			var C = Mod(2 * p.T * q.T * D);
-			var Dd = Mod(2 * p.Z * q.Z);
-			var E = B - A; var F = Dd - C; var G = Dd + C; var H = B + A;
-			r.X = Mod(E * F); r.Y = Mod(G * H); r.T = Mod(E * H); r.Z = Mod(F * G);
-		}
-		/// <summary>point = s * B, where s is the little-endian 32-byte (clamped) scalar at the start of scalar.</summary>
-		public static void m(ref Ed25519State point, byte[] scalar) {
-			byte[] le = new byte[33];
-			Buffer.BlockCopy(scalar, 0, le, 0, 32);
-			System.Numerics.BigInteger s = new System.Numerics.BigInteger(le);
-			var result = new Ed25519State { X = 0, Y = 1, Z = 1, T = 0 };
-			var add = new Ed25519State { X = Bx, Y = By, Z = 1, T = Mod(Bx * By) };
-			while (s > 0) {
-				if (!s.IsEven) Add(result, add, result);
-				Add(add, add, add);
-				s >>= 1;
-			}
-			point = result;
-		}
-		/// <summary>The 32-byte encoding: y little-endian with the sign of x in the top bit.</summary>
-		public static void J(byte[] output, Ed25519State point) {
-			var zi = Inv(point.Z);
-			var x = Mod(point.X * zi); var y = Mod(point.Y * zi);
-			byte[] le = y.ToByteArray();
-			Array.Clear(output, 0, 32);
-			Buffer.BlockCopy(le, 0, output, 0, Math.Min(32, le.Length));
-			if (!x.IsEven) output[31] |= 0x80;
-		}
 		/// <summary>X25519: output = scalar * u.</summary>
 		public static void v(byte[] scalar, byte[] u, byte[] output) { Org.BouncyCastle.Math.EC.Rfc7748.X25519.ScalarMult(scalar, 0, u, 0, output, 0); }
 		/// <summary>X448: output = scalar * u.</summary>
 		public static void p(byte[] scalar, byte[] u, byte[] output) { Org.BouncyCastle.Math.EC.Rfc7748.X448.ScalarMult(scalar, 0, u, 0, output, 0); }
 
-		/// <summary>Loads the little-endian Ed448 scalar (56 bytes) into 14 words.</summary>
-		public static void ET(ref uint[] scalar, byte[] data) {
-			if (scalar == null || scalar.Length < 14) scalar = new uint[14];
-			for (int n = 0; n < 14; n++) scalar[n] = BitConverter.ToUInt32(data, n * 4);
-		}
-		/// <summary>point = scalar * B on Ed448 (BouncyCastle's base-point routine).</summary>
-		public static void yE(KeccakState point, uint[] scalar) {
-			byte[] k = new byte[57];
-			for (int n = 0; n < 14; n++) Buffer.BlockCopy(BitConverter.GetBytes(scalar[n]), 0, k, n * 4, 4);
-			byte[] r = new byte[57];
-			MethodInfo mult = typeof(Org.BouncyCastle.Math.EC.Rfc8032.Ed448).GetMethod("ScalarMultBaseEncoded", BindingFlags.NonPublic | BindingFlags.Static);
-			if (mult == null) throw new CryptographicException("Ed448 is not available.");
-			mult.Invoke(null, new object[] { k, r, 0 });
-			point.Encoded = r;
-		}
-		public static void EJ(byte[] output, KeccakState point) { Buffer.BlockCopy(point.Encoded, 0, output, 0, 57); }
-	}
-
-	/// <summary>SHAKE256 as a HashAlgorithm; L sets the output length in bits.</summary>
-	internal sealed class ShakeHash : HashAlgorithm {
-		readonly Org.BouncyCastle.Crypto.Digests.ShakeDigest shake = new Org.BouncyCastle.Crypto.Digests.ShakeDigest(256);
-		int bits = 512;
-		public ShakeHash() { HashSizeValue = bits; }
-		public void L(int outputBits) { bits = outputBits; HashSizeValue = outputBits; }
-		public override void Initialize() { shake.Reset(); }
-		protected override void HashCore(byte[] array, int ibStart, int cbSize) { shake.BlockUpdate(array, ibStart, cbSize); }
-		protected override byte[] HashFinal() { byte[] r = new byte[bits / 8]; shake.OutputFinal(r, 0, r.Length); return r; }
 	}
 }

@@ -67,16 +67,6 @@ namespace PgpPackets {
 	/// <summary>Turns an engine object into its public wrapper.</summary>
 	internal delegate object ObjectWrapper(object item);
 
-	/// <summary>An enumerator that hands out wrapped items.</summary>
-	internal sealed class WrappingEnumerator : IEnumerator {
-		readonly IEnumerator inner;
-		readonly ObjectWrapper wrap;
-		public WrappingEnumerator(IEnumerator inner, ObjectWrapper wrap) { this.inner = inner; this.wrap = wrap; }
-		public object Current { get { object o = inner.Current; return o == null ? null : wrap(o); } }
-		public bool MoveNext() { return inner.MoveNext(); }
-		public void Reset() { inner.Reset(); }
-	}
-
 	/// <summary>
 	/// A list of named text entries (armor headers, listing fields, user IDs, error lines).
 	/// Short names: o/AddString/AddName = add, f/GetCount/Size = count, t/GetItem/GetName = name
@@ -122,7 +112,6 @@ namespace PgpPackets {
 		public void SetValue(string v) { value = v ?? ""; }
 		public string v() { return field; }
 		public string s() { return value; }
-		public bool j(string name) { return string.Equals(field, name, StringComparison.OrdinalIgnoreCase); }
 		public virtual object Clone() { return new HeaderEngine(field, value); }
 	}
 	/// <summary>A header the engine read from armor (same object as HeaderEngine, under its short-name scheme).</summary>

@@ -51,8 +51,6 @@ namespace PgpPackets {
 
 		sealed class Transform : ICryptoTransform {
 			readonly IBlockCipher engine;
-			readonly CipherMode mode;
-			readonly PaddingMode padding;
 			readonly bool encrypt;
 			readonly int bs;
 			readonly byte[] reg;   // CFB/CBC register
@@ -60,13 +58,11 @@ namespace PgpPackets {
 
 			public Transform(PgpBlockCipher owner, byte[] key, byte[] iv, bool encrypt) {
 				engine = owner.CreateEngine();
-				mode = owner.Mode;
-				padding = owner.Padding;
 				this.encrypt = encrypt;
 				bs = engine.GetBlockSize();
 				if (key == null) key = owner.Key;
-				bool engineEncrypts = mode == CipherMode.CFB || mode == CipherMode.OFB || encrypt;
-				engine.Init(engineEncrypts, new KeyParameter(key));
+				if (owner.Mode != CipherMode.CFB || owner.Padding != PaddingMode.None) throw new CryptographicException("Only CFB without padding is supported.");
+				engine.Init(true, new KeyParameter(key));
 				reg = new byte[bs];
 				tmp = new byte[bs];
 				if (iv != null) Buffer.BlockCopy(iv, 0, reg, 0, Math.Min(bs, iv.Length));
@@ -85,68 +81,19 @@ namespace PgpPackets {
 			}
 
 			public byte[] TransformFinalBlock(byte[] input, int inputOffset, int inputCount) {
-				if (mode == CipherMode.CFB || mode == CipherMode.OFB) {
-					byte[] r = new byte[inputCount];
-					for (int i = 0; i < inputCount; i += bs) Block(input, inputOffset + i, r, i, Math.Min(bs, inputCount - i));
-					return r;
-				}
-				byte[] data = input;
-				int off = inputOffset, count = inputCount;
-				if (encrypt && padding == PaddingMode.PKCS7) {
-					int pad = bs - count % bs;
-					data = new byte[count + pad];
-					Buffer.BlockCopy(input, inputOffset, data, 0, count);
-					for (int i = count; i < data.Length; i++) data[i] = (byte)pad;
-					off = 0; count = data.Length;
-				} else if (count % bs != 0) {
-					if (padding != PaddingMode.Zeros) throw new CryptographicException("Input is not a whole number of blocks.");
-					data = new byte[count + bs - count % bs];
-					Buffer.BlockCopy(input, inputOffset, data, 0, count);
-					off = 0; count = data.Length;
-				}
-				byte[] o = new byte[count];
-				TransformBlock(data, off, count, o, 0);
-				if (!encrypt && padding == PaddingMode.PKCS7 && count > 0) {
-					int pad = o[count - 1];
-					if (pad < 1 || pad > bs) throw new CryptographicException("Bad padding.");
-					Array.Resize(ref o, count - pad);
-				}
-				return o;
+				byte[] r = new byte[inputCount];
+				for (int i = 0; i < inputCount; i += bs) Block(input, inputOffset + i, r, i, Math.Min(bs, inputCount - i));
+				return r;
 			}
 
-			/// <summary>One block (or, in CFB/OFB, a final partial block of n bytes).</summary>
+			/// <summary>One CFB block (or a final partial block of n bytes).</summary>
 			void Block(byte[] input, int inOff, byte[] output, int outOff, int n) {
-				switch (mode) {
-					case CipherMode.CFB:
-						engine.ProcessBlock(reg, 0, tmp, 0);
-						for (int i = 0; i < n; i++) {
-							byte c = input[inOff + i];
-							byte p = (byte)(c ^ tmp[i]);
-							output[outOff + i] = p;
-							reg[i] = encrypt ? p : c;
-						}
-						break;
-					case CipherMode.OFB:
-						engine.ProcessBlock(reg, 0, tmp, 0);
-						Buffer.BlockCopy(tmp, 0, reg, 0, bs);
-						for (int i = 0; i < n; i++) output[outOff + i] = (byte)(input[inOff + i] ^ tmp[i]);
-						break;
-					case CipherMode.CBC:
-						if (encrypt) {
-							for (int i = 0; i < bs; i++) tmp[i] = (byte)(input[inOff + i] ^ reg[i]);
-							engine.ProcessBlock(tmp, 0, output, outOff);
-							Buffer.BlockCopy(output, outOff, reg, 0, bs);
-						} else {
-							byte[] c = new byte[bs];
-							Buffer.BlockCopy(input, inOff, c, 0, bs);
-							engine.ProcessBlock(c, 0, tmp, 0);
-							for (int i = 0; i < bs; i++) output[outOff + i] = (byte)(tmp[i] ^ reg[i]);
-							Buffer.BlockCopy(c, 0, reg, 0, bs);
-						}
-						break;
-					default:
-						engine.ProcessBlock(input, inOff, output, outOff);
-						break;
+				engine.ProcessBlock(reg, 0, tmp, 0);
+				for (int i = 0; i < n; i++) {
+					byte c = input[inOff + i];
+					byte p = (byte)(c ^ tmp[i]);
+					output[outOff + i] = p;
+					reg[i] = encrypt ? p : c;
 				}
 			}
 		}

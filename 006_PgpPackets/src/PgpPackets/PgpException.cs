@@ -30,7 +30,6 @@ namespace PgpPackets {
 		}
 		public static string b(Exception e) { return GetMessage(e); }
 		/// <summary>The code of a PgpException (or of the PgpException it wraps); -1 for anything else.</summary>
-		public static int m(Exception e) { return CodeOf(e); }
 		static int CodeOf(Exception e) { return e is PgpException ? ((PgpException)e).code : -1; }
 	}
 }

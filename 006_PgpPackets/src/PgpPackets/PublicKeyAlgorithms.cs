@@ -8,7 +8,6 @@ using Org.BouncyCastle.Crypto.Generators;
 using Org.BouncyCastle.Crypto.Parameters;
 using Org.BouncyCastle.Security;
 using BcBigInteger = Org.BouncyCastle.Math.BigInteger;
-using NBigInteger = System.Numerics.BigInteger;
 
 namespace PgpPackets {
 	/// <summary>
@@ -16,34 +15,14 @@ namespace PgpPackets {
 	/// make: (sign, magnitude) constructor, uh = CompareTo, C = ModInverse, H = unsigned big-endian bytes.
 	/// </summary>
 	internal sealed class BigNumber : IComparable {
-		readonly NBigInteger value;
-		BigNumber(NBigInteger v) { value = v; }
-		/// <summary>From a big-endian magnitude; a negative sign negates it.</summary>
-		public BigNumber(int sign, byte[] magnitude) {
-			byte[] le = new byte[(magnitude == null ? 0 : magnitude.Length) + 1];
-			if (magnitude != null) for (int i = 0; i < magnitude.Length; i++) le[i] = magnitude[magnitude.Length - 1 - i];
-			NBigInteger v = new NBigInteger(le);
-			value = sign < 0 ? -v : v;
-		}
+		readonly BcBigInteger value;
+		BigNumber(BcBigInteger v) { value = v; }
+		public BigNumber(int sign, byte[] magnitude) { BcBigInteger v = new BcBigInteger(1, magnitude ?? new byte[0]); value = sign < 0 ? v.Negate() : v; }
 		public int uh(BigNumber other) { return value.CompareTo(other.value); }
 		public int CompareTo(object obj) { return uh((BigNumber)obj); }
-		/// <summary>The inverse of this number modulo m.</summary>
-		public BigNumber C(BigNumber m) {
-			NBigInteger a = ((value % m.value) + m.value) % m.value, b = m.value, x0 = 1, x1 = 0;
-			while (b != 0) { NBigInteger q = NBigInteger.DivRem(a, b, out NBigInteger r); a = b; b = r; NBigInteger t = x0 - q * x1; x0 = x1; x1 = t; }
-			if (a != 1) throw new ArithmeticException("Not invertible.");
-			return new BigNumber(((x0 % m.value) + m.value) % m.value);
-		}
-		/// <summary>The magnitude as unsigned big-endian bytes without leading zeros.</summary>
-		public byte[] H() {
-			byte[] le = NBigInteger.Abs(value).ToByteArray();
-			int n = le.Length;
-			while (n > 1 && le[n - 1] == 0) n--;
-			byte[] be = new byte[n];
-			for (int i = 0; i < n; i++) be[i] = le[n - 1 - i];
-			return be;
-		}
-		public override bool Equals(object obj) { return obj is BigNumber && ((BigNumber)obj).value == value; }
+		public BigNumber C(BigNumber m) { return new BigNumber(value.ModInverse(m.value)); }
+		public byte[] H() { return value.Abs().ToByteArrayUnsigned(); }
+		public override bool Equals(object obj) { return obj is BigNumber && ((BigNumber)obj).value.Equals(value); }
 		public override int GetHashCode() { return value.GetHashCode(); }
 	}
 
@@ -55,12 +34,6 @@ namespace PgpPackets {
 		public override int KeySize { get { return KeySizeValue; } set { if (rsa == null) KeySizeValue = value; } }
 		public override RSAParameters ExportParameters(bool includePrivateParameters) { return Key.ExportParameters(includePrivateParameters); }
 		public override void ImportParameters(RSAParameters parameters) { Key.ImportParameters(parameters); KeySizeValue = Key.KeySize; }
-		public override byte[] Encrypt(byte[] data, RSAEncryptionPadding padding) { return Key.Encrypt(data, padding); }
-		public override byte[] Decrypt(byte[] data, RSAEncryptionPadding padding) { return Key.Decrypt(data, padding); }
-		public override byte[] SignHash(byte[] hash, HashAlgorithmName hashAlgorithm, RSASignaturePadding padding) { return Key.SignHash(hash, hashAlgorithm, padding); }
-		public override bool VerifyHash(byte[] hash, byte[] signature, HashAlgorithmName hashAlgorithm, RSASignaturePadding padding) { return Key.VerifyHash(hash, signature, hashAlgorithm, padding); }
-		protected override byte[] HashData(byte[] data, int offset, int count, HashAlgorithmName hashAlgorithm) { using (var h = HashAlgorithm.Create(hashAlgorithm.Name)) return h.ComputeHash(data, offset, count); }
-		protected override byte[] HashData(System.IO.Stream data, HashAlgorithmName hashAlgorithm) { using (var h = HashAlgorithm.Create(hashAlgorithm.Name)) return h.ComputeHash(data); }
 		protected override void Dispose(bool disposing) { if (disposing && rsa != null) rsa.Dispose(); base.Dispose(disposing); }
 	}
 
@@ -71,8 +44,6 @@ namespace PgpPackets {
 	internal class DsaBase : AsymmetricAlgorithm {
 		DSAParameters? key;
 		public DsaBase() { KeySizeValue = 2048; LegalKeySizesValue = new[] { new KeySizes(1024, 3072, 1024) }; }
-		public override string SignatureAlgorithm { get { return "DSA"; } }
-		public override string KeyExchangeAlgorithm { get { return null; } }
 		public virtual DSAParameters ExportParameters(bool includePrivateParameters) {
 			if (key == null) key = Generate(KeySizeValue);
 			DSAParameters p = key.Value;
@@ -113,8 +84,6 @@ namespace PgpPackets {
 	internal sealed class AsymmetricCipher : AsymmetricAlgorithm {
 		ElGamalParameters key;
 		public AsymmetricCipher() { KeySizeValue = 2048; LegalKeySizesValue = new[] { new KeySizes(1024, 4096, 1024) }; }
-		public override string SignatureAlgorithm { get { return null; } }
-		public override string KeyExchangeAlgorithm { get { return "ElGamal"; } }
 		public void H(ElGamalParameters parameters) { key = parameters; }
 		public ElGamalParameters ExportParameters(bool includePrivateParameters) {
 			if (key == null) {
@@ -158,8 +127,6 @@ namespace PgpPackets {
 		int curve;
 		CurveKeyPair local;
 		public EcDhKeyAgreement() { KeySizeValue = 256; LegalKeySizesValue = new[] { new KeySizes(256, 521, 1) }; }
-		public override string SignatureAlgorithm { get { return null; } }
-		public override string KeyExchangeAlgorithm { get { return "ECDH"; } }
 		public void y(int algorithmId) { curve = algorithmId; }
 		public CurveKeyPair h(bool withPrivate) {
 			CurveKeyPair k = CurveKeyPair.CreateKeyPair(curve);

@@ -19,7 +19,6 @@ namespace PgpPackets {
 		public static byte[] Dt(string s) { return StringToBytes(s); }
 		public static byte[] DQ(string s) { return StringToBytes(s); }
 		public static string BytesToString(byte[] b, int index, int length) { return b == null ? "" : Utf8.GetString(b, index, length); }
-		public static string BytesToString(byte[] b) { return b == null ? "" : Utf8.GetString(b); }
 
 		// ---- arrays
 		public static byte[] s(byte[] b, int offset, int length) { return SubArray(b, offset, length); }
@@ -112,9 +111,7 @@ namespace PgpPackets {
 	/// <summary>Array copy and clock helpers (u/Copy = Array.Copy, t/CurrentTimeMillis = Unix milliseconds).</summary>
 	internal static class ArrayUtil {
 		public static void Copy(byte[] src, int srcOffset, byte[] dst, int dstOffset, int length) { Buffer.BlockCopy(src, srcOffset, dst, dstOffset, length); }
-		public static void u(byte[] src, int srcOffset, byte[] dst, int dstOffset, int length) { Copy(src, srcOffset, dst, dstOffset, length); }
 		public static long CurrentTimeMillis() { return (DateTime.UtcNow.Ticks - TimeUtils.EpochTicks) / TimeSpan.TicksPerMillisecond; }
-		public static long t() { return CurrentTimeMillis(); }
 	}
 
 	/// <summary>Unix-time (milliseconds) and DateTime-tick conversions.</summary>
@@ -122,7 +119,6 @@ namespace PgpPackets {
 		internal static readonly long EpochTicks = new DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc).Ticks;
 		public static long ToDateTimeTicks(long unixMillis) { return EpochTicks + unixMillis * TimeSpan.TicksPerMillisecond; }
 		public static long FromDateTimeTicks(long ticks) { return (ticks - EpochTicks) / TimeSpan.TicksPerMillisecond; }
-		public static long t(long unixMillis) { return ToDateTimeTicks(unixMillis); }
 	}
 
 	/// <summary>A point in time (UTC) with java-style date formatting.</summary>

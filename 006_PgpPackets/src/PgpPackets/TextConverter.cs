@@ -15,13 +15,10 @@ namespace PgpPackets {
 		static Encoding Get(int codePage) { return codePage <= 0 ? new UTF8Encoding(false) : Encoding.GetEncoding(codePage); }
 
 		public static string ByteArrayToString(byte[] data, string charset) { return data == null ? "" : Get(charset).GetString(data); }
-		public static string BytesToString(byte[] data, string charset) { return ByteArrayToString(data, charset); }
 		public static string BytesToString(byte[] data, int codePage) { return data == null ? "" : Get(codePage).GetString(data); }
 		public static string m(byte[] data, string charset) { return ByteArrayToString(data, charset); }
 		public static byte[] StringToByteArray(string text, string charset) { return text == null ? new byte[0] : Get(charset).GetBytes(text); }
-		public static byte[] StringToBytes(string text, string charset) { return StringToByteArray(text, charset); }
 		public static byte[] StringToBytes(string text, int codePage) { return text == null ? new byte[0] : Get(codePage).GetBytes(text); }
-		public static byte[] L(string text, string charset) { return StringToByteArray(text, charset); }
 	}
 
 	/// <summary>A file-system path (only what the engine asks of it).</summary>
@@ -29,8 +26,6 @@ namespace PgpPackets {
 		readonly string path;
 		public FileHandle(string path) { this.path = path ?? ""; }
 		public static char GetSeparatorChar() { return System.IO.Path.DirectorySeparatorChar; }
-		public string GetPath() { return path; }
-		public bool Exists() { return System.IO.File.Exists(path) || System.IO.Directory.Exists(path); }
 		/// <summary>
 		/// True when the path names a folder (an existing directory, or a path ending in a
 		/// separator): the keyring code then puts its file names (pubring.gpg, secring.gpg) in it.

@@ -288,7 +288,7 @@ namespace nsoftware.MeltaBex {
         }
 
         IEnumerator IEnumerable.GetEnumerator() {
-            return new WrappingEnumerator(m_List.GetEnumerator(), new ObjectWrapper(Wrap));
+            return new HeaderEnumerator(m_List.GetEnumerator(), new ObjectWrapper(Wrap));
         }
 
         /// <summary>

@@ -594,7 +594,7 @@ namespace nsoftware.MeltaBex {
         }
 
         IEnumerator IEnumerable.GetEnumerator() {
-            return new WrappingEnumerator(m_List.GetEnumerator(), new ObjectWrapper(Wrap));
+            return new KeyEnumerator(m_List.GetEnumerator(), new ObjectWrapper(Wrap));
         }
 
         /// <summary>
