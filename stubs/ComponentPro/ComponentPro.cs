@@ -5,8 +5,6 @@
 // in; port 0 takes the kind's usual port (21, 990 for implicit TLS, 22).
 using System;
 using System.IO;
-using System.Net.Security;
-using System.Security.Cryptography.X509Certificates;
 using FluentFTP;
 using Renci.SshNet;
 
@@ -29,23 +27,12 @@ namespace ComponentPro.Net
     /// <summary>How an FTP session is secured: None (plain FTP), Explicit (AUTH TLS on the FTP port), Implicit (TLS from the start).</summary>
     public enum SecurityMode { None, Explicit, Implicit }
 
-    /// <summary>The server's certificate: Accept starts as "the system trusts it"; a handler may change it.</summary>
-    public class CertificateReceivedEventArgs : EventArgs
-    {
-        public X509Certificate2 Certificate { get; internal set; }
-        public SslPolicyErrors Errors { get; internal set; }
-        public bool Accept { get; set; }
-    }
-
     public class Ftp : IFileSystem
     {
         private string _host;
         private int _port;
         private SecurityMode _security;
         private FtpClient _client;
-
-        /// <summary>Raised during an FTPS connection for the server's certificate.</summary>
-        public event EventHandler<CertificateReceivedEventArgs> CertificateReceived;
 
         public void Connect(string host, int port = 0, SecurityMode security = SecurityMode.None)
         {
@@ -61,7 +48,6 @@ namespace ComponentPro.Net
             client.Config.EncryptionMode = _security == SecurityMode.Explicit ? FtpEncryptionMode.Explicit
                 : _security == SecurityMode.Implicit ? FtpEncryptionMode.Implicit : FtpEncryptionMode.None;
             client.Config.CustomStream = typeof(FtpsStream);
-            client.Config.CustomStreamConfig = new FtpsStreamConfig { Accept = AcceptCertificate };
             try { client.Connect(); }
             catch { client.Dispose(); throw; }
             _client = client;
@@ -82,13 +68,6 @@ namespace ComponentPro.Net
             if (_client == null) return;
             try { _client.Disconnect(); }
             finally { _client.Dispose(); _client = null; }
-        }
-
-        private bool AcceptCertificate(X509Certificate2 certificate, SslPolicyErrors errors)
-        {
-            var args = new CertificateReceivedEventArgs { Certificate = certificate, Errors = errors, Accept = errors == SslPolicyErrors.None };
-            CertificateReceived?.Invoke(this, args);
-            return args.Accept;
         }
 
         private FtpClient Session => _client ?? throw new InvalidOperationException("Not logged in: call Connect and Authenticate first.");

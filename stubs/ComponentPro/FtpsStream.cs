@@ -24,12 +24,6 @@ using Org.BouncyCastle.Tls.Crypto.Impl.BC;
 
 namespace ComponentPro.Net
 {
-    /// <summary>Handed to FluentFTP as its CustomStreamConfig: decides on the server's certificate.</summary>
-    internal class FtpsStreamConfig : IFtpStreamConfig
-    {
-        public Func<X509Certificate2, SslPolicyErrors, bool> Accept;
-    }
-
     internal class FtpsStream : IFtpStream
     {
         private TlsClientProtocol _protocol;
@@ -41,7 +35,7 @@ namespace ComponentPro.Net
         {
             var net = new NetworkStream(socket, false) { ReadTimeout = client.Config.ReadTimeout, WriteTimeout = client.Config.ReadTimeout };
             var control = controlConnStream as FtpsStream;
-            _client = new Client(this, targetHost, (FtpsStreamConfig)config, isControl ? null : control?._client.Context.ResumableSession);
+            _client = new Client(this, targetHost, customRemoteCertificateValidation, isControl ? null : control?._client.Context.ResumableSession);
             _protocol = new TlsClientProtocol(net);
             try { _protocol.Connect(_client); }
             catch (IOException) when (_refusal != null) { throw new AuthenticationException(_refusal); }
@@ -58,12 +52,12 @@ namespace ComponentPro.Net
         {
             private readonly FtpsStream _owner;
             private readonly string _host;
-            private readonly FtpsStreamConfig _config;
+            private readonly CustomRemoteCertificateValidationCallback _validate;
             private readonly TlsSession _resume;
 
-            public Client(FtpsStream owner, string host, FtpsStreamConfig config, TlsSession resume) : base(new BcTlsCrypto(new SecureRandom()))
+            public Client(FtpsStream owner, string host, CustomRemoteCertificateValidationCallback validate, TlsSession resume) : base(new BcTlsCrypto(new SecureRandom()))
             {
-                _owner = owner; _host = host; _config = config; _resume = resume;
+                _owner = owner; _host = host; _validate = validate; _resume = resume;
             }
 
             public TlsClientContext Context => m_context;
@@ -88,17 +82,15 @@ namespace ComponentPro.Net
                     if (chain == null || chain.IsEmpty) throw new TlsFatalAlert(AlertDescription.bad_certificate);
                     var leaf = new X509Certificate2(chain.GetCertificateAt(0).GetEncoded());
                     var errors = SslPolicyErrors.None;
-                    using (var x509Chain = new X509Chain())
-                    {
-                        x509Chain.ChainPolicy.RevocationMode = X509RevocationMode.NoCheck;
-                        for (int i = 1; i < chain.Length; i++)
-                            x509Chain.ChainPolicy.ExtraStore.Add(new X509Certificate2(chain.GetCertificateAt(i).GetEncoded()));
-                        if (!x509Chain.Build(leaf)) errors |= SslPolicyErrors.RemoteCertificateChainErrors;
-                    }
+                    var x509Chain = new X509Chain();
+                    x509Chain.ChainPolicy.RevocationMode = X509RevocationMode.NoCheck;
+                    for (int i = 1; i < chain.Length; i++)
+                        x509Chain.ChainPolicy.ExtraStore.Add(new X509Certificate2(chain.GetCertificateAt(i).GetEncoded()));
+                    if (!x509Chain.Build(leaf)) errors |= SslPolicyErrors.RemoteCertificateChainErrors;
                     if (!NameMatches(new Org.BouncyCastle.X509.X509Certificate(chain.GetCertificateAt(0).GetEncoded()), _c._host))
                         errors |= SslPolicyErrors.RemoteCertificateNameMismatch;
-                    bool accept = _c._config?.Accept != null ? _c._config.Accept(leaf, errors) : errors == SslPolicyErrors.None;
-                    if (!accept)
+                    // FluentFTP's own check: "" accepts unless the client's ValidateCertificate handler says otherwise.
+                    if (!_c._validate(_c._owner, leaf, x509Chain, errors == SslPolicyErrors.None ? "" : errors.ToString()))
                     {
                         _c._owner._refusal = $"The certificate of {_c._host} ({leaf.Subject}) was not accepted: {errors}.";
                         throw new TlsFatalAlert(AlertDescription.bad_certificate);

@@ -109,7 +109,6 @@ namespace Infragistics.Win.UltraWinGrid
         public int Count => list.Count;
         /// <summary>Band 0 always exists: it is the band of the bound list.</summary>
         public UltraGridBand this[int index] { get { if (index == 0 && list.Count == 0) Add(new UltraGridBand("", -1)); return list[index]; } }
-        public UltraGridBand this[string key] => list.First(b => string.Equals(b.Key, key, StringComparison.OrdinalIgnoreCase));
         public void Add(UltraGridBand band) { band.Layout = layout; list.Add(band); layout.Changed(); }
         public IEnumerator<UltraGridBand> GetEnumerator() => list.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -159,10 +158,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal readonly Dictionary<string, UltraGridColumn> Designed = new Dictionary<string, UltraGridColumn>(StringComparer.OrdinalIgnoreCase);
         internal ColumnsCollection(UltraGridBand band) { this.band = band; }
 
-        public int Count => list.Count;
-        public UltraGridColumn this[int index] => list[index];
         public UltraGridColumn this[string key] => Find(key) ?? throw new ArgumentException("Key not found: " + key, nameof(key));
-        public bool Exists(string key) => Find(key) != null;
 
         public void AddRange(object[] columns)
         {
@@ -209,7 +205,6 @@ namespace Infragistics.Win.UltraWinGrid
         Appearance cellAppearance;
         ColumnStyle style;
         Type dataType;
-        SortIndicator sortIndicator;
         internal PropertyDescriptor Property;
         internal int DesignPosition = int.MaxValue;
 
@@ -237,14 +232,8 @@ namespace Infragistics.Win.UltraWinGrid
         /// <summary>Ascending or Descending sorts the band by this column (added to SortedColumns); None takes it out.</summary>
         public SortIndicator SortIndicator
         {
-            get
-            {
-                var i = Band?.SortedColumns.IndexOf(this) ?? -1;
-                return i < 0 ? sortIndicator : Band.SortedColumns.IsDescending(i) ? SortIndicator.Descending : SortIndicator.Ascending;
-            }
             set
             {
-                sortIndicator = value;
                 if (Band == null) return;
                 if (value == SortIndicator.Ascending || value == SortIndicator.Descending) Band.SortedColumns.Add(this, value == SortIndicator.Descending, false);
                 else Band.SortedColumns.Remove(this);
@@ -347,9 +336,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public UltraGridBand Band { get; }
         /// <summary>The list item (a DataRowView for a DataTable or DataView).</summary>
-        public object ListObject { get; internal set; }
+        internal object ListObject;
         public CellsCollection Cells { get; }
-        public int Index => Band.Grid?.Rows.List.IndexOf(this) ?? -1;
         /// <summary>True when the user's column filters hide the row (the row stays in Rows).</summary>
         public bool IsFilteredOut { get; internal set; }
 
@@ -404,7 +392,6 @@ namespace Infragistics.Win.UltraWinGrid
         internal CellsCollection(UltraGridRow row) { this.row = row; }
 
         public UltraGridCell this[string key] => this[row.Band.Columns[key]];
-        public UltraGridCell this[int index] => this[row.Band.Columns[index]];
         public UltraGridCell this[UltraGridColumn column]
         {
             get
@@ -427,7 +414,6 @@ namespace Infragistics.Win.UltraWinGrid
             get => Column.Property?.GetValue(Row.ListObject);
             set => Row.SetValue(Column, value, false);
         }
-        public string Text => Column.Text(Value);
     }
 
     public class CellEventArgs : EventArgs

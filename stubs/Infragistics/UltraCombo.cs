@@ -62,11 +62,7 @@ namespace Infragistics.Win.UltraWinGrid
         public override string Text { get => box.Text; set { SetText(value); selected = committed = Find(box.Text); } }
 
         /// <summary>The picked row's ValueMember cell (DisplayMember when no ValueMember); Nothing when no row is picked.</summary>
-        public object Value
-        {
-            get => selected == null ? null : ValueOf(selected);
-            set { selected = committed = Rows.List.FirstOrDefault(r => Equals(ValueOf(r), value)); SetText(selected == null ? "" : DisplayOf(selected)); }
-        }
+        public object Value => selected == null ? null : ValueOf(selected);
 
         object Member(UltraGridRow row, string member)
         {

@@ -178,7 +178,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             if (Shown(row) == null) return;
             syncing = true;
-            try { foreach (DataGridViewColumn c in view.Columns) row.View.Cells[c.Index].Value = ViewValue(row.Cells[(UltraGridColumn)c.Tag].Value); }
+            try { foreach (DataGridViewColumn c in view.Columns) Show(row.View.Cells[c.Index], row.Cells[(UltraGridColumn)c.Tag].Value); }
             finally { syncing = false; }
         }
 
@@ -193,13 +193,7 @@ namespace Infragistics.Win.UltraWinGrid
             if (shown != null && cell.Column.Index < view.Columns.Count && view.Columns[cell.Column.Index].Tag == cell.Column)
             {
                 syncing = true;
-                try
-                {
-                    var c = shown.Cells[cell.Column.Index];
-                    c.Value = ViewValue(cell.Value);
-                    // A check box the user clicked keeps its clicked state until the view commits it: a value set in code replaces it.
-                    if (c == view.CurrentCell && c is IDataGridViewEditingCell editing) { editing.EditingCellFormattedValue = c.FormattedValue; editing.EditingCellValueChanged = false; }
-                }
+                try { Show(shown.Cells[cell.Column.Index], cell.Value); }
                 finally { syncing = false; }
             }
             AfterCellUpdate?.Invoke(this, new CellEventArgs(cell));
@@ -208,6 +202,14 @@ namespace Infragistics.Win.UltraWinGrid
         internal override void RowUpdated(UltraGridRow row) => AfterRowUpdate?.Invoke(this, new RowEventArgs(row));
 
         static object ViewValue(object value) => value is DBNull ? null : value;
+
+        // Shows a value of the list in the view. A check box the user clicked keeps its clicked state
+        // until the view commits it: a value set in code replaces it.
+        void Show(DataGridViewCell c, object value)
+        {
+            c.Value = ViewValue(value);
+            if (c == view.CurrentCell && c is IDataGridViewEditingCell editing) { editing.EditingCellFormattedValue = c.FormattedValue; editing.EditingCellValueChanged = false; }
+        }
 
         // The view is rebuilt after the current event, once however many changes came in it.
         void ScheduleBuild()

@@ -16,7 +16,6 @@ namespace Infragistics.Win.UltraWinGrid
     public abstract class UltraGridBase : Control, ISupportInitialize
     {
         object dataSource;
-        string dataMember = "";
         bool initializing;
         IBindingList notifying;
         Dictionary<object, UltraGridRow> byItem = new Dictionary<object, UltraGridRow>(Same.Instance);
@@ -29,7 +28,6 @@ namespace Infragistics.Win.UltraWinGrid
         public UltraGridLayout DisplayLayout { get; }
         public RowsCollection Rows { get; } = new RowsCollection();
         public object DataSource { get => dataSource; set { dataSource = value; if (!initializing) Bind(); } }
-        public string DataMember { get => dataMember; set { dataMember = value ?? ""; if (!initializing) Bind(); } }
 
         /// <summary>Raised each time a data source is bound, after band 0's columns are made.</summary>
         public event EventHandler<InitializeLayoutEventArgs> InitializeLayout;
@@ -42,7 +40,7 @@ namespace Infragistics.Win.UltraWinGrid
         void Bind()
         {
             if (notifying != null) notifying.ListChanged -= OnListChanged;
-            List = dataSource == null ? null : ListBindingHelper.GetList(dataSource, dataMember) as IList;
+            List = dataSource == null ? null : ListBindingHelper.GetList(dataSource) as IList;
             notifying = List as IBindingList;
             if (notifying != null) notifying.ListChanged += OnListChanged;
             MergeColumns();

@@ -16,8 +16,6 @@ namespace StubServers
 {
     public static class MessagesService
     {
-        private const string Tempuri = "http://tempuri.org/";
-
         public class Message
         {
             public int BusinessID;
@@ -37,25 +35,13 @@ namespace StubServers
             return all.Where(m => m.BusinessID == businessId).ToList();
         }
 
-        // SOAP 1.1, document/literal: <HasMessages xmlns="http://tempuri.org/"><businessid/><softwarekey/></HasMessages>.
-        private static void Soap(HttpListenerContext context)
+        // SOAP HasMessages(businessid, softwarekey): the number of messages of the business.
+        private static void Soap(HttpListenerContext context) => Server.Soap(context, "HasMessages", call =>
         {
-            XNamespace soap = "http://schemas.xmlsoap.org/soap/envelope/", t = Tempuri;
-            XElement call;
-            try { call = XDocument.Parse(Server.ReadBody(context)).Descendants(soap + "Body").Elements().First(); }
-            catch (Exception) { Server.Reply(context, 400, "text/plain", "A SOAP request is expected."); return; }
-            if (call.Name != t + "HasMessages")
-            {
-                Server.Reply(context, 500, "text/xml", new XElement(soap + "Envelope", new XElement(soap + "Body", new XElement(soap + "Fault",
-                    new XElement("faultcode", "soap:Client"), new XElement("faultstring", "Unknown operation " + call.Name.LocalName)))).ToString());
-                return;
-            }
             int businessId;
-            int.TryParse((string)call.Element(t + "businessid"), out businessId);
-            var reply = new XElement(soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", soap.NamespaceName),
-                new XElement(soap + "Body", new XElement(t + "HasMessagesResponse", new XElement(t + "HasMessagesResult", For(businessId).Count))));
-            Server.Reply(context, 200, "text/xml", "<?xml version=\"1.0\" encoding=\"utf-8\"?>" + reply.ToString(SaveOptions.DisableFormatting));
-        }
+            int.TryParse((string)call.Element(Server.Tempuri + "businessid"), out businessId);
+            return For(businessId).Count;
+        });
 
         private static void MessageList(HttpListenerContext context)
         {

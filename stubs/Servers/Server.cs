@@ -11,6 +11,7 @@ using System.Net;
 using System.Reflection;
 using System.Text;
 using System.Web;
+using System.Xml.Linq;
 
 namespace StubServers
 {
@@ -110,6 +111,27 @@ namespace StubServers
         {
             using (var reader = new StreamReader(context.Request.InputStream, Encoding.UTF8))
                 return reader.ReadToEnd();
+        }
+
+        public static readonly XNamespace Tempuri = "http://tempuri.org/";
+
+        // A SOAP 1.1 document/literal service of one operation in Tempuri: answers
+        // <operation>Response><operation>Result> with what result makes of the call's element.
+        public static void Soap(HttpListenerContext context, string operation, Func<XElement, object> result)
+        {
+            XNamespace soap = "http://schemas.xmlsoap.org/soap/envelope/";
+            XElement call;
+            try { call = XDocument.Parse(ReadBody(context)).Descendants(soap + "Body").Elements().First(); }
+            catch (Exception) { Reply(context, 400, "text/plain", "A SOAP request is expected."); return; }
+            if (call.Name != Tempuri + operation)
+            {
+                Reply(context, 500, "text/xml", new XElement(soap + "Envelope", new XElement(soap + "Body", new XElement(soap + "Fault",
+                    new XElement("faultcode", "soap:Client"), new XElement("faultstring", "Unknown operation " + call.Name.LocalName)))).ToString());
+                return;
+            }
+            var reply = new XElement(soap + "Envelope", new XAttribute(XNamespace.Xmlns + "soap", soap.NamespaceName),
+                new XElement(soap + "Body", new XElement(Tempuri + (operation + "Response"), new XElement(Tempuri + (operation + "Result"), result(call)))));
+            Reply(context, 200, "text/xml", "<?xml version=\"1.0\" encoding=\"utf-8\"?>" + reply.ToString(SaveOptions.DisableFormatting));
         }
 
         // The fields of a form post (application/x-www-form-urlencoded) or of the query string.

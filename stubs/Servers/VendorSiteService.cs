@@ -52,7 +52,6 @@ namespace StubServers
             public Dictionary<string, string> LatestVersions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
             public List<Business> Businesses = new List<Business>();
             public List<Order> Orders = new List<Order>();
-            public List<string> IssuedKeys = new List<string>();   // stays empty: this stand-in issues no key
         }
 
         public static void Register()
@@ -276,29 +275,22 @@ namespace StubServers
         private static void ApiValidateKey(HttpListenerContext context)
         {
             JObject req = JsonBody(context) ?? new JObject();
-            string key = (string)req["SoftwareKey"] ?? "";
-            bool issued = Load().IssuedKeys.Contains(key, StringComparer.OrdinalIgnoreCase);
-            Json(context, 200, new JObject { ["Valid"] = false, ["ProductName"] = req["ProductName"],
-                ["Reason"] = issued ? "The key has no paid subscription." : "The key was not issued by the vendor." });
+            Json(context, 200, new JObject { ["Valid"] = false, ["ProductName"] = req["ProductName"], ["Reason"] = "The key was not issued by the vendor." });
         }
 
-        // GET ?businessid=&softwarekey=&productname=&demo= (or POST the same names as JSON):
-        // {"SubscriptionStatus": "Invalid", "BusinessID", "ProductName", "Reason", "ExpiredUrl", "WarnUrl"}.
+        // POST {"BusinessID", "SoftwareKey", "ProductName", "Demo"}:
+        // {"SubscriptionStatus": "Invalid", "BusinessID", "ProductName", "Reason"}.
         // No subscription is ever paid, so the status is always Invalid.
         private static void ApiSubscriptionStatus(HttpListenerContext context)
         {
-            JObject req = context.Request.HttpMethod == "POST" ? JsonBody(context) ?? new JObject() : new JObject();
-            var q = HttpUtility.ParseQueryString(context.Request.Url.Query);
-            string Arg(string name) => (string)(req.Properties().FirstOrDefault(p => p.Name.Equals(name, StringComparison.OrdinalIgnoreCase))?.Value) ?? q[name];
-            string id = Arg("businessid"), product = Arg("productname");
+            JObject req = JsonBody(context) ?? new JObject();
+            string id = (string)req["BusinessID"], product = (string)req["ProductName"];
             SiteData data = Load();
             Business bus = Find(data, id);
             string reason = bus == null ? "Business ID " + id + " is not registered."
                           : data.Orders.Any(o => o.BusinessID == bus.BusinessID) ? "No payment was received for the orders of business " + id + "."
                           : "Business " + id + " has no subscription.";
-            string shop = new Uri(context.Request.Url, Prefix + "Purchase?businessid=" + U(id) + "&productname=" + U(product)).ToString();
-            Json(context, 200, new JObject { ["SubscriptionStatus"] = "Invalid", ["BusinessID"] = id, ["ProductName"] = product,
-                ["Reason"] = reason, ["ExpiredUrl"] = shop, ["WarnUrl"] = shop });
+            Json(context, 200, new JObject { ["SubscriptionStatus"] = "Invalid", ["BusinessID"] = id, ["ProductName"] = product, ["Reason"] = reason });
         }
 
         // ---- helpers ----

@@ -17,14 +17,11 @@ namespace Microsoft.Web.WebView2.Core
 {
     public class CoreWebView2Environment
     {
-        internal readonly string UserDataFolder;
         internal readonly CookieContainer Cookies = new CookieContainer();
-
-        private CoreWebView2Environment(string userDataFolder) { UserDataFolder = userDataFolder; }
 
         public static Task<CoreWebView2Environment> CreateAsync(string browserExecutableFolder = null, string userDataFolder = null)
         {
-            return Task.FromResult(new CoreWebView2Environment(userDataFolder));
+            return Task.FromResult(new CoreWebView2Environment());
         }
 
         // headers: "Name: value" lines separated by CR LF.
@@ -62,8 +59,6 @@ namespace Microsoft.Web.WebView2.Core
 
     public class CoreWebView2NavigationCompletedEventArgs : EventArgs
     {
-        public bool IsSuccess { get; internal set; }
-        public int HttpStatusCode { get; internal set; }
     }
 
     public class CoreWebView2ExecuteScriptResult
@@ -126,8 +121,6 @@ namespace Microsoft.Web.WebView2.Core
         // Sends the request, keeps the page it answers with, shows it and raises NavigationCompleted.
         internal void Load(string method, Uri uri, byte[] body, string headers)
         {
-            bool ok = false;
-            int status = 0;
             string html;
             try
             {
@@ -154,8 +147,6 @@ namespace Microsoft.Web.WebView2.Core
                 using (response)
                 using (var reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
                 {
-                    status = (int)response.StatusCode;
-                    ok = status < 400;
                     source = response.ResponseUri.ToString();
                     html = reader.ReadToEnd();
                     if (!(response.ContentType ?? "").StartsWith("text/html", StringComparison.OrdinalIgnoreCase))
@@ -171,7 +162,7 @@ namespace Microsoft.Web.WebView2.Core
             document.LoadHtml(html);
             Document = document;
             owner.Render(document);
-            owner.RaiseNavigationCompleted(new CoreWebView2NavigationCompletedEventArgs { IsSuccess = ok, HttpStatusCode = status });
+            owner.RaiseNavigationCompleted(new CoreWebView2NavigationCompletedEventArgs());
         }
     }
 }

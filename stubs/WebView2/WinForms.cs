@@ -57,7 +57,6 @@ namespace Microsoft.Web.WebView2.WinForms
         // Setting it loads the page (GET), making the CoreWebView2 first when needed.
         public Uri Source
         {
-            get { return CoreWebView2 == null ? null : new Uri(CoreWebView2.Source); }
             set
             {
                 EnsureCoreWebView2Async();
