@@ -123,11 +123,6 @@ namespace AcctingBaseClass
         public virtual CommonTables.ComboDisplayDataTable GetLocations() { return new CommonTables.ComboDisplayDataTable(); }
         public virtual CommonTables.ComboDisplayDataTable GetItems() { return new CommonTables.ComboDisplayDataTable(); }
         public virtual CommonTables.ComboDisplayDataTable GetPayrollItems() { return new CommonTables.ComboDisplayDataTable(); }
-        public virtual CommonTables.ComboDisplayDataTable GetCheckPayees() { return new CommonTables.ComboDisplayDataTable(); }
-        public virtual CommonTables.EmployeesDataTable GetEmployees() { return new CommonTables.EmployeesDataTable(); }
-        public virtual CommonTables.ClassesDataTable GetClasses() { return new CommonTables.ClassesDataTable(); }
-        public virtual CommonTables.CustomersDataTable GetCustomerJobs(bool activeOnly) { return new CommonTables.CustomersDataTable(); }
-        public virtual CommonTables.VendorsDataTable GetVendors() { return new CommonTables.VendorsDataTable(); }
         #endregion
     }
 }

@@ -29,10 +29,8 @@ namespace OAuth2Base
             _clientSecret = clientSecret;
         }
 
-        /// <summary>The sign-in page of the service (authorization_endpoint).</summary>
-        public string AuthorizationEndpoint => Endpoint("authorization_endpoint");
-        public string TokenEndpoint => Endpoint("token_endpoint");
-        public string RevocationEndpoint => Endpoint("revocation_endpoint");
+        private string TokenEndpoint => Endpoint("token_endpoint");
+        private string RevocationEndpoint => Endpoint("revocation_endpoint");
 
         /// <summary>
         /// Trades a refresh token for a new access token. On success the service may hand back a

@@ -25,11 +25,9 @@ Public Class SoftwareKey
 
     ''' <summary>True only when the vendor's licence service accepts the stored key; False without a key or an answer.</summary>
     Public Function IsValidSoftwareKey(productName As String) As Boolean
-        If Not File.Exists(KeyFile(productName)) Then Return False
-        Dim key As String = File.ReadAllText(KeyFile(productName)).Trim()
-        If key.Split("-"c).Length <> 4 Then Return False
+        If _key.Split("-"c).Length <> 4 Then Return False
         Try
-            Return CBool(RegCommon.CallService("ValidateKey", New JObject From {{"ProductName", productName}, {"SoftwareKey", key}})("Valid"))
+            Return CBool(RegCommon.CallService("ValidateKey", New JObject From {{"ProductName", productName}, {"SoftwareKey", _key}})("Valid"))
         Catch ex As Exception   ' no answer, or not one that accepts it
             Return False
         End Try

@@ -123,8 +123,6 @@ namespace VelvoTix.CommonClasses
             public DataColumn EmailSendTypeColumn => columnEmailSendType;
             public DataColumn AccountCurrencyColumn => columnAccountCurrency;
 
-            public BillPaymentPreferencesRow NewBillPaymentPreferencesRow() => (BillPaymentPreferencesRow)NewRow();
-
             private void InitClass()
             {
                 Columns.Add(new DataColumn("ID", typeof(int)) { AutoIncrement = true, AutoIncrementSeed = 1, AllowDBNull = false, ReadOnly = true, Unique = true });

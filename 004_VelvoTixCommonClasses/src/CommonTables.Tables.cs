@@ -17,28 +17,19 @@ namespace VelvoTix.CommonClasses
 
         public BillPaymentPreferencesDataTable BillPaymentPreferences { get; private set; }
         public BankTransactionsDataTable BankTransactions { get; private set; }
-        public BillsDataTable Bills { get; private set; }
         public AccountsDataTable Accounts { get; private set; }
         public ComboDisplayDataTable ComboDisplay { get; private set; }
         public ClassesDataTable Classes { get; private set; }
         public CustomersDataTable Customers { get; private set; }
-        public EmployeesDataTable Employees { get; private set; }
-        public VendorsDataTable Vendors { get; private set; }
-        public JournalLineDataTable JournalLine { get; private set; }
         public PositivePayPreferencesDataTable PositivePayPreferences { get; private set; }
-        public CompanyFilesDataTable CompanyFiles { get; private set; }
-        public ImportSettingsDataTable ImportSettings { get; private set; }
 
         private void InitClass()
         {
             DataSetName = "CommonTables";
             Tables.AddRange(new DataTable[] {
                 BillPaymentPreferences = new BillPaymentPreferencesDataTable(), BankTransactions = new BankTransactionsDataTable(),
-                Bills = new BillsDataTable(), Accounts = new AccountsDataTable(), ComboDisplay = new ComboDisplayDataTable(),
-                Classes = new ClassesDataTable(), Customers = new CustomersDataTable(), Employees = new EmployeesDataTable(),
-                Vendors = new VendorsDataTable(), JournalLine = new JournalLineDataTable(),
-                PositivePayPreferences = new PositivePayPreferencesDataTable(), CompanyFiles = new CompanyFilesDataTable(),
-                ImportSettings = new ImportSettingsDataTable() });
+                Accounts = new AccountsDataTable(), ComboDisplay = new ComboDisplayDataTable(), Classes = new ClassesDataTable(),
+                Customers = new CustomersDataTable(), PositivePayPreferences = new PositivePayPreferencesDataTable() });
         }
 
         /// <summary>Base of the tables below: named columns, a row count and a typed indexer.</summary>

@@ -28,7 +28,8 @@ namespace QBClass
         /// <summary>The country edition of the requests: "US", "CA" or "UK".</summary>
         public string Country { get; set; }
 
-        /// <summary>When set, the remittance detail of a bill payment is looked up bill by bill through GetBills.</summary>
+        /// <summary>When set, the remittance detail of a bill payment is looked up bill by bill through GetBills, which this
+        /// provider does not override: the base answers no bills, so the detail stays blank.</summary>
         public bool GetBillDetails { get; set; }
 
         /// <summary>

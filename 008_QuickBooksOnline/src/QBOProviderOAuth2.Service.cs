@@ -281,7 +281,7 @@ namespace QuickBooksOnline
             table.AcceptChanges();
         }
 
-        public override EmployeesDataTable GetEmployees()
+        public EmployeesDataTable GetEmployees()
         {
             var table = new EmployeesDataTable();
             LoadList(EMPLOYEECOUNTQUERY, EMPLOYEEQUERY, string.Empty, "Employee", table, employeeRowMapper);
@@ -289,7 +289,7 @@ namespace QuickBooksOnline
         }
 
         /// <summary>Everyone a check can be written to: vendors, customers and employees (DataType tells which).</summary>
-        public override ComboDisplayDataTable GetCheckPayees()
+        public ComboDisplayDataTable GetCheckPayees()
         {
             var table = new ComboDisplayDataTable();
             foreach (var kind in new[] { Tuple.Create("Vendor", VENDORCOUNTQUERY, VENDORQUERY, vendorRowMapper),
@@ -308,7 +308,7 @@ namespace QuickBooksOnline
             return table;
         }
 
-        public override ClassesDataTable GetClasses()
+        public ClassesDataTable GetClasses()
         {
             var table = new ClassesDataTable();
             LoadList(CLASSCOUNTQUERY, CLASSQUERY, string.Empty, "Class", table, classRowMapper);
@@ -316,14 +316,14 @@ namespace QuickBooksOnline
         }
 
         /// <summary>The customers and their jobs (sub-customers); the query asks for active ones only, whatever activeOnly says.</summary>
-        public override CustomersDataTable GetCustomerJobs(bool activeOnly)
+        public CustomersDataTable GetCustomerJobs(bool activeOnly)
         {
             var table = new CustomersDataTable();
             LoadList(CUSTOMERCOUNTQUERY, CUSTOMERQUERY, string.Empty, "Customer", table, customerRowMapper);
             return table;
         }
 
-        public override VendorsDataTable GetVendors()
+        public VendorsDataTable GetVendors()
         {
             var table = new VendorsDataTable();
             LoadList(VENDORCOUNTQUERY, VENDORQUERY, string.Empty, "Vendor", table, vendorRowMapper);
