@@ -227,6 +227,7 @@ Public Module PPImportUIProcess
                             If connect.ShowDialog() <> DialogResult.OK Then Throw New OperationCanceledException("Connection to the accounting software cancelled.")
                         End Using
                     End If
+                    QuickBooksOnline.dlgConnectToQB.CreateForm = Function() New dlgConnectToQuickBooks()
                     Dim online As New QuickBooksOnline.QBOProviderOAuth2(pref.Id)
                     If Not online.QBConnected Then Throw New Exception(My.Resources.QBConnectionFailed)
                     Return online

@@ -11,7 +11,7 @@ namespace QuickBooksOnline
     /// </summary>
     public class dlgConnectToQB
     {
-        /// <summary>Makes the program's Connect form; set once by the program at start.</summary>
+        /// <summary>Makes the program's Connect form; the program sets it before it opens an online provider.</summary>
         public static Func<Form> CreateForm;
 
         public DialogResult ShowDialog()
