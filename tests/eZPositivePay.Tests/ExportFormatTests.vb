@@ -1,5 +1,4 @@
 Imports System.Text
-Imports eZPositivePay
 Imports FormatTable = BankAccount.TranMappings.ExcelCSVMappingDataTable
 
 ''' <summary>
@@ -15,12 +14,7 @@ Public Class ExportFormatTests
     Private ReadOnly _prefs As New CommonTables.PositivePayPreferencesDataTable
 
     Public Sub New()
-        Directory.CreateDirectory(Path.Combine(_folder, "out"))
-        AppConfig.GFIConfig = New Configuration.FIBrandingConfig
-        AppConfig.GPPImpConfig = New Configuration.PositivePayImportConfig With {.ServiceName = "eZPositivePay"}
-        StartUp.GApplicationSettings = New PPUserApplicationSettings With {.SharedDataPath = _folder, .DefaultFileLocation = Path.Combine(_folder, "out")}
-        StartUp.GApplicationSettings.EndPoints.Add(New EndPointSetting With {.EndPointName = "Folder", .ExportType = "File"})
-        StartUp.ShowDemo = True
+        Setup(_folder)
         PPImportUIProcess.ExportedChecks.Clear()
         PPImportUIProcess.ExportedChecksLocation = Path.Combine(_folder, "ExportedChecks.xml")
         PPImportUIProcess.AccountPreferences = _prefs
@@ -125,14 +119,11 @@ Public Class ExportFormatTests
 
     <Fact>
     Public Sub ProcessCheckedItemsWritesEachAccountsFileInItsFormatAndRecordsTheChecks()
-        StartUp.IsUnattendedMode = True
-        Try
-            GridRow("1003").Selected = True
-            _review.IgnoreTransactionsToolStripMenuItem.PerformClick()
-            _review.btnExport_Click(_review.btnExport, EventArgs.Empty)
-        Finally
-            StartUp.IsUnattendedMode = False
-        End Try
+        RunUnattended(Sub()
+                          GridRow("1003").Selected = True
+                          _review.IgnoreTransactionsToolStripMenuItem.PerformClick()
+                          _review.btnExport_Click(_review.btnExport, EventArgs.Empty)
+                      End Sub)
 
         Dim out = StartUp.GApplicationSettings.DefaultFileLocation
         Assert.Equal({"000123456789,CHK001001,01/05/2026,125.50,""O'Neil & Sons, Inc."",I", "000123456789,1002,02/03/2026,0.00,""Harbor Printing"",V"},
@@ -141,10 +132,8 @@ Public Class ExportFormatTests
         Assert.Equal({"H", "I", "T"}, payroll.Select(Function(l) l.Substring(0, 1)))
         Assert.All(payroll, Sub(l) Assert.Equal(80, l.Length))
         Assert.StartsWith("T09876543210000100001000000125000", payroll(2))
-        Dim store As New PostivePayData.IsssedChecksDataTable
-        store.ReadXml(PPImportUIProcess.ExportedChecksLocation)
         Assert.Equal({"1002 PP-Operating", $"1003 Ignored on {Date.Now.ToShortDateString()}", "5001 PP-Payroll", "CHK001001 PP-Operating"},
-                     store.Select(Function(r) $"{r.CheckNumber} {r.ExportFileName.Split("."c)(0)}").OrderBy(Function(s) s))
+                     StoredChecks(_folder).Select(Function(r) $"{r.CheckNumber} {r.ExportFileName.Split("."c)(0)}").OrderBy(Function(s) s))
         Assert.Contains("Operating account exported 2 and ignored 1 checks", PPImportUIProcess.AuditLog.Last().Details)
         Assert.Equal({"0", "0"}, {_review.lblIssuedChecksNumber.Text, _review.lblVoidedCheckNumber.Text})
     End Sub
@@ -153,12 +142,7 @@ Public Class ExportFormatTests
     Public Sub AnEncryptingEndpointWhoseKeyFileIsMissingEndsInTheEncryptionMessageAndWritesNoFile()
         StartUp.GApplicationSettings.EndPoints(0).PgpEncryptionType = "AES256"
         StartUp.GApplicationSettings.EndPoints(0).PgpPublicKeyFile = Path.Combine(_folder, "missing.asc")
-        StartUp.IsUnattendedMode = True
-        Try
-            _review.btnExport_Click(_review.btnExport, EventArgs.Empty)
-        Finally
-            StartUp.IsUnattendedMode = False
-        End Try
+        RunUnattended(Sub() _review.btnExport_Click(_review.btnExport, EventArgs.Empty))
 
         Assert.Contains("account:Operating. Error:Encryption of Export Failed.  Please check user settings and keys.", PPImportUIProcess.AuditLog.Last().Details)
         Assert.Empty(Directory.GetFiles(StartUp.GApplicationSettings.DefaultFileLocation))

@@ -57,57 +57,21 @@ Public Class FtpExportTests
         _upload = Path.Combine(servers.Folder, "root", "upload")
         _endpoint = New EndPointSetting With {.EndPointName = "Bank", .ExportType = "FTP", .FtpUploadServer = $"127.0.0.1:{servers.Ports("FTP_PORT")}",
                                               .FtpUploadFolder = "upload", .FtpId = "pptest", .FtpPwd = "pptest-pw"}
-        Directory.CreateDirectory(_folder)
-        AppConfig.GFIConfig = New Configuration.FIBrandingConfig
-        AppConfig.GPPImpConfig = New Configuration.PositivePayImportConfig With {.ServiceName = "eZPositivePay"}
-        StartUp.GApplicationSettings = New PPUserApplicationSettings With {.SharedDataPath = _folder}
-        StartUp.GApplicationSettings.EndPoints.Add(_endpoint)
-        StartUp.ShowDemo = True
-        File.WriteAllText(Path.Combine(_folder, "Made.xml"),
-            "<CompanyFile Name='Made'><AccountRet><FullName>Checking</FullName><AccountType>Bank</AccountType></AccountRet>" &
-            "<CheckRet><TxnID>1A</TxnID><TxnDate>2026-02-02</TxnDate><RefNumber>1002</RefNumber><AccountRef><FullName>Checking</FullName></AccountRef>" &
-            "<PayeeEntityRef><FullName>Bayside</FullName></PayeeEntityRef><Amount>82.45</Amount></CheckRet></CompanyFile>")
-        Dim companies As New CommonTables.CompanyFilesDataTable
-        companies.Rows.Add(Nothing, "Made.xml", "Made Company", "", "QuickBooks Pro", "2024", "US")
-        companies.WriteXml(Path.Combine(_folder, PPImportUIProcess.CompanyFilesFileName))
+        Setup(_folder, _endpoint)
+        WriteCompany(_folder, "<AccountRet><FullName>Checking</FullName><AccountType>Bank</AccountType></AccountRet>" &
+                     Check("1A", "2026-02-02", "1002", "Checking", "Bayside", "82.45"))
         Dim prefs As New CommonTables.PositivePayPreferencesDataTable
-        Dim row = CType(prefs.NewRow(), CommonTables.PositivePayPreferencesRow)
-        row.Name = "Operating"
-        row.AccountNumber = "111"
-        row.RoutingNumber = "021000021"
-        row.CompanyName = "Made Company"
-        row.ExportFormat = "CSV"
-        row.FilePrefix = "PP-Operating"
-        row.EndPoint = "Bank"
-        row("QBAccount") = "Checking"
-        row("CompanyFile") = "Made.xml"
-        row("StartDate") = "2026-01-01"
-        prefs.Rows.Add(row)
+        AddAccount(prefs, "Operating", "111", "CSV", "Checking", "Made.xml", "Bank")
         prefs.WriteXml(Path.Combine(_folder, PPImportUIProcess.PreferencesFileName))
     End Sub
 
-    Private Sub RunUnattended()
-        StartUp.IsUnattendedMode = True
-        Try
-            PPImportUIProcess.ProcessUnattended()
-        Finally
-            StartUp.IsUnattendedMode = False
-        End Try
-    End Sub
-
-    Private Function StoredChecks() As String()
-        Dim store As New PostivePayData.IsssedChecksDataTable
-        store.ReadXml(Path.Combine(_folder, "ExportedChecks.xml"))
-        Return store.Select(Function(r) r.CheckNumber).ToArray()
-    End Function
-
     <Fact>
     Public Sub ExportUploadsTheAccountsFileToTheEndpointsFolderOnTheServer()
-        RunUnattended()
+        RunUnattended(AddressOf PPImportUIProcess.ProcessUnattended)
 
         Dim uploaded = Directory.GetFiles(_upload, "PP-Operating.*.csv").Single()
         Assert.Contains("1002", File.ReadAllText(uploaded))
-        Assert.Equal({"1002"}, StoredChecks())
+        Assert.Equal({"1002"}, StoredChecks(_folder).Select(Function(r) r.CheckNumber).ToArray())
     End Sub
 
     <Fact>
@@ -115,13 +79,13 @@ Public Class FtpExportTests
         _endpoint.FtpPwd = "wrong"
         Dim before = Directory.GetFiles(_upload)
 
-        RunUnattended()
+        RunUnattended(AddressOf PPImportUIProcess.ProcessUnattended)
 
         Assert.Equal(before, Directory.GetFiles(_upload))
         Dim shown As String = PPImportUIProcess.AuditLog.Last().Details
         Assert.Contains("Error exporting transactions for account:Operating. Error:Failed to upload file PP-Operating.", shown)
         Assert.Contains("Login incorrect", shown)
-        Assert.Empty(StoredChecks())
+        Assert.Empty(StoredChecks(_folder))
     End Sub
 
     <Fact>

@@ -1,5 +1,3 @@
-Imports eZPositivePay
-
 ''' <summary>
 ''' The program's work behind the licence gate, as the demo runs it: the shared data folder holds the
 ''' account preferences, the company files and a made company file of the desktop accounting stand-in.
@@ -11,17 +9,10 @@ Public Class PPImportUIProcessTests
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ezpp-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
-        Directory.CreateDirectory(_folder)
-        AppConfig.GFIConfig = New Configuration.FIBrandingConfig
-        AppConfig.GPPImpConfig = New Configuration.PositivePayImportConfig With {.ServiceName = "eZPositivePay"}
-        StartUp.GApplicationSettings = New PPUserApplicationSettings With {.SharedDataPath = _folder, .DefaultFileLocation = Path.Combine(_folder, "out")}
-        StartUp.GApplicationSettings.EndPoints.Add(New EndPointSetting With {.EndPointName = "Folder", .ExportType = "File"})
-        StartUp.ShowDemo = True
-        Directory.CreateDirectory(StartUp.GApplicationSettings.DefaultFileLocation)
+        Setup(_folder)
         ' Checking: issued 1001 (exported before), 1002, void 1003, bill payment 1004 (ignored before),
         ' 999 dated before the start date; Payroll Checking: issued 5001.
-        File.WriteAllText(Path.Combine(_folder, "Made.xml"),
-            "<CompanyFile Name='Made'>" &
+        WriteCompany(_folder,
             "<AccountRet><FullName>Checking</FullName><AccountType>Bank</AccountType></AccountRet>" &
             "<AccountRet><FullName>Payroll Checking</FullName><AccountType>Bank</AccountType></AccountRet>" &
             "<AccountRet><FullName>Accounts Payable</FullName><AccountType>AccountsPayable</AccountType></AccountRet>" &
@@ -32,11 +23,7 @@ Public Class PPImportUIProcessTests
             Check("1E", "2026-02-04", "5001", "Payroll Checking", "Jordan", "1250.00") &
             "<BillPaymentCheckRet><TxnID>2A</TxnID><TxnDate>2026-02-05</TxnDate><RefNumber>1004</RefNumber>" &
             "<PayeeEntityRef><FullName>Northwind</FullName></PayeeEntityRef><APAccountRef><FullName>Accounts Payable</FullName></APAccountRef>" &
-            "<BankAccountRef><FullName>Checking</FullName></BankAccountRef><Amount>435.00</Amount></BillPaymentCheckRet>" &
-            "</CompanyFile>")
-        Dim companies As New CommonTables.CompanyFilesDataTable
-        companies.Rows.Add(Nothing, "Made.xml", "Made Company", "", "QuickBooks Pro", "2024", "US")
-        companies.WriteXml(Path.Combine(_folder, PPImportUIProcess.CompanyFilesFileName))
+            "<BankAccountRef><FullName>Checking</FullName></BankAccountRef><Amount>435.00</Amount></BillPaymentCheckRet>")
         Dim prefs As New CommonTables.PositivePayPreferencesDataTable
         AddAccount(prefs, "Operating", "111", "CSV", "Checking", "Made.xml")
         AddAccount(prefs, "Payroll", "222", "CSV", "Payroll Checking", "Made.xml")
@@ -46,26 +33,6 @@ Public Class PPImportUIProcessTests
         store.Rows.Add(Nothing, "021000021", "111", #2/1/2026#, "1001", 150D, #2/10/2026#, "PP.2026021010000000", "Acme")
         store.Rows.Add(Nothing, "021000021", "111", #2/5/2026#, "1004", 435D, #2/10/2026#, "Ignored on 2/10/2026", "Northwind")
         store.WriteXml(Path.Combine(_folder, "ExportedChecks.xml"))
-    End Sub
-
-    Private Shared Function Check(id As String, day As String, number As String, account As String, payee As String, amount As String) As String
-        Return $"<CheckRet><TxnID>{id}</TxnID><TxnDate>{day}</TxnDate><RefNumber>{number}</RefNumber><AccountRef><FullName>{account}</FullName></AccountRef>" &
-               $"<PayeeEntityRef><FullName>{payee}</FullName></PayeeEntityRef><Amount>{amount}</Amount></CheckRet>"
-    End Function
-
-    Private Shared Sub AddAccount(prefs As CommonTables.PositivePayPreferencesDataTable, name As String, number As String, format As String, qbAccount As String, companyFile As String)
-        Dim row = CType(prefs.NewRow(), CommonTables.PositivePayPreferencesRow)
-        row.Name = name
-        row.AccountNumber = number
-        row.RoutingNumber = "021000021"
-        row.CompanyName = "Made Company"
-        row.ExportFormat = format
-        row.FilePrefix = "PP-" & name
-        row.EndPoint = "Folder"
-        row("QBAccount") = qbAccount
-        row("CompanyFile") = companyFile
-        row("StartDate") = "2026-01-01"
-        prefs.Rows.Add(row)
     End Sub
 
     Private Shared Function Statuses(account As String) As String()
@@ -87,21 +54,14 @@ Public Class PPImportUIProcessTests
 
     <Fact>
     Public Sub UnattendedRunExportsWhatTheReviewChecksAndRecordsIt()
-        StartUp.IsUnattendedMode = True
-        Try
-            PPImportUIProcess.ProcessUnattended()
-        Finally
-            StartUp.IsUnattendedMode = False
-        End Try
+        RunUnattended(AddressOf PPImportUIProcess.ProcessUnattended)
 
         Dim operating = File.ReadAllLines(Directory.GetFiles(StartUp.GApplicationSettings.DefaultFileLocation, "PP-Operating.*.csv").Single())
         Assert.Equal(2, operating.Length)
         Assert.Contains(operating, Function(l) l.Contains("1002"))
         Assert.Contains(operating, Function(l) l.Contains("1003"))
         Assert.Single(Directory.GetFiles(StartUp.GApplicationSettings.DefaultFileLocation, "PP-Payroll.*.csv"))
-        Dim store As New PostivePayData.IsssedChecksDataTable
-        store.ReadXml(Path.Combine(_folder, "ExportedChecks.xml"))
-        Assert.Equal({"1001", "1002", "1003", "1004", "5001"}, store.Select(Function(r) r.CheckNumber).OrderBy(Function(n) n).ToArray())
+        Assert.Equal({"1001", "1002", "1003", "1004", "5001"}, StoredChecks(_folder).Select(Function(r) r.CheckNumber).OrderBy(Function(n) n).ToArray())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
