@@ -332,19 +332,8 @@ namespace QuickBooksOnline
         #endregion
 
         #region Checks
-        /// <summary>The bills whose filterName ("TxnId", "RefNumber", "StartDate", …) matches filterValue.</summary>
-        public override BillsDataTable GetBills(string filterName, string filterValue)
-        {
-            return GetBills(new[] { filterName }, new[] { filterValue });
-        }
-
-        const string TRANSFERQUERY = "query?query=select  * from Transfer where {1} STARTPOSITION {3} MAXRESULTS 1000";
-        const string TRANSFERQUERYCOUNT = "query?query=select  count(*) from Transfer where {1}";
-
         private static string DateRange(DateTime startDate, DateTime endDate) =>
             $" TxnDate >= '{startDate:yyyy-MM-dd}' and TxnDate <= '{endDate:yyyy-MM-dd}' ";
-
-        private static string Quoted(string value) => "'" + (value ?? string.Empty).Replace("\\", "\\\\").Replace("'", "\\'") + "'";
 
         private static bool SameAccount(string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
 
@@ -405,27 +394,7 @@ namespace QuickBooksOnline
             LoadBillPayments(bankTranList, DateRange(iStartDate, iEndDate), "Check", iAcctName);
         }
 
-        /// <summary>Adds the bill payments by check from one bank account with that check number.</summary>
-        public override void GetBillPayChecks(ref BankTransactionsDataTable bankTranList, string iAcctName, string checkNumber)
-        {
-            LoadBillPayments(bankTranList, " DocNumber = " + Quoted(checkNumber) + " ", "Check", iAcctName);
-        }
-
-        /// <summary>Adds the bill payments by check with these ids.</summary>
-        public override void GetBillPaymentChecks(ref BankTransactionsDataTable bankTranList, List<string> txnidList)
-        {
-            if (txnidList == null || txnidList.Count == 0)
-                return;
-            LoadBillPayments(bankTranList, " Id in (" + string.Join(",", txnidList.Select(Quoted)) + ") ", "Check", null);
-        }
-
-        /// <summary>Adds the bill payments by credit card from one card account in the date range ("Issued" or "Void").</summary>
-        public override void GetBillPayCreditCard(ref BankTransactionsDataTable bankTranList, string iAcctName, DateTime iStartDate, DateTime iEndDate)
-        {
-            LoadBillPayments(bankTranList, DateRange(iStartDate, iEndDate), "CreditCard", iAcctName);
-        }
-
-        // Bill payments of one pay type (and account, unless null), as "Issued" or "Void"; failures are logged.
+        // Bill payments of one pay type and account, as "Issued" or "Void"; failures are logged.
         private void LoadBillPayments(BankTransactionsDataTable table, string where, string payType, string acctName)
         {
             try
@@ -433,7 +402,7 @@ namespace QuickBooksOnline
                 ForEachPage(BILLPAYMENTQUERYCOUNT, BILLPAYMENTQUERY, where, page =>
                     AddRows(BillPaymentRows(page, "BillPayment", table), table, row =>
                     {
-                        bool keep = row.TranType == payType && (acctName == null || SameAccount(row.BankAcct, acctName));
+                        bool keep = row.TranType == payType && SameAccount(row.BankAcct, acctName);
                         row.TranType = IssuedOrVoid(row, "Issued");
                         return keep;
                     }));
@@ -441,75 +410,6 @@ namespace QuickBooksOnline
             catch (Exception e)
             {
                 Logger.log.Error("Error getting bill payments. ", e);
-            }
-        }
-
-        /// <summary>
-        /// Adds the transfers out of one account in the date range: TranType "Transfer", the amount
-        /// negative, Account the account transferred to. Failures are logged.
-        /// </summary>
-        public override void GetTransfers(BankTransactionsDataTable bankTranList, string iAcctName, DateTime startDate, DateTime endDate)
-        {
-            try
-            {
-                ForEachPage(TRANSFERQUERYCOUNT, TRANSFERQUERY, DateRange(startDate, endDate), page =>
-                {
-                    DataSet ds = ReadReply(page);
-                    if (ds == null || !ds.Tables.Contains("Transfer"))
-                        return 0;
-                    foreach (DataRow transfer in ds.Tables["Transfer"].Rows)
-                    {
-                        var row = bankTranList.NewBankTransactionsRow();
-                        row.TxnID = row.AcctSoftID = transfer["Id"].ToString();
-                        row.TranDate = DateTime.Parse(transfer["TxnDate"].ToString(), CultureInfo.InvariantCulture);
-                        row.Amount = -decimal.Parse(transfer["Amount"].ToString(), CultureInfo.InvariantCulture);
-                        row.BankAcct = RefName(transfer, "FromAccountRef");
-                        row.Account = RefName(transfer, "ToAccountRef");
-                        row.TranType = "Transfer";
-                        if (SameAccount(row.BankAcct, iAcctName))
-                            bankTranList.AddBankTransactionsRow(row);
-                    }
-                    return ds.Tables["Transfer"].Rows.Count;
-                });
-            }
-            catch (Exception e)
-            {
-                Logger.log.Error("Error getting transfers. ", e);
-            }
-        }
-
-        /// <summary>
-        /// Every payment of the date range, from all accounts: checks ("Issued"/"Void"), other
-        /// purchases (card and cash; negative, TranType the payment type), bill payments by check
-        /// ("Bill Payment"/"Void") and by card ("Bill Payment-CC"/"Void"). Null when the service fails.
-        /// </summary>
-        public override BankTransactionsDataTable GetPayments(DateTime startDate, DateTime endDate)
-        {
-            var table = new BankTransactionsDataTable();
-            try
-            {
-                string where = DateRange(startDate, endDate);
-                ForEachPage(PURCHASEQUERYCOUNT, PURCHASEQUERY, where, page =>
-                    AddRows(PurchaseRows(page, table), table, row =>
-                    {
-                        if (row.TranType == "Check")
-                            row.TranType = IssuedOrVoid(row, "Issued");
-                        else
-                            row.Amount = -row.Amount;
-                        return true;
-                    }));
-                ForEachPage(BILLPAYMENTQUERYCOUNT, BILLPAYMENTQUERY, where, page =>
-                    AddRows(BillPaymentRows(page, "BillPayment", table), table, row =>
-                    {
-                        row.TranType = IssuedOrVoid(row, row.TranType == "CreditCard" ? "Bill Payment-CC" : "Bill Payment");
-                        return true;
-                    }));
-                return table;
-            }
-            catch (Exception e)
-            {
-                Logger.log.Error("Error getting payments. ", e);
-                return null;
             }
         }
         #endregion

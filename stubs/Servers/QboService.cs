@@ -272,8 +272,8 @@ namespace StubServers
             Xml(context, 200, response);
         }
 
-        // The where clause: conditions joined by "and"; each is  field op value, field like 'pattern'
-        // or field in ('a','b'), where op is one of = != < > <= >=.
+        // The where clause: conditions joined by "and"; each is  field op value or field like 'pattern',
+        // where op is one of = != < > <= >=.
         private static List<Func<XElement, bool>> ParseWhere(string where)
         {
             var result = new List<Func<XElement, bool>>();
@@ -284,15 +284,7 @@ namespace StubServers
             while (i < tokens.Count)
             {
                 string field = next(), op = next().ToLowerInvariant();
-                if (op == "in")
-                {
-                    if (next() != "(") throw new FormatException("( expected after in");
-                    var set = new List<string>();
-                    for (string t = next(); t != ")"; t = next())
-                        if (t != ",") set.Add(literal(t));
-                    result.Add(e => set.Any(v => Compare(Value(e, field), v) == 0));
-                }
-                else if (op == "like")
+                if (op == "like")
                 {
                     var rx = new Regex("^" + string.Join(".*", literal(next()).Split('%').Select(Regex.Escape)) + "$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
                     result.Add(e => Value(e, field) != null && rx.IsMatch(Value(e, field)));
