@@ -260,21 +260,18 @@ namespace QuickBooksOnline
         #endregion
 
         #region Lists
-        // Count, then pages of up to 1000 from start position count-so-far + 1, into table.
+        // The list's pages (ForEachPage) into table.
         private void LoadList(string countQuery, string pageQuery, string filter, string entity, DataTable table, string[,] mapper)
         {
-            int returnCount = GetReturnCount(QboApiCall(string.Format(countQuery, _realmId, filter, string.Empty)));
-            while (table.Rows.Count < returnCount)
+            ForEachPage(countQuery, pageQuery, filter, page =>
             {
                 int before = table.Rows.Count;
-                string response = XmlSafe(QboApiCall(string.Format(pageQuery, _realmId, filter, before + 1)));
-                if (entity == "Employee" && table is EmployeesDataTable)
-                    ParseEmployeeResponse(response, entity, table, mapper);
+                if (table is EmployeesDataTable)
+                    ParseEmployeeResponse(page, entity, table, mapper);
                 else
-                    ParseResponse(response, entity, table, mapper);
-                if (table.Rows.Count == before)
-                    break;
-            }
+                    ParseResponse(page, entity, table, mapper);
+                return table.Rows.Count - before;
+            });
             foreach (DataRow row in table.Rows)
                 if (table.Columns.Contains("DisplayName") && string.IsNullOrEmpty(row["DisplayName"].ToString()))
                     row["DisplayName"] = CreateDisplayName(row["FullName"].ToString());
@@ -337,15 +334,15 @@ namespace QuickBooksOnline
 
         private static bool SameAccount(string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
 
-        // Runs a count query and its pages (where in {1}, start position in {3}); readPage gets each
-        // page and returns how many entities it held.
+        // Runs a count query and its pages (where in {1}; start position in {2} for lists, {3} for
+        // transactions); readPage gets each page and returns how many entities it held.
         private void ForEachPage(string countQuery, string pageQuery, string where, Func<string, int> readPage)
         {
             int returnCount = GetReturnCount(QboApiCall(string.Format(countQuery, _realmId, where, string.Empty)));
             int fetched = 0;
             while (fetched < returnCount)
             {
-                int read = readPage(XmlSafe(QboApiCall(string.Format(pageQuery, _realmId, where, string.Empty, fetched + 1))));
+                int read = readPage(XmlSafe(QboApiCall(string.Format(pageQuery, _realmId, where, fetched + 1, fetched + 1))));
                 if (read == 0)
                     break;
                 fetched += read;
