@@ -232,7 +232,7 @@ namespace StubServers
         }
 
         private static readonly Regex SelectRx = new Regex(
-            @"^\s*select\s+(?<fields>.+?)\s+from\s+(?<entity>\w+)(\s+where\s+(?<where>.*?))?(\s+orderby\s+(?<order>[\w.]+)(\s+(?<dir>asc|desc))?)?" +
+            @"^\s*select\s+(?<fields>.+?)\s+from\s+(?<entity>\w+)(\s+where\s+(?<where>.*?))?" +
             @"(\s+startposition\s+(?<start>\d+))?(\s+maxresults\s+(?<max>\d+))?\s*$",
             RegexOptions.IgnoreCase | RegexOptions.Singleline);
 
@@ -245,12 +245,6 @@ namespace StubServers
             try { conditions = ParseWhere(m.Groups["where"].Value); }
             catch (FormatException ex) { Fault(context, 400, "ValidationFault", "QueryParserError: " + ex.Message); return; }
             var rows = Company.Elements().Where(e => e.Name.LocalName.Equals(entity, StringComparison.OrdinalIgnoreCase) && conditions.All(c => c(e))).ToList();
-            if (m.Groups["order"].Success)
-            {
-                string field = m.Groups["order"].Value;
-                rows = rows.OrderBy(e => Value(e, field), Comparer<string>.Create(Compare)).ToList();
-                if (m.Groups["dir"].Value.Equals("desc", StringComparison.OrdinalIgnoreCase)) rows.Reverse();
-            }
             var response = new XElement(Fin + "QueryResponse");
             string fields = m.Groups["fields"].Value.Trim();
             if (Regex.IsMatch(fields, @"^count\s*\(\s*\*\s*\)$", RegexOptions.IgnoreCase))

@@ -58,12 +58,6 @@ namespace StubServers
             return BaseUrl;
         }
 
-        public static void Stop()
-        {
-            listener?.Close();
-            listener = null;
-        }
-
         private static int FreePort()
         {
             var probe = new System.Net.Sockets.TcpListener(IPAddress.Loopback, 0);
