@@ -69,7 +69,7 @@ namespace QBFC13Lib
                 throw new COMException(string.Format("The country \"{0}\" is not supported.", Country));
             if (!Versions.Contains(qbXMLMajorVersion + "." + qbXMLMinorVersion))
                 throw new COMException(string.Format("The request version {0}.{1} is not supported.", qbXMLMajorVersion, qbXMLMinorVersion));
-            return new MsgSetRequest(Country, qbXMLMajorVersion, qbXMLMinorVersion);
+            return new MsgSetRequest(qbXMLMajorVersion, qbXMLMinorVersion);
         }
 
         /// <summary>

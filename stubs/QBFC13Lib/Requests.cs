@@ -49,8 +49,6 @@ namespace QBFC13Lib
     {
         internal readonly List<string> Items = new List<string>();
         public void Add(string value) { Items.Add(value); }
-        public int Count { get { return Items.Count; } }
-        public string GetAt(int index) { return Items[index]; }
     }
 
     public class TxnDateFilter
@@ -81,11 +79,7 @@ namespace QBFC13Lib
         public BSTRList TxnIDList { get; } = new BSTRList();
         public TxnFilter TxnFilter { get; } = new TxnFilter();
     }
-    public class ORTransferTxnQuery
-    {
-        public BSTRList TxnIDList { get; } = new BSTRList();
-        public TransferTxnFilter TransferTxnFilter { get; } = new TransferTxnFilter();
-    }
+    public class ORTransferTxnQuery { public TransferTxnFilter TransferTxnFilter { get; } = new TransferTxnFilter(); }
 
     public interface ICheckQuery
     {
@@ -153,11 +147,6 @@ namespace QBFC13Lib
             return (!d.FromTxnDate.IsSet() || date >= d.FromTxnDate.GetValue().Date)
                 && (!d.ToTxnDate.IsSet() || date <= d.ToTxnDate.GetValue().Date);
         }
-
-        protected static IEnumerable<XElement> ByIds(IEnumerable<XElement> rets, BSTRList ids)
-        {
-            return rets.Where(r => ids.Items.Contains((string)r.Element("TxnID")));
-        }
     }
 
     /// <summary>CheckQueryRq, BillPaymentCheckQueryRq, BillPaymentCreditCardQueryRq and CreditCardChargeQueryRq.</summary>
@@ -189,8 +178,8 @@ namespace QBFC13Lib
             var r = f.ORRefNumberFilter.RefNumberRangeFilter;
             var x = new XElement(Kind + "QueryRq", new XAttribute("requestID", requestId),
                 ORTxnQuery.TxnIDList.Items.Select(id => new XElement("TxnID", id)));
-            if (ORTxnQuery.TxnIDList.Count == 0)
-                x.Add(f.AccountFilter.ORAccountFilter.FullNameList.Count == 0 ? null :
+            if (ORTxnQuery.TxnIDList.Items.Count == 0)
+                x.Add(f.AccountFilter.ORAccountFilter.FullNameList.Items.Count == 0 ? null :
                         new XElement("AccountFilter", f.AccountFilter.ORAccountFilter.FullNameList.Items.Select(n => new XElement("FullName", n))),
                       Dates(f.ORDateRangeFilter),
                       r.FromRefNumber.IsSet() || r.ToRefNumber.IsSet() ? new XElement("RefNumberRangeFilter", r.FromRefNumber.ToXml("FromRefNumber"), r.ToRefNumber.ToXml("ToRefNumber")) : null);
@@ -201,7 +190,7 @@ namespace QBFC13Lib
         internal override IEnumerable<XElement> Select(CompanyFile company)
         {
             var rets = company.Rets(Kind);
-            if (ORTxnQuery.TxnIDList.Count > 0) return ByIds(rets, ORTxnQuery.TxnIDList);
+            if (ORTxnQuery.TxnIDList.Items.Count > 0) return rets.Where(r => ORTxnQuery.TxnIDList.Items.Contains((string)r.Element("TxnID")));
             var f = ORTxnQuery.TxnFilter;
             var names = f.AccountFilter.ORAccountFilter.FullNameList.Items;
             foreach (string n in names)
@@ -235,27 +224,23 @@ namespace QBFC13Lib
         internal override XElement ToXml(int requestId)
         {
             return new XElement("TransferQueryRq", new XAttribute("requestID", requestId),
-                ORTransferTxnQuery.TxnIDList.Items.Select(id => new XElement("TxnID", id)),
-                ORTransferTxnQuery.TxnIDList.Count == 0 ? Dates(ORTransferTxnQuery.TransferTxnFilter.ORDateRangeFilter) : null);
+                Dates(ORTransferTxnQuery.TransferTxnFilter.ORDateRangeFilter));
         }
 
         internal override IEnumerable<XElement> Select(CompanyFile company)
         {
-            var rets = company.Rets(Kind);
-            if (ORTransferTxnQuery.TxnIDList.Count > 0) return ByIds(rets, ORTransferTxnQuery.TxnIDList);
-            return rets.Where(ret => InDates(ret, ORTransferTxnQuery.TransferTxnFilter.ORDateRangeFilter));
+            return company.Rets(Kind).Where(ret => InDates(ret, ORTransferTxnQuery.TransferTxnFilter.ORDateRangeFilter));
         }
     }
 
     internal class MsgSetRequest : IMsgSetRequest
     {
-        internal readonly string Country;
         internal readonly short Major, Minor;
         internal readonly List<QueryRq> Requests = new List<QueryRq>();
 
         public RqMsgSetAttributes Attributes { get; } = new RqMsgSetAttributes();
 
-        internal MsgSetRequest(string country, short major, short minor) { Country = country; Major = major; Minor = minor; }
+        internal MsgSetRequest(short major, short minor) { Major = major; Minor = minor; }
 
         private T Append<T>(T q) where T : QueryRq { Requests.Add(q); return q; }
         public ICheckQuery AppendCheckQueryRq() { return Append(new TxnQueryRq("Check")); }

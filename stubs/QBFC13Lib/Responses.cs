@@ -21,15 +21,12 @@ namespace QBFC13Lib
 
     public interface IResponseList
     {
-        int Count { get; }
         IResponse GetAt(int index);
     }
 
     public interface IResponse
     {
         int StatusCode { get; }
-        string StatusSeverity { get; }
-        string StatusMessage { get; }
         /// <summary>The …RetList of a query that found something, else null.</summary>
         object Detail { get; }
         QBValue<ENResponseType> Type { get; }
@@ -110,7 +107,6 @@ namespace QBFC13Lib
         QBValue<double> Amount { get; }
         QBRef PayeeEntityRef { get; }
         QBRef APAccountRef { get; }
-        QBRef BankAccountRef { get; }
         QBList<AppliedToTxnRet> AppliedToTxnRetList { get; }
     }
 
@@ -122,9 +118,7 @@ namespace QBFC13Lib
         QBValue<string> Memo { get; }
         QBValue<double> Amount { get; }
         QBRef PayeeEntityRef { get; }
-        QBRef APAccountRef { get; }
         QBRef CreditCardAccountRef { get; }
-        QBList<AppliedToTxnRet> AppliedToTxnRetList { get; }
     }
 
     public interface ITransferRet
@@ -157,7 +151,6 @@ namespace QBFC13Lib
         public QBRef AccountRef { get { return Xv.Ref(e, "AccountRef"); } }
         public QBRef PayeeEntityRef { get { return Xv.Ref(e, "PayeeEntityRef"); } }
         public QBRef APAccountRef { get { return Xv.Ref(e, "APAccountRef"); } }
-        public QBRef BankAccountRef { get { return Xv.Ref(e, "BankAccountRef"); } }
         public QBRef CreditCardAccountRef { get { return Xv.Ref(e, "CreditCardAccountRef"); } }
         public QBRef TransferFromAccountRef { get { return Xv.Ref(e, "TransferFromAccountRef"); } }
         public QBRef TransferToAccountRef { get { return Xv.Ref(e, "TransferToAccountRef"); } }
@@ -179,8 +172,6 @@ namespace QBFC13Lib
     internal class Response : IResponse
     {
         public int StatusCode { get; }
-        public string StatusSeverity { get; }
-        public string StatusMessage { get; }
         public object Detail { get; }
         public QBValue<ENResponseType> Type { get; }
         internal readonly XElement Xml;
@@ -188,8 +179,6 @@ namespace QBFC13Lib
         internal Response(int requestId, string kind, int code, string severity, string message, List<XElement> rets)
         {
             StatusCode = code;
-            StatusSeverity = severity;
-            StatusMessage = message;
             Type = new QBValue<ENResponseType>((ENResponseType)Enum.Parse(typeof(ENResponseType), "rt" + kind + "QueryRs"));
             if (rets != null) Detail = new RetList(rets);
             Xml = new XElement(kind + "QueryRs", new XAttribute("requestID", requestId), new XAttribute("statusCode", code),
@@ -203,7 +192,6 @@ namespace QBFC13Lib
         private readonly List<Response> responses;
         internal MsgSetResponse(List<Response> responses) { this.responses = responses; }
         public IResponseList ResponseList { get { return this; } }
-        public int Count { get { return responses.Count; } }
         public IResponse GetAt(int index) { return responses[index]; }
 
         public string ToXMLString()
