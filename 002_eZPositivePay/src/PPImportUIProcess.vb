@@ -156,7 +156,7 @@ Public Module PPImportUIProcess
             provider.GetChecks(AcctTransactions, account, startDate, GEndDate)
             provider.GetBillPayChecks(AcctTransactions, account, startDate, GEndDate)
         Finally
-            provider.Disconnect()
+            provider.Dispose()
         End Try
 
         For i As Integer = first To AcctTransactions.Count - 1
@@ -375,7 +375,7 @@ Public Module PPImportUIProcess
     Private Sub OpenInBrowser(url As String)
         Logger.log.Info("Opening " & url)
         Try
-            Process.Start(url)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", url) Else Process.Start(url)
         Catch ex As Exception
             Logger.log.Error("No browser opened " & url, ex)
         End Try

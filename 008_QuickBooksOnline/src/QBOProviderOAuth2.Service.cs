@@ -46,9 +46,13 @@ namespace QuickBooksOnline
 
         /// <summary>
         /// Opens the sign-in address in the user's browser. It must not wait for the sign-in: the
-        /// browser is sent back to a listener of this program when the user has approved.
+        /// browser is sent back to a listener of this program when the user has approved. Mono hands
+        /// an address to no browser, so on Unix it goes to xdg-open.
         /// </summary>
-        public static Action<string> OpenBrowser = url => Process.Start(url);
+        public static Action<string> OpenBrowser = url =>
+        {
+            if (Environment.OSVersion.Platform == PlatformID.Unix) Process.Start("xdg-open", url); else Process.Start(url);
+        };
 
         /// <summary>How long the sign-in waits for the browser to come back.</summary>
         public static TimeSpan SignInTimeout = TimeSpan.FromMinutes(5);
@@ -112,15 +116,15 @@ namespace QuickBooksOnline
         #endregion
 
         #region Token files
-        // {folder}\QboOAuth2-{id}.config (plain) or {folder}\eQBOToken-{id}.config (encrypted with the
-        // software key); the folder is TokenLocation, or "Example Vendor" under the user's application data.
-        private static string TokenFile(int configId, bool encrypted)
+        // {folder}\eQBOToken-{id}.config, plain or encrypted with the software key, as HasTokenFile finds it;
+        // the folder is TokenLocation, or "Example Vendor" under the user's application data.
+        private static string TokenFile(int configId)
         {
             string folder = TokenLocation;
             if (string.IsNullOrEmpty(folder))
                 folder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Example Vendor";
             Directory.CreateDirectory(folder);
-            return string.Format(encrypted ? "{0}\\eQBOToken-{1}.config" : "{0}\\QboOAuth2-{1}.config", folder, configId);
+            return string.Format("{0}\\eQBOToken-{1}.config", folder, configId);
         }
 
         private static DataTable TokenTable()
@@ -147,7 +151,7 @@ namespace QuickBooksOnline
         // caller goes on to a new sign-in.
         private static void ReadTokenFile(int configId, bool encrypted, ref string realmId, ref string refreshToken)
         {
-            string file = TokenFile(configId, encrypted);
+            string file = TokenFile(configId);
             if (!File.Exists(file))
                 return;
             try
@@ -173,7 +177,7 @@ namespace QuickBooksOnline
         {
             DataTable table = TokenTable();
             table.Rows.Add(realmId, refreshToken);
-            string file = TokenFile(configId, encrypted);
+            string file = TokenFile(configId);
             if (encrypted)
                 CommonFunctions.WriteDataTableToFileAES(table, file, SoftwareKey);
             else

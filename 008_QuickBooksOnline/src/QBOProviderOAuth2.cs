@@ -662,10 +662,7 @@ namespace QuickBooksOnline
                 // Destroy the OAUth Tokens
                 if (string.IsNullOrEmpty(TokenLocation))
                 {
-                    // Without a TokenLocation, the name used here is QboOAuth2-{id}.config.
-                    // HasTokenFile and DeleteTokenFile look for eQBOToken-{id}.config in that same
-                    // folder.
-                    fileName = string.Format(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Example Vendor\\QboOAuth2-{0}.config", GConfigId.ToString());
+                    fileName = string.Format(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Example Vendor\\eQBOToken-{0}.config", GConfigId.ToString());
                 }
                 else
                 {

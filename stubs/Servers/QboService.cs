@@ -20,6 +20,7 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Web;
 using System.Xml.Linq;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
 namespace StubServers
@@ -32,7 +33,9 @@ namespace StubServers
         private static XElement company;
         private static string companyFile;
         private static readonly Dictionary<string, Grant> codes = new Dictionary<string, Grant>();
-        private static readonly Dictionary<string, Grant> refreshTokens = new Dictionary<string, Grant>();
+        // Refresh tokens outlive the stand-in's process, as the service's do: they are kept in the data folder.
+        private static Dictionary<string, Grant> refreshTokens;
+        private static string TokensFile => Path.Combine(Server.DataFolder, "qbo-tokens.json");
         private static readonly Dictionary<string, Grant> accessTokens = new Dictionary<string, Grant>();
 
         // One authorization (a sign-in) of a client for a company; its codes and tokens share its Id.
@@ -46,7 +49,10 @@ namespace StubServers
             Server.Routes["/oauth2/v1/tokens/bearer"] = Token;
             Server.Routes["/oauth2/v1/tokens/revoke"] = Revoke;
             Server.Routes["/v3/company/"] = Api;
+            refreshTokens = File.Exists(TokensFile) ? JsonConvert.DeserializeObject<Dictionary<string, Grant>>(File.ReadAllText(TokensFile)) : new Dictionary<string, Grant>();
         }
+
+        private static void SaveRefreshTokens() => File.WriteAllText(TokensFile, JsonConvert.SerializeObject(refreshTokens));
 
         private static XElement Company
         {
@@ -161,6 +167,7 @@ namespace StubServers
                 if (grant == null) { OAuthError(context, 400, "invalid_grant"); return; }
                 string refresh = NewToken(), access = NewToken();
                 refreshTokens[refresh] = new Grant { Id = grant.Id, ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddDays(100) };
+                SaveRefreshTokens();
                 accessTokens[access] = new Grant { Id = grant.Id, ClientId = clientId, RealmId = grant.RealmId, Expires = DateTime.UtcNow.AddHours(1) };
                 var reply = new JObject
                 {
@@ -192,6 +199,7 @@ namespace StubServers
                 foreach (var store in new[] { refreshTokens, accessTokens })
                     foreach (var key in store.Where(p => p.Value.Id == grant.Id).Select(p => p.Key).ToList())
                         store.Remove(key);
+                SaveRefreshTokens();
             }
             Server.Reply(context, 200, "application/json", "{}");
         }

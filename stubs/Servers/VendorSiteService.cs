@@ -1,6 +1,7 @@
 // Stand-in for the vendor's site under /appcore/: the registration and activation pages that the program's
 // registration window opens, the demo and purchase pages, the connection-error and update pages, and the
-// JSON services behind them (business registration, key validation, subscription status). It registers
+// JSON services behind them (business registration, key validation, subscription status); and the site's
+// home page (/) and help pages (/cs/{product}/Help.aspx) that the program's Help menu opens. It registers
 // businesses in its data file (data/vendorsite.json). It is a licence and billing stand-in: it issues no
 // key, refuses every key and subscription, and the shop takes no payment (every order stays unpaid).
 using System;
@@ -57,6 +58,8 @@ namespace StubServers
         public static void Register()
         {
             Server.Routes[Prefix] = Handle;
+            Server.Routes["/cs/"] = Help;
+            Server.Routes["/"] = Home;
         }
 
         private static string DataFile => Path.Combine(Server.DataFolder, "vendorsite.json");
@@ -92,10 +95,28 @@ namespace StubServers
                     case "api/subscriptionstatus": ApiSubscriptionStatus(context); return;
                 }
             }
-            Server.Reply(context, 404, "text/plain", "Not found: " + context.Request.Url.AbsolutePath);
+            NotFound(context);
         }
 
+        private static void NotFound(HttpListenerContext context) => Server.Reply(context, 404, "text/plain", "Not found: " + context.Request.Url.AbsolutePath);
+
         // ---- pages ----
+
+        // The help page of a product: /cs/{product}/Help.aspx?topic=...&section=...
+        private static void Help(HttpListenerContext context)
+        {
+            string[] path = context.Request.Url.AbsolutePath.Trim('/').Split('/');
+            if (path.Length != 3 || !path[2].Equals("Help.aspx", StringComparison.OrdinalIgnoreCase)) { NotFound(context); return; }
+            var f = Server.Form(context);
+            Html(context, "Help", "<h2>" + H(path[1]) + " help</h2><p>Topic: " + H(f["topic"]) + "</p><p>Section: " + H(f["section"]) + "</p>");
+        }
+
+        // The home page: links to the registration and the shop.
+        private static void Home(HttpListenerContext context)
+        {
+            if (context.Request.Url.AbsolutePath != "/") { NotFound(context); return; }
+            Html(context, "Home", "<h2>Home</h2><ul><li><a href=\"" + Prefix + "Registration\">Registration</a></li><li><a href=\"" + Prefix + "Purchase\">Shop</a></li></ul>");
+        }
 
         private static void RegistrationForm(HttpListenerContext context, System.Collections.Specialized.NameValueCollection f, string error)
         {
