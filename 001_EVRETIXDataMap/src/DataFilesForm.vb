@@ -50,4 +50,11 @@ Public Class DataFilesForm
         End If
         Logger.log.Debug("Exit:" + MethodBase.GetCurrentMethod.Name)
     End Sub
+
+    Private Sub SaveBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveBtn.Click
+        Logger.log.Debug("Enter:" + MethodBase.GetCurrentMethod.Name)
+        p_DataMap.SaveDataMapFile()
+        Me.Hide()
+        Logger.log.Debug("Exit:" + MethodBase.GetCurrentMethod.Name)
+    End Sub
 End Class

@@ -25,6 +25,17 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub TheFilesFormsSaveWritesAChangedDescriptionAndCloses()
+        Using form As New DataFilesForm(_mapper)
+            form.Show()
+            form.DGV_MappingFiles.Rows(0).Cells("Description").Value = "Fuel and rent"
+            form.SaveBtn.PerformClick()
+            Assert.False(form.Visible)
+        End Using
+        Assert.Contains("Fuel and rent", File.ReadAllText(Path.Combine(_folder, "DMGroups.xml")))
+    End Sub
+
+    <Fact>
     Public Sub TheRuleGridEditsPayeesAndAccountsWithTheCombos()
         Dim tables As New CommonTables
         Using form As New DataMapperForm(_mapper, True, True, True, True, tables.ComboDisplay, tables.Accounts, tables.Classes, tables.Customers)
