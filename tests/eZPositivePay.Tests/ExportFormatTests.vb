@@ -33,18 +33,11 @@ Public Class ExportFormatTests
     End Sub
 
     Private Sub AddAccount(id As Integer, name As String, number As String, format As String, extension As String)
-        Dim row = CType(_prefs.NewRow(), CommonTables.PositivePayPreferencesRow)
+        TestProgram.AddAccount(_prefs, name, number, format, "", "")
+        Dim row = _prefs(_prefs.Count - 1)
         row.Id = id
-        row.Name = name
-        row.AccountNumber = number
-        row.RoutingNumber = "021000021"
-        row.CompanyName = "Made Company"
-        row.ExportFormat = format
-        row.FilePrefix = "PP-" & name
         row.FileExtension = extension
-        row.EndPoint = "Folder"
         row.UseExportDateForVoid = "No"
-        _prefs.Rows.Add(row)
     End Sub
 
     Private Sub AddCheck(account As Integer, number As String, payee As String, amount As Decimal, day As Date)
