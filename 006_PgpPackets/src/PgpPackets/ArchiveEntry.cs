@@ -109,7 +109,7 @@ namespace PgpPackets
 
         public long GetDataLength()
         {
-            if (compressedSize != -1L)
+            if (dataLength != -1L || compressedSize != -1L)
                 return dataLength;
             if (new FileHandle(fullPath).u())
                 return new FileHandle(fullPath).h();
