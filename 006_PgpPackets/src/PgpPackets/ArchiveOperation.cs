@@ -258,6 +258,7 @@ namespace PgpPackets
 			// reported here, before any entry data is read. This can leave an empty file behind.
 			if (doWrite && !force)
 			{
+				CreateOutputDirectories(fileV[0]);
 				// attempt to actually open it for writing
 				try
 				{
