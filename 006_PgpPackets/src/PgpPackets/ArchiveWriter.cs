@@ -83,7 +83,10 @@ namespace PgpPackets
             {
                 OperationState = 1;
                 if (this.compressedStream != null)
+                {
                     this.compressedStream.IY();
+                    this.compressedStream = null;
+                }
             }
         }
 
@@ -148,7 +151,13 @@ namespace PgpPackets
 
         public void WriteBytes(byte[] buffer, int offset, int length)
         {
-            this.ReportProgress(buffer, length, ArchiveName, BytesProcessed);
+            byte[] data = buffer;
+            if (offset != 0)
+            {
+                data = new byte[length];
+                Array.Copy(buffer, offset, data, 0, length);
+            }
+            this.ReportProgress(data, length, ArchiveName, BytesProcessed);
         }
 
         private void ExtractCurrentEntry()
