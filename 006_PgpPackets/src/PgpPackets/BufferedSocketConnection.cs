@@ -177,7 +177,16 @@ namespace PgpPackets {
 				{
 					// Grows to value + 1 for the same reserved slot. The array is only ever
 					// enlarged, never shrunk.
-					receiveBuffer = new byte[value + 1];
+					byte[] grown = new byte[value + 1];
+					int used = this.WrapIndex(writePos, -readStart);
+					int scanned = this.WrapIndex(scanPos, -readStart);
+					CopyFromRing(grown, used);
+					receiveBuffer = grown;
+					readStart = 0;
+					scanPos = scanned;
+					writePos = used;
+					if (directBuffer != null)
+						directBuffer = new byte[grown.Length];
 				}
 				bufferSize = value;
 				if (readEnabled)
