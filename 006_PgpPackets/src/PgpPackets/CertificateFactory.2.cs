@@ -390,7 +390,8 @@ namespace PgpPackets
             if (pubkey.ur() == 1)
             {
                 System.Security.Cryptography.RSAParameters publicPara = (System.Security.Cryptography.RSAParameters)ExtractKey(pubkey);
-                return CryptoHelper.S(publicPara, data, cert, HashNameFromRsaOid(signOid));
+                ByteBuffer sig = new ByteBuffer(data, 1, data.Length - 1); // skip the leading unused-bits byte
+                return CryptoHelper.S(publicPara, sig.t(), cert, HashNameFromRsaOid(signOid));
             }
             if (pubkey.ur() == 2)
             {
