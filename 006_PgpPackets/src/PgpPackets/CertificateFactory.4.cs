@@ -363,12 +363,20 @@ internal sealed partial class CertificateFactory {
         string ext_oid = exts.v(0);
 
         Asn1Builder v = exts.K(1);
+        Asn1Builder crit = null;
+        try {
+          crit = v;
+          v = exts.K(2);
+        } catch (Exception) {
+          crit = null;
+        }
 
         Extension item = new Extension();
 
         item.ExtensionId.C = ext_oid;
         item.ExtensionValue.s = v.arq;
-        item.Critical.M = false;
+        item.Critical.M = crit != null;
+        if (crit != null) item.Critical.s = crit.arq;
 
         attribs_new.r(item);
         j++;
