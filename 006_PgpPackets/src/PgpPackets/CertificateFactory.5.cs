@@ -254,10 +254,10 @@ message = "Error decoding key: Password was incorrect.";
 throw new PgpException(280, message);
 }
 } else {
-if (StringUtil.G(keyType, "ssh-ed25519")) {
+if (StringUtil.G(keyType, "ssh-ed25519") || StringUtil.G(keyType, "ssh-ed448")) {
 key.KeyFormat = 4;
 // Throughout this file, AlgorithmId 3 is used for Ed25519 and 4 for Ed448.
-key.EdParams.AlgorithmId = 3;
+key.EdParams.AlgorithmId = StringUtil.G(keyType, "ssh-ed448") ? 4 : 3;
 key.EdParams.PublicKey = reader.W();
 // A public key blob carries no private part.
 key.EdParams.PrivateKey = null;
@@ -295,8 +295,9 @@ rounds = reader.r();
 }
 reader.r();
 reader.r();
-// This runs for every kdf, including "none" with an empty salt and zero rounds. The 32-byte key
-// and 16-byte IV buffers match an AES-256 key and one AES block.
+// This runs for every kdf, including "none" with an empty salt and zero rounds. The key buffer
+// matches the AES key size of the cipher and the 16-byte IV buffer matches one AES block.
+if (cipherName.StartsWith("aes128")) cipherKey = new byte[16];
 CertificateKeyStore.DeriveBcryptKey(password, kdfName, kdfSalt, rounds, cipherKey, cipherIv);
 publicKeyType = reader.i();
 if (StringUtil.G(publicKeyType, "ssh-rsa")) {

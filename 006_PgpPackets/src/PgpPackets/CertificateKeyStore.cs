@@ -347,8 +347,8 @@ namespace PgpPackets {
 		internal static void DeriveBcryptKey(string password, string kdfName, byte[] salt, int rounds, byte[] key, byte[] iv) {
 			if (zt) throw new CryptographicException("OpenSSH formatted keys are not supported in FIPS compliance mode.");
 			if (StringUtil.G(kdfName, "bcrypt")) {
-				byte[] output = new byte[32 + 16], block = new byte[32], temp = new byte[32];
-				int remaining = 32 + 16, stride = (remaining + 32 - 1) / 32;
+				byte[] output = new byte[key.Length + iv.Length], block = new byte[32], temp = new byte[32];
+				int remaining = key.Length + iv.Length, stride = (remaining + 32 - 1) / 32;
 				int chunk = (remaining + stride - 1) / stride;
 				int outputLength = remaining;
 				HashAlgorithm hash = CryptoHelper.v("sha512");
@@ -390,7 +390,7 @@ namespace PgpPackets {
 					remaining -= taken;
 				}
 				Array.Copy(output, 0, key, 0, key.Length);
-				Array.Copy(output, 32, iv, 0, iv.Length);
+				Array.Copy(output, key.Length, iv, 0, iv.Length);
 			}
 		}
 		private static KeyBuilderBase ParseOpenSshKey(byte[] data, string password, string passphrase) {
