@@ -418,7 +418,7 @@ namespace PgpPackets
                 throw new PgpException("Unsupported ECPoint format.");
             }
             EcPoint pok = new EcPoint(new BigNumber(1, x), new BigNumber(1, y));
-            BigNumber bi0 = new BigNumber(1, asn0.eY());
+            BigNumber bi0 = new BigNumber(1, asn.eY());
 
             // The ECCurve cofactor is optional in the case of NIST curves
             int cofactor = 1;
