@@ -627,6 +627,8 @@ namespace PgpPackets {
                             }
                         }
                     }
+                    if (issuer == null)
+                        continue;
                     if (issuer != null && !CertificateFactory.VerifyRawSignature(crl.Signature, crl.RawContent, crl.EncryptionOid, issuer)) {
                         throw new PgpException(280, "Server CRL cert signature mismatched.");
                     }
