@@ -699,6 +699,7 @@ internal sealed partial class CertificateFactory  {
       }
 
       CryptoHelper.P(cipher, System.Security.Cryptography.CipherMode.CBC);
+      CryptoHelper.f(cipher, System.Security.Cryptography.PaddingMode.None);
 
       // The first 32 bytes is the key, the next 16 is the IV.
       try {
