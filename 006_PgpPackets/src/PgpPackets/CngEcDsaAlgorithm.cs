@@ -1787,7 +1787,7 @@ namespace PgpPackets
                 FieldElement original = new FieldElement();
                 FieldElement.f(ref original, d);
 
-                for (int i = 2; i < curve.jc; i++)
+                for (int i = 2; i <= curve.jc; i++)
                 {
                     FieldElement.D(d, original, d);
                 }
