@@ -37,7 +37,7 @@ namespace PgpPackets {
     /// </summary>
     public void TryWriteBlock(byte[] data, int offset, int count) {
 	  try {
-		pipeline.L(data, count);
+		pipeline.IX(data, offset, count);
 	  }
 	  catch(IOException) { }
 	}
