@@ -61,6 +61,8 @@ namespace PgpPackets {
         element = new QM(); break;
       case 0x07: // iPAddress
         element = new Asn1Primitive(); break;
+      default:
+        throw new PgpException(446, "Error decoding.");
       }
       // The tag is rebuilt as a context tag from the low four bits, for example 0x82 for a DNS
       // name.
