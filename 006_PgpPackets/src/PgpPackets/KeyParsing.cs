@@ -75,7 +75,7 @@ internal sealed class CertificateStore {
           candidates.Add((object)null);
         }
         if(entry.Pkcs11Store != null) {
-          candidates.Add((object)entry.Pkcs11Store.Pkcs11Certificate);
+          candidates.Add((object)(entry.Pkcs11Store.Pkcs11Certificate == null ? null : entry.Pkcs11Store.Pkcs11Certificate.Structure));
         }
       }
       // This index is later read back through GetCurrentEntry as an entry index.
@@ -623,8 +623,8 @@ internal sealed class CertificateChain {
         break;
       }
     }
-    d = (CertificateChoice)ordered.W(0);
-    // Then, from the new front, walks toward the root by looking for the issuer of the last
+    d = (CertificateChoice)ordered.W(ordered.r() - 1);
+    // Then, from the back, walks toward the root by looking for the issuer of the last
     // certificate added. Certificates that link to neither end are dropped.
     while(true) {
       CertificateChoice current2 = FindLinkedCertificate(d, certificates, false);
@@ -648,13 +648,13 @@ internal sealed class CertificateChain {
   /// self-signed chains.
   /// </summary>
   private CertificateChoice FindLinkedCertificate(CertificateChoice certificate, PacketList candidates, bool searchSubordinate) {
-    string issuer = CertificateFactory.ToDistinguishedName(certificate.CertificateValue.p.ass.o);
-    string subject = CertificateFactory.ToDistinguishedName(certificate.CertificateValue.p.Y.o);
+    string issuer = CertificateFactory.ToDistinguishedName(certificate.CertificateValue.p.Y.o);
+    string subject = CertificateFactory.ToDistinguishedName(certificate.CertificateValue.p.ass.o);
     int r;
     if(searchSubordinate) {
       for(r = 0; r < candidates.r(); r++) {
         CertificateChoice current = (CertificateChoice)candidates.W(r);
-        string current2 = CertificateFactory.ToDistinguishedName(current.CertificateValue.p.ass.o);
+        string current2 = CertificateFactory.ToDistinguishedName(current.CertificateValue.p.Y.o);
         if(subject.Equals(current2)) {
           candidates.n(r);
           return current;
@@ -664,7 +664,7 @@ internal sealed class CertificateChain {
     else {
       for(r = 0; r < candidates.r(); r++) {
         CertificateChoice current3 = (CertificateChoice)candidates.W(r);
-        string current4 = CertificateFactory.ToDistinguishedName(current3.CertificateValue.p.Y.o);
+        string current4 = CertificateFactory.ToDistinguishedName(current3.CertificateValue.p.ass.o);
         if(issuer.Equals(current4)) {
           candidates.n(r);
           return current3;
