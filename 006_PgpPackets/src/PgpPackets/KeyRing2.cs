@@ -828,9 +828,9 @@ namespace PgpPackets {
 				primaryUserId.W (entry.GetKeyString());
 			} else {
 				TransferableKey primary=null;
-				// The scan starts at index 1, so with two or more user IDs the first is never
-				// picked as primary. It still appears among the others.
-				for(int i=1;i<userIds.r();i++) {
+				// The scan starts at index 0, so every user ID may be picked as primary. The one
+				// picked is left out of the others.
+				for(int i=0;i<userIds.r();i++) {
 					entry=(TransferableKey)userIds.W (i);
 					if(primary==null||entry.IsNewerThanOther (primary)) {
 						primary=entry;
