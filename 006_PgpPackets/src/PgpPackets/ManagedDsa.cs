@@ -90,7 +90,7 @@ namespace PgpPackets {
                     byte[] random = CryptoHelper.n(size);
                     k = new BigNumber(1, random);
                 } while (k.Equals(BigNumber.wp) || k.uh(this.primeQ) >= 0);
-                BigNumber h = new BigNumber(1, hash);
+                BigNumber h = new BigNumber(1, TruncateHash(hash, this.primeQ.a()));
                 // Step 2
                 r = generatorG.K(k, primeP).w(this.primeQ);
                 // Step 3
@@ -259,8 +259,9 @@ namespace PgpPackets {
                 throw new System.ArgumentNullException("rgbSignature");
             if (generatorG == null)
                 throw new CryptographicException("DSA parameters not set.");
-            // The raw format needs at least hash.Length bytes for r plus at least one byte for s.
-            if (signature.Length < hash.Length)
+            int qLength = (this.primeQ.a() + 7) / 8;
+            // The raw format needs at least qLength bytes for r plus at least one byte for s.
+            if (signature.Length < qLength)
                 return false;
 
             byte[] rBytes = null;
@@ -283,14 +284,14 @@ namespace PgpPackets {
                 if (totalLength != sBytes.Length + rBytes.Length + 4) return false;
             }
             else {
-                // The raw form is split using the hash length, not the length of q. A 20-byte hash
+                // The raw form is split using the byte length of q. A 20-byte q
                 // with a 40-byte signature gives r and s of 20 bytes each.
-                rBytes = new byte[hash.Length];
-                Array.Copy(signature, 0, rBytes, 0, hash.Length);
-                int sLength = signature.Length - hash.Length;
+                rBytes = new byte[qLength];
+                Array.Copy(signature, 0, rBytes, 0, qLength);
+                int sLength = signature.Length - qLength;
                 if (sLength <= 0) return false;
                 sBytes = new byte[sLength];
-                Array.Copy(signature, hash.Length, sBytes, 0, signature.Length - hash.Length);
+                Array.Copy(signature, qLength, sBytes, 0, signature.Length - qLength);
             }
 
             BigNumber r = new BigNumber(1, rBytes);
@@ -301,7 +302,7 @@ namespace PgpPackets {
                 return false;
             if (BigNumber.wp.uh(s) >= 0 || this.primeQ.uh(s) <= 0)
                 return false;
-            BigNumber h = new BigNumber(1, hash);
+            BigNumber h = new BigNumber(1, TruncateHash(hash, this.primeQ.a()));
             BigNumber w = s.C(this.primeQ);
             BigNumber u1 = h.S(w).w(this.primeQ);
             BigNumber u2 = r.S(w).w(this.primeQ);
@@ -355,6 +356,23 @@ namespace PgpPackets {
             if (data[pos++] != 0x02)
                 return false;
             return pos + (data[pos] & 0xff) < data.Length;
+        }
+
+        // Keeps the leftmost qBits bits of the hash when it is longer than q.
+        private static byte[] TruncateHash(byte[] hash, int qBits) {
+            if (hash.Length * 8 <= qBits)
+                return hash;
+            int len = (qBits + 7) / 8;
+            byte[] t = new byte[len];
+            Array.Copy(hash, 0, t, 0, len);
+            int shift = len * 8 - qBits;
+            if (shift > 0) {
+                for (int i = len - 1; i >= 0; i--) {
+                    int high = i > 0 ? (t[i - 1] << (8 - shift)) : 0;
+                    t[i] = (byte)(((t[i] & 0xff) >> shift) | high);
+                }
+            }
+            return t;
         }
 
         private static BigNumber Two = BigNumber.L(2L);
