@@ -516,7 +516,7 @@ namespace PgpPackets
 				ab = 48;
 				while (ab < 58)
 				 {
-					charClasses[ab] |= 0x02;
+					charClasses[ab] = (Byte)(k ? charClasses[ab] | 0x02 : charClasses[ab] & 0xFD);
 					ab++;
 				}
 				
@@ -1617,6 +1617,7 @@ namespace PgpPackets
 							if (nameEnd > nameStart)
 								attributeValue.II(this.GetBufferSlice(nameStart, nameEnd));
 							attributeValue.II(text);
+							nameStart = entityEnd;
 							state = 7;
 							// An unterminated entity leaves its terminator to be read again as
 							// part of the unquoted value. A ';' is consumed, and the value resumes
@@ -2270,6 +2271,13 @@ namespace PgpPackets
 						
 						if (ab == '&')
 						 {
+							if (!attributeHasEntities)
+							 {
+								attributeHasEntities = true;
+								attributeValue.t(0);
+							}
+							 
+							nameEnd = position - 1;
 							state = 15;
 							entityStart = position;
 							continue;
