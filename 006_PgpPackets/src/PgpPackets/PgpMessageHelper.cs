@@ -275,7 +275,7 @@ internal sealed class PgpMessageHelper
             }
             else
             {
-                flag = ArmorUtil.EC(data[0]);
+                flag = data.Length == 0 || ArmorUtil.EC(data[0]);
                 if (!flag)
                 {
                     packetTag = ArmorUtil.En(data[0]);
