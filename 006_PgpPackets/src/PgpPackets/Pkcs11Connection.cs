@@ -146,6 +146,7 @@ namespace PgpPackets
 		/// </summary>
 		public void ResetState()
 		{
+			SetPolling(false);
 			cInitialize = null;
 			cGetSlotList = null;
 			cGetSlotInfo = null;
@@ -180,7 +181,6 @@ namespace PgpPackets
 			outputData = ClientConstants.zh;
 			keyId = ClientConstants.zh;
 			objectIndex = -1;
-			SetPolling(false);
 			// cCloseSession was already set to null above, so this check is always true and the
 			// session handle is dropped without calling C_CloseSession.
 			bool ab = !(sessionHandle != IntPtr.Zero) || cCloseSession == null;
@@ -269,7 +269,11 @@ namespace PgpPackets
 			// logged in, and that counts as success here.
 			ac = ab == 0 || ab == 256;
 			if (!ac)
+			{
+				cCloseSession(sessionHandle);
+				sessionHandle = IntPtr.Zero;
 				CheckResult(ab, "C_Login");
+			}
 			loggedIn = true;
 			// The PIN is kept so that BuildTokenInfo can pass it on to the exported token text.
 			// ClearSession blanks it again.
@@ -308,6 +312,7 @@ namespace PgpPackets
 			ab = new uint[ad];
 			ac = cGetSlotList(true, ab, ref d);
 			CheckResult(ac, "C_GetSlotList");
+			ad = (int)(IntPtr)d;
 			// Both calls must succeed before this check, and a zero count means no usable slot.
 			bool ae = ad > 0;
 			if (!ae)
@@ -394,15 +399,14 @@ namespace PgpPackets
 				array3[1] = ac;
 				array = array3;
 				ulong[] ad = this.FindObjects(array);
-				// Reads CKA_CLASS, CKA_KEY_TYPE (256), CKA_ID (258), CKA_LABEL (3) and CKA_VALUE
-				// (17). The indexes below depend on this order.
+				// Reads CKA_CLASS, CKA_KEY_TYPE (256), CKA_ID (258) and CKA_LABEL (3). The indexes
+				// below depend on this order.
 				int[] attribTypes = new int[]
 				{
 					0,
 					256,
 					258,
-					3,
-					17
+					3
 				};
 				for (int i = 0; i < ad.Length; i++)
 				{
@@ -416,8 +420,23 @@ namespace PgpPackets
 						Marshal.Copy(array4[2].valuePointer, at, 0, array4[2].valueLength);
 						byte[] au = new byte[array4[3].valueLength];
 						Marshal.Copy(array4[3].valuePointer, au, 0, array4[3].valueLength);
-						byte[] ay = new byte[array4[4].valueLength];
-						Marshal.Copy(array4[4].valuePointer, ay, 0, ay.Length);
+						// CKA_VALUE (17) is read on its own; a sensitive value is left empty.
+						byte[] ay = new byte[0];
+						Attribute[] array7 = null;
+						try
+						{
+							array7 = GetAttributes(ad[i], new int[] { 17 });
+							ay = new byte[array7[0].valueLength];
+							Marshal.Copy(array7[0].valuePointer, ay, 0, ay.Length);
+						}
+						catch (PgpException)
+						{
+						}
+						finally
+						{
+							if (array7 != null)
+								FreeAttributes(array7);
+						}
 						// Secret keys are only reported to the listener and never added to
 						// objects, so their index is -1.
 						NotifyKeyData(at, StringUtil.Dn(au), ay, "SecretKey", aq, -1);
@@ -773,6 +792,7 @@ namespace PgpPackets
 				// until a working library is set. The module is freed here because ResetState only
 				// frees a handle it still holds.
 				dllPath = "";
+				cFinalize = null;
 				if (libraryHandle != IntPtr.Zero)
 				{
 					FreeLibrary(libraryHandle);
@@ -1350,6 +1370,7 @@ namespace PgpPackets
 			public IntPtr totalPublicMemory;
 			public IntPtr freePublicMemory;
 			public IntPtr totalPrivateMemory;
+			public IntPtr freePrivateMemory;
 			public Version2 hardwareVersion;
 			public Version2 firmwareVersion;
 			[MarshalAs(UnmanagedType.ByValArray, SizeConst = 16)]
