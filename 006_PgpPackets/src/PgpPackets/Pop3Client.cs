@@ -376,7 +376,12 @@ namespace PgpPackets {
                   } else {
                     ExecuteCommand(command);
                     if(o.StartsWith("+ ")) {
-                      ExecuteCommand(token);
+                      lock(aaa) { OnTrace(0, "********"); }
+                      C(token, "\r\n");
+                      lock(aaa) { OnTrace(1, o); }
+                      if(!o.StartsWith("+")) {
+                        throw new PgpException(171, "POP protocol error. " + o + ".");
+                      }
                     }
                   }
                   // A "+ " reply after the token carries an error challenge. An empty line is sent
@@ -986,10 +991,9 @@ namespace PgpPackets {
     }
 
     public virtual void ProcessHeader(String name, String value, String rawValue) {
-      // Continuation lines join the last stored header only while the header limit has not been
-      // passed. The <= lets a continuation of the final allowed header through, while the < below
-      // blocks new headers at the limit.
-      if(name.Length == 0 && (maxHeaders == -1 || headers.r() <= maxHeaders)) {
+      // Continuation lines join the last stored header only when that header was kept. A header
+      // dropped at the limit clears lastHeaderIndex, so its continuation lines are dropped too.
+      if(name.Length == 0 && (maxHeaders == -1 || lastHeaderIndex > -1)) {
         HeaderEntry last = (HeaderEntry)headers.m();
         rawValue = rawValue.Trim();
         // Adjacent encoded words ("...?=" then "=?...") are joined with no space so the decoded
@@ -1000,9 +1004,11 @@ namespace PgpPackets {
           last.n(value);
         }				
       } else {
-        if(maxHeaders == -1 || headers.r() < maxHeaders) {
+        if(name.Length > 0 && (maxHeaders == -1 || headers.r() < maxHeaders)) {
           headers.y(new HeaderEntry(name, value));
           lastHeaderIndex = headers.r() - 1;
+        } else {
+          lastHeaderIndex = -1;
         }
       }	
       // The raw value is remembered so the next continuation can detect an encoded-word boundary
