@@ -2692,7 +2692,7 @@ namespace PgpPackets {
 
       // Request line
       request = "CONNECT " + remoteHost + ":" + remotePort + " HTTP/1.0\r\n" + "Proxy-Authorization: " + GetAuthScheme() + " " + token + "\r\n" +
-        "Proxy-Connection: Keep-Alive\r\n" + GetUserAgentHeader() + "\r\n";
+        "Proxy-Connection: Keep-Alive\r\n" + GetUserAgentHeader();
 
       SendRawBytes(StringUtil.DQ(request.ToString()));
 
@@ -2700,6 +2700,8 @@ namespace PgpPackets {
       {
         SendRawBytes(firewallData);
       }
+
+      SendRawBytes(ClientConstants.zm);
 
       firewallState = 1;
     }
@@ -2714,7 +2716,7 @@ namespace PgpPackets {
       
       // Request line
       request = "CONNECT " + remoteHost + ":" + remotePort + " HTTP/1.0\r\nHost: " + remoteHost + ":" + remotePort + "\r\nContent-Length: 0" +
-        "\r\nProxy-Connection: Keep-Alive\r\nPragma: no-cache\r\n" + GetUserAgentHeader() + "\r\n";
+        "\r\nProxy-Connection: Keep-Alive\r\nPragma: no-cache\r\n" + GetUserAgentHeader();
 
       SendRawBytes(StringUtil.DQ(request.ToString()));
 
@@ -2722,6 +2724,8 @@ namespace PgpPackets {
       {
         SendRawBytes(firewallData);
       }
+
+      SendRawBytes(ClientConstants.zm);
 
       firewallState = 1;
     }
@@ -2747,7 +2751,8 @@ namespace PgpPackets {
 
     /// <summary>
     /// Digest proxy state machine. 1 reads the status line. 2 reads headers. 7 reads a chunk size.
-    /// 3 skips the body. 4 sends the authorized CONNECT. 5 reads the final status. 6 means the
+    /// 3 skips the body. 4 sends the authorized CONNECT. 5 reads the final status. 9 skips the
+    /// headers of a first 2xx reply. 6 means the
     /// tunnel is up. In line mode a step runs on each complete line. Once line mode is off, it runs
     /// on every block of data.
     /// </summary>
@@ -2773,7 +2778,7 @@ namespace PgpPackets {
 
             int code = int.Parse(statusCode.Trim());
             // Only 401, 407 or a 2xx reply is accepted for the first CONNECT. A 2xx means the
-            // proxy needed no authentication, so the tunnel is finished at once.
+            // proxy needed no authentication, so the tunnel is finished when its headers end.
             if (!(code == 401 || code == 407 || statusCode[0] == '2'))
             {
               ChangeConnection(false, false);
@@ -2786,12 +2791,7 @@ namespace PgpPackets {
 
             if (statusCode[0] == '2')
             {
-              firewallState = 6;
-              // The line mode and delimiter saved before the proxy exchange are restored before
-              // the tunnel-complete event, so user data is framed as the caller configured.
-              socketConnection.SetSecureFlag(savedSecureFlag);
-              socketConnection.SetDelimiter(savedDelimiter);
-              OnTunnelEstablished();
+              firewallState = 9;
             }
             else
             {
@@ -2816,6 +2816,11 @@ namespace PgpPackets {
               firewallState = 3;
               socketConnection.SetSecureFlag(false);
               socketConnection.SetDelimiter(ClientConstants.zh);
+              if (contentLength == 0)
+              {
+                firewallState = 4;
+                SendDigestAuthorization();
+              }
             }
 
             string headerName = HttpHeaderParser.K(line);
@@ -2924,6 +2929,18 @@ namespace PgpPackets {
             socketConnection.SetSecureFlag(savedSecureFlag);
             socketConnection.SetDelimiter(savedDelimiter);
             OnTunnelEstablished();
+            break;
+          case 9:
+            line = responseBuffer.P();
+            if (line.Length == 0)
+            {
+              firewallState = 6;
+              // The line mode and delimiter saved before the proxy exchange are restored before
+              // the tunnel-complete event, so user data is framed as the caller configured.
+              socketConnection.SetSecureFlag(savedSecureFlag);
+              socketConnection.SetDelimiter(savedDelimiter);
+              OnTunnelEstablished();
+            }
             break;
           case 6:
             break;
