@@ -59,6 +59,7 @@ namespace PgpPackets {
         offset = Sid.Decode(data, offset);
         if (Sid.asn == false) return offset;
       } else if (Version.r == 3) {
+        SubjectKeyIdentifier.G = 128;
         offset = SubjectKeyIdentifier.Decode(data, offset);
         if (SubjectKeyIdentifier.asn == false) return offset;
       } else {
