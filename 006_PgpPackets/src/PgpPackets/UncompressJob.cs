@@ -36,6 +36,12 @@ namespace PgpPackets
 
 		public void WriteInput(byte[] data, int offset, int count)
 		{
+			if (offset != 0)
+			{
+				byte[] slice = new byte[count];
+				Array.Copy(data, offset, slice, 0, count);
+				data = slice;
+			}
 			this.ReportProgress(data, count, ArchiveName, BytesProcessed);
 		}
 
@@ -259,6 +265,7 @@ namespace PgpPackets
 						if (!cond) reader.IY();
 					} catch (System.Exception) {
 					}
+					reader = null;
 					ThrowException(ex);
 				} finally {
 					// Runs after the state is set to 1 above, so the component always ends idle.
