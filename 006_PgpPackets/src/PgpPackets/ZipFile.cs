@@ -433,7 +433,7 @@ namespace PgpPackets {
         }
         // Seeks are explicit, so this field layout does not depend on how much the signature check
         // consumed.
-        this.Reader.K(headerOffset + 6);
+        this.Reader.K(headerOffset + 4);
         int versionMadeBy = this.ReadUInt16();
         this.Reader.K(headerOffset + 8);
         int flags = this.ReadUInt16();
@@ -832,7 +832,20 @@ namespace PgpPackets {
       throw new IOException("Method not supported");
     }
     public override long Skip(long count) {
-      return this.Inner.Skip(count);
+      if (this.CrcCalculator == null) {
+        return this.Inner.Skip(count);
+      }
+      byte[] skipBuffer = new byte[4096];
+      long skipped = 0;
+      while (skipped < count) {
+        int chunkRead = this.Inner.Read(skipBuffer, 0, (int) Math.Min(skipBuffer.Length, count - skipped));
+        if (chunkRead <= 0) {
+          break;
+        }
+        this.CrcCalculator.c(skipBuffer, 0, chunkRead);
+        skipped += chunkRead;
+      }
+      return skipped;
     }
     public override int Read(byte[] buffer, int offset, int count) {
       int read = this.Inner.Read(buffer, offset, count);
@@ -992,6 +1005,7 @@ namespace PgpPackets {
             output = new byte[this.Block.Length];
             this.Authenticator.TransformBlock(this.Block, 0, this.Block.Length, output, 0);
             this.Inner.Write(this.Block, 0, 16);
+            this.TotalBytes += 16;
             this.PendingCount = 0;
           }
           offset += fill;
@@ -1008,6 +1022,7 @@ namespace PgpPackets {
             this.Cipher.TransformData(chunk);
             this.Authenticator.TransformBlock(chunk, 0, chunk.Length, chunk, 0);
             this.Inner.Write(chunk, 0, chunk.Length);
+            this.TotalBytes += chunk.Length;
           }
           ArrayUtil.u(buffer, (offset + whole), this.Block, 0, count % 16);
           this.PendingCount = count % 16;
@@ -1034,6 +1049,7 @@ namespace PgpPackets {
           this.Cipher.TransformData(this.Block);
           this.Authenticator.TransformBlock(this.Block, 0, this.PendingCount, this.Block, 0);
           this.Inner.Write(this.Block, 0, this.PendingCount);
+          this.TotalBytes += this.PendingCount;
         }
         // An empty final block completes the HMAC. Only its first 10 bytes are written as the
         // authentication code.
