@@ -160,8 +160,10 @@ namespace PgpPackets
 					ephemeralKey.SplitSignature(ResetReadPos());
 				}
 				// The first value carries the sender's ephemeral public point; the second value is
-				// passed whole, including its leading length byte.
-				WrapSessionKey(decrypted, false, GetBytes(), privateKey, ephemeralKey, fingerprint, kdfParams);
+				// passed without its leading length byte.
+				byte[] wrappedKey = new byte[GetSecondEncryptedValueLength() - 1];
+				Array.Copy(GetBytes(), 1, wrappedKey, 0, wrappedKey.Length);
+				WrapSessionKey(decrypted, false, wrappedKey, privateKey, ephemeralKey, fingerprint, kdfParams);
 			}
 			else
 				throw new PgpException(508, "Unsupported asymmetric algorithm, should not happen!");
@@ -314,8 +316,11 @@ namespace PgpPackets
 			else if(publicKeyAlgorithm == 18)
 			{
 				ReadMpi(firstEncryptedValue);
-				// The single byte read here is the length of the wrapped key that follows.
-				CopyBody(secondEncryptedValue, ReadBytes(1));
+				// The single byte read here is the length of the wrapped key that follows; it is
+				// kept as the first byte of the second value.
+				int wrappedLength = ReadBytes(1);
+				secondEncryptedValue.T((char)wrappedLength);
+				CopyBody(secondEncryptedValue, wrappedLength);
 			}
 		}
 		/// <summary>
