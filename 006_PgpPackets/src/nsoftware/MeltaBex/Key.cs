@@ -604,7 +604,7 @@ namespace nsoftware.MeltaBex {
         public Object Clone() {
             PacketList list = new PacketList();
             for(int i = 0; i < Count; i++) {
-                list.Add(this[i].Clone());
+                list.Add(UnwrapHelper(this[i].Clone()));
             }
             return new KeyList(list, readOnly);
         }
