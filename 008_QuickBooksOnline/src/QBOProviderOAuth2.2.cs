@@ -43,7 +43,7 @@ namespace QuickBooksOnline
                     case "balance":
                         whereClause += $" Balance > '0' and ";
                         break;
-                    case "CustomerRef":
+                    case "customerref":
                         whereClause += $" CustomerRef like '{filtervalues[i]?.Replace("'", "\\'")}' and ";
                         break;
                 }
@@ -67,19 +67,19 @@ namespace QuickBooksOnline
             var startPosistion = 1;
 
             // The loop runs until the table holds as many rows as the count query reported.
-            // startPosistion is worked out on each pass but is not passed into the URL. Each pass
-            // sends the same query and adds whatever rows parse. If a pass adds no rows, dt.Count
-            // stays the same and the loop does not end.
+            // startPosistion is passed into the query, so each pass requests the rows after those
+            // already added. If a pass adds no rows, the loop ends.
             while (dt.Count < returnResultCount)
             {
                 startPosistion = dt.Count + 1;
-                string url = string.Format(BILLQUERY, _realmId, whereClause, string.Empty);
+                string url = string.Format(BILLQUERY, _realmId, whereClause, string.Empty, startPosistion);
                 Logger.log.Debug("Getting GetBills-URL:" + url);
                 // Characters that XML 1.0 does not allow are removed before parsing, because one
                 // such character would make DataSet.ReadXml throw for the whole reply.
                 string xmlResponse = new string(QboApiCall(url).ToString().Where(ch => XmlConvert.IsXmlChar(ch)).ToArray());
                 Logger.log.Debug("Getting Bills-Response:" + Environment.NewLine + xmlResponse);
                 ParseBillResponse(xmlResponse, dt);
+                if (dt.Count < startPosistion) break;
             }
 
             Logger.log.Info("Getting Bills-Returned:" + dt.Count);
@@ -99,7 +99,7 @@ namespace QuickBooksOnline
                 try
                 {
                     // A Fault reply is logged and leaves the table unchanged. In GetBills, the
-                    // caller's loop then keeps requesting, because the count never grows.
+                    // caller's loop then ends, because the count did not grow.
                     if (!ds.Tables.Contains("Fault"))
                     {
                         foreach (DataRow row in ds.Tables["Bill"].Rows)
@@ -166,7 +166,7 @@ namespace QuickBooksOnline
                     case "balance":
                         whereClause += $" Balance > '0' and ";
                         break;
-                    case "VendorRef":
+                    case "vendorref":
                         whereClause += $" VendorRef like '{filtervalues[i]?.Replace("'", "\\'")}' and ";
                         break;
                 }
@@ -191,11 +191,12 @@ namespace QuickBooksOnline
                 try
                 {
                     startPosistion = dt.Count + 1;
-                    string url = string.Format(VENDORCREDITQUERY, _realmId, whereClause, string.Empty);
+                    string url = string.Format(VENDORCREDITQUERY, _realmId, whereClause, string.Empty, startPosistion);
                     Logger.log.Debug("Getting GetVendorCredit-URL:" + url);
                     string xmlResponse = new string(QboApiCall(url).ToString().Where(ch => XmlConvert.IsXmlChar(ch)).ToArray());
                     Logger.log.Debug("Getting VendorCredits-Response:" + Environment.NewLine + xmlResponse);
                     ParseVendorCreditResponse(xmlResponse, dt);
+                    if (dt.Count < startPosistion) break;
                 }
                 catch (Exception e)
                 {

@@ -877,9 +877,9 @@ namespace QuickBooksOnline
         const string CUSTOMERCREDITQUERY = "query?query=select  * from creditmemo where {1} STARTPOSITION {3} MAXRESULTS 1000";
         const string CUSTOMERCREDITQUERYCOUNT = "query?query=select  count(*) from creditmemo where {1}";
         const string ADDCUSTOMERCREDIT = "creditmemo";
-        const string BILLQUERY = "query?query=select  * from bill where {1} STARTPOSITION 1 MAXRESULTS 1000";
+        const string BILLQUERY = "query?query=select  * from bill where {1} STARTPOSITION {3} MAXRESULTS 1000";
         const string BILLQUERYCOUNT = "query?query=select  count(*) from bill where {1}";
-        const string VENDORCREDITQUERY = "query?query=select  * from vendorcredit where {1} STARTPOSITION 1 MAXRESULTS 1000";
+        const string VENDORCREDITQUERY = "query?query=select  * from vendorcredit where {1} STARTPOSITION {3} MAXRESULTS 1000";
         const string VENDORCREDITQUERYCOUNT = "query?query=select  count(*) from vendorcredit where {1}";
         public override ComboDisplayDataTable GetLocations()
         {

@@ -181,6 +181,8 @@ namespace QuickBooksOnline.Tests
                 string.Join("|", bills.Select(b => $"{b.TxnID} {b.RefNo} {b.Amount} {b.Vendor} {b.APAccount}")));
 
             Assert.Equal(new[] { "101", "103" }, connected.Value.GetBills(new[] { "balance" }, new[] { "" }).Select(b => b.TxnID));
+            Assert.Equal(new[] { "110" }, connected.Value.GetVendorCredits(new[] { "VendorRef" }, new[] { "56" }).Select(b => b.TxnID));
+            Assert.Empty(connected.Value.GetVendorCredits(new[] { "VendorRef" }, new[] { "57" }));
         }
 
         [Fact]
