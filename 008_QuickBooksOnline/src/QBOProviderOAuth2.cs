@@ -896,8 +896,8 @@ namespace QuickBooksOnline
 
             int currentQuery = 1;
             // Same rule as GetItems: the start position is the current row count plus one, and the
-            // loop runs until the table holds the counted number of rows. A short page leaves it
-            // asking for the same start again.
+            // loop runs until the table holds the counted number of rows, or until a page adds no
+            // rows.
             while (comboDataTable.Count < returnCount)
             {
                 currentQuery = comboDataTable.Count + 1;
@@ -914,6 +914,8 @@ namespace QuickBooksOnline
                         cdisplayrow.FullName = cdisplayrow.DisplayName;
                 }
                 comboDataTable.AcceptChanges();
+                if (comboDataTable.Count < currentQuery)
+                    break;
             }
             Logger.log.Debug("Getting Locations-Returned:" + comboDataTable.Count.ToString());
             return comboDataTable;
@@ -930,8 +932,8 @@ namespace QuickBooksOnline
             Logger.log.Debug("Getting Items-Retrieving:" + returnCount.ToString());
             int currentQuery = 1;
             // Each pass starts at the row count plus one, so a page that adds no rows repeats the
-            // same start. If the service returns fewer rows than the count query promised, this
-            // loop never ends; unlike GetAccounts there is no query cap.
+            // same start. If the service returns fewer rows than the count query promised, the
+            // loop stops once a page adds no rows.
             while (comboDataTable.Count < returnCount)
             {
                 currentQuery = comboDataTable.Count + 1;
@@ -957,6 +959,8 @@ namespace QuickBooksOnline
                 }
 
                 comboDataTable.AcceptChanges();
+                if (comboDataTable.Count < currentQuery)
+                    break;
             }
             Logger.log.Debug("Getting items-Returned:" + comboDataTable.Count.ToString());
             return comboDataTable;
