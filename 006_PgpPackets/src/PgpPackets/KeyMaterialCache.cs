@@ -12,7 +12,7 @@ internal sealed class KeyMaterialCache {
 
   internal byte[] lastPassword = new byte[0];
 
-  internal bool generateSalt = false;
+  internal bool reuseSalt = false;
 
   public byte[] GetEncryptionKey() {
 	return encryptionKey;
@@ -67,15 +67,15 @@ internal sealed class KeyMaterialCache {
   }
 
 
- public void SetGenerateSalt(bool value) {
-	generateSalt = value;
+ public void SetReuseSalt(bool value) {
+	reuseSalt = value;
   }
 
   public void DeriveKeysWithSalt(byte[] password, AesKeyStrength strength) {
 	byte[] saltBytes = null;
 	// An existing salt is reused only when reuse is enabled and its length fits this strength;
 	// otherwise a fresh salt is made.
-	if(generateSalt && (salt.Length == strength.GetSaltLength())) {
+	if(reuseSalt && (salt.Length == strength.GetSaltLength())) {
 	  saltBytes = salt;
 	}
 	else {
