@@ -491,7 +491,7 @@ namespace PgpPackets
 				SetCurrentKey(keyRing.FindKey("*"));
 			}
 		}
-		private void DoCreateKey(string name, string email)
+		private void DoCreateKey(string name, string passphrase)
 		{
 			ByteBuffer2 hashAlgorithm = new ByteBuffer2();
 			LogMessage("Starting to create key");
@@ -516,7 +516,7 @@ namespace PgpPackets
 				}
 			}
 			PgpKey key = keyRing.CreateKey(name,
-						   email,
+						   passphrase,
 						   publicKeyLength,
 						   ((subkeyLength > 0) ? subkeyLength : publicKeyLength),
 						   keyUsage,

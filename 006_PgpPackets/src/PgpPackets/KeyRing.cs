@@ -348,7 +348,7 @@ namespace PgpPackets {
     public PgpKey CreateKey(String name, String password, int keyLength, int subKeyLength, int keyFlags,
                    String signatureHash, String keyEncAlgorithm, String pubKeyAlgorithm,
                    String eccAlgorithm, String subKeyAlgorithm, String subKeyCurve, int subPubKeyLength,
-                   uint validityTime, bool algMigrationSupport, bool isProtected) {
+                   uint validityTime, bool algMigrationSupport, bool allowEmptyPassword) {
 
       bool legacyRsa = false;
       ByteBuffer2 tmpData = new ByteBuffer2();
@@ -383,7 +383,7 @@ namespace PgpPackets {
         throw new PgpException(121, ArmorUtil.ER(121));
       }
 
-      if (!isProtected && ArmorUtil.EH(password)) {
+      if (!allowEmptyPassword && ArmorUtil.EH(password)) {
         throw new PgpException(122, ArmorUtil.ER(122));
       }
 
