@@ -544,8 +544,8 @@ namespace PgpPackets {
 			}
 			bool exportWhole=true;
 			if(!isSubkey) {
-				// Whole-ring export is used when the revocation was issued by one of this ring's
-				// own keys. A third-party revocation is exported alone.
+				// A revocation issued by one of this ring's own keys is exported alone; a third-party
+				// revocation is exported with the whole ring, which names the key it revokes.
 				KeyRevocation revocation=(KeyRevocation)directSignatures.W (directSignatures.r()-1);
 				exportWhole=!ContainsKey (revocation.GetKeyIdHex());
 			}

@@ -91,8 +91,9 @@ namespace PgpPackets {
 
 
     /// <summary>
-    /// The total literal header is 4 timestamp bytes plus the name-length byte at header[1].
-    /// Example: a name length of 8 gives 12 bytes.
+    /// The literal header after its format byte and the name-length byte at header[1] (the two
+    /// bytes that callers add as GetFormatVersion): the name and 4 timestamp bytes. Example: a name
+    /// length of 8 gives 12 bytes.
     /// </summary>
     public int GetHeaderLength(byte[] header) {
       return (header[1] & 0xFF) + 4;
