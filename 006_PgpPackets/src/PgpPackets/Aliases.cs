@@ -1,13 +1,6 @@
 using System;
 
 namespace PgpPackets {
-	/// <summary>Short names of ArmorConstants' constants: Q = CRLF text, Y = CRLF bytes, r = no bytes.</summary>
-	internal partial class ArmorConstants {
-		public static string Q { get { return CrLf; } }
-		public static byte[] Y { get { return CrLfBytes; } }
-		public static byte[] r { get { return EmptyBytes; } }
-	}
-
 	/// <summary>ArmorStream as a packet sink (IArmorWriter names its Flush and FinishWriting so).</summary>
 	internal sealed partial class ArmorStream {
 		public void FlushOutput() { Flush(); }

@@ -42,11 +42,11 @@ namespace PgpPackets
         private byte[] modeBytes = null;
         private byte[] extendedHeader = null;
         private ContentStream dataSource = null;
-        private byte[] compressedData = ArmorConstants.r;
+        private byte[] compressedData = ArmorConstants.EmptyBytes;
         private ContentStream compressedSource = null;
         private bool streamed = false;
         private bool readable = true;
-        private byte[] rawHeader = ArmorConstants.r;
+        private byte[] rawHeader = ArmorConstants.EmptyBytes;
 
         public ArchiveEntry(string path)
         {

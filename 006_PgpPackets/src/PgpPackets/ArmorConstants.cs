@@ -6,7 +6,7 @@ namespace PgpPackets {
 	/// <summary>
 	/// Shared character and byte constants and runtime information.
 	/// </summary>
-	internal partial class ArmorConstants {
+	internal class ArmorConstants {
 		public static char[] EmptyChars;
 		public static string CarriageReturn;
 		public static string LineFeed;

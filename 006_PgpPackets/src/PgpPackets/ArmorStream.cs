@@ -129,7 +129,7 @@ using System;
     public void ParseArmor(ByteBuffer2 buff, bool headersOnly) {
       // An empty buffer is rejected with the same error as malformed armor.
       if (!(buff.C() > 0)) {
-        throw new PgpException(101, ArmorUtil.ER(101));
+        throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
       }
       Reset();
       ByteBuffer2 Line = new ByteBuffer2();
@@ -165,7 +165,7 @@ using System;
               // characters after "=" on the armor line.
               bool ret = K.R(Decoded.r());
               if (!ret) {
-                throw new PgpException(103, ArmorUtil.ER(103));
+                throw new PgpException(103, ArmorUtil.GetErrorMessage(103));
               }
             }
             break;
@@ -175,7 +175,7 @@ using System;
       // With headersOnly, stopping in state 0 also counts as success, which lets a caller read
       // armor that has nothing but leading blank lines.
       if (!(state == 5 || headersOnly && state == 0)) {
-        throw new PgpException(101, ArmorUtil.ER(101));
+        throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
       }
       if (headersOnly) {
         // NLIdx now points just past the last consumed newline, so only the unparsed rest stays in
@@ -213,20 +213,20 @@ using System;
       // The base64 body may not end in a newline; one is added so the "=" CRC line starts on its
       // own line.
       if ('\n' != buff.Lv(buff.C() - 1)) {
-        buff.L(ArmorConstants.Q);
+        buff.L(ArmorConstants.CrLf);
       }
       buff.L("=");
       ComputeCrc(binaryData, TempBuff);
       buff.L(TempBuff.r());
-      buff.L(ArmorConstants.Q);
+      buff.L(ArmorConstants.CrLf);
       buff.L("-----END ");
       buff.L(GetArmorTitle(f));
       buff.L("-----");
-      buff.L(ArmorConstants.Q);
+      buff.L(ArmorConstants.CrLf);
     }
     
     public int IndexOfHeader(String s) {
-      if (ArmorUtil.EH(s)) return -1;
+      if (ArmorUtil.IsNullOrEmpty(s)) return -1;
       int Idx = 0;
       for(;Idx < GetHeaderCount(); ++Idx) {
         if (s.Equals(GetHeaderName(Idx))) {
@@ -256,7 +256,7 @@ using System;
         // A zero-byte read is accepted only when just headers are wanted.
         ret = (headersOnly || (InpLen >= 1));
         if (!ret) {
-          throw new PgpException(141, ArmorUtil.ER(141));
+          throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
         }
         ReportProgress(InpLen);
         // If the first byte is not taken as the start of armor, it is kept in the read buffer and
@@ -278,7 +278,7 @@ using System;
         LineLen = ReadLine(FirstByte);
         ret = LineLen >= 0;
         if (!ret) {
-          throw new PgpException(101, ArmorUtil.ER(101));
+          throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
         }
         ProcessLine(FirstByte, buff);
         FirstByte.j();
@@ -370,7 +370,7 @@ using System;
       FlushBuffer(false);
       ret = swap.C() > 0;
       if (ret) {
-        swap.L(ArmorConstants.Q);
+        swap.L(ArmorConstants.CrLf);
         WriteOutput(swap.m(), 0, swap.C());
         swap.j();
       }
@@ -380,13 +380,13 @@ using System;
       C.L("=");
       EncodeCrc(crc, M);
       C.L(M.r());
-      C.L(ArmorConstants.Q);
+      C.L(ArmorConstants.CrLf);
       C.L("-----END ");
       // A signed message ends with the signature block, so its END line says PGP SIGNATURE.
       Tmp = GetArmorTitle(armorType == 6 ? 5 : armorType);
       C.L(Tmp);
       C.L("-----");
-      C.L(ArmorConstants.Q);
+      C.L(ArmorConstants.CrLf);
       WriteOutput(C.m(), 0, C.C());
       state = 5;
     }
@@ -407,7 +407,7 @@ using System;
           if (ret) {
             FlushBuffer(Multi);
           }
-          int n = ArmorUtil.Ef(Len, 1572864 - (Multi ? lineCount : bufferedCount));
+          int n = ArmorUtil.MinInt(Len, 1572864 - (Multi ? lineCount : bufferedCount));
           ArmorUtil.w(array, i, Multi ? lineBuffer : buffer, Multi ? lineCount : bufferedCount, n);
           if (Multi) {
             lineCount += n;
@@ -498,7 +498,7 @@ using System;
       }
       ret = input == null;
       if (ret) {
-        throw new PgpException(101, ArmorUtil.ER(101));
+        throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
       }
       // Decoded data left over from the last fill goes into the buffer first. If there is a full
       // buffer's worth, only that much is moved and the rest stays in swap.
@@ -534,7 +534,7 @@ using System;
         if (!ret) {
           ret = state == 5;
           if (!ret) {
-            throw new PgpException(101, ArmorUtil.ER(101));
+            throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
           }
           break;
         }
@@ -575,7 +575,7 @@ using System;
       // The CRC is compared only after the bytes before it have been fed into the running CRC.
       ret = buff.R(CrcText.r());
       if (!ret) {
-        throw new PgpException(103, ArmorUtil.ER(103));
+        throw new PgpException(103, ArmorUtil.GetErrorMessage(103));
       }
     }
     
@@ -627,8 +627,8 @@ using System;
           if (ret)
           {
             ret = buff.i("-----BEGIN ");
-            if (!ret) throw new PgpException(101, ArmorUtil.ER(101));
-            buff.b(ArmorUtil.EJ("-----BEGIN "));
+            if (!ret) throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
+            buff.b(ArmorUtil.GetStringLength("-----BEGIN "));
             for (armorType = 0; armorType < 7; armorType++)
             {
               if (buff.i(GetArmorTitle(armorType)))
@@ -644,7 +644,7 @@ using System;
             }
             // The loop leaves armorType at 7 when no title matched.
             ret = armorType < 7;
-            if (!ret) throw new PgpException(102, ArmorUtil.ER(102));
+            if (!ret) throw new PgpException(102, ArmorUtil.GetErrorMessage(102));
             state = 1; // headers now
           }
           break;
@@ -658,7 +658,7 @@ using System;
             // malformed.
             int Idx = buff.Lc(": ");
             ret = Idx >= 0;
-            if (!ret) throw new PgpException(101, ArmorUtil.ER(101));
+            if (!ret) throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
             ByteBuffer2 H = new ByteBuffer2();
             ByteBuffer2 V = new ByteBuffer2();
             H.S(buff.r(), Idx);
@@ -669,7 +669,7 @@ using System;
               // A signed-text block allows only Hash headers. Repeated ones are joined with
               // commas.
               ret = H.R("Hash");
-              if (!ret) throw new PgpException(104, ArmorUtil.ER(104));
+              if (!ret) throw new PgpException(104, ArmorUtil.GetErrorMessage(104));
               ret = hashLines.C() > 0; // not first?
               if (ret) hashLines.L(",");
               hashLines.L(V.r());             
@@ -694,15 +694,15 @@ using System;
           break;
         case 2: // data pre-load
           ret = armorType == 6; // this mode is just for text
-          if (!ret) throw new PgpException(101, ArmorUtil.ER(101));
+          if (!ret) throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
           // A BEGIN line inside the cleartext must open the signature block, and header parsing
           // then starts again for that block.
           ret = !buff.i("-----BEGIN ");
           if (!ret) // another message in this file
           {
-            buff.b(ArmorUtil.EJ("-----BEGIN "));
+            buff.b(ArmorUtil.GetStringLength("-----BEGIN "));
             ret = buff.i(GetArmorTitle(5));
-            if (!ret) throw new PgpException(104, ArmorUtil.ER(104)); // only a signature is allowed
+            if (!ret) throw new PgpException(104, ArmorUtil.GetErrorMessage(104)); // only a signature is allowed
             armorType = 5; // we want a signature
             state = 1; // to headers again
           }
@@ -711,7 +711,7 @@ using System;
             if (!ret)
             {
               // Dash escaping is removed, which reverses EscapeLine.
-              buff.b(ArmorUtil.EJ("- "));
+              buff.b(ArmorUtil.GetStringLength("- "));
             }
             ret = !firstLine; // do we attach CRLF?
             if (!ret)
@@ -722,7 +722,7 @@ using System;
             {
               // The line break goes before each line except the first, so the text has no trailing
               // break.
-              out1.L(ArmorConstants.Q); // attach from the last line
+              out1.L(ArmorConstants.CrLf); // attach from the last line
             }
             out1.k(buff.m(), buff.C());
           }
@@ -745,10 +745,10 @@ using System;
           if (ret)
           {
             ret = buff.i("-----END ");
-            if (!ret) throw new PgpException(101, ArmorUtil.ER(101));
-            buff.b(ArmorUtil.EJ("-----END "));
+            if (!ret) throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
+            buff.b(ArmorUtil.GetStringLength("-----END "));
             ret = buff.i(GetArmorTitle(armorType));
-            if (!ret) throw new PgpException(101, ArmorUtil.ER(101));
+            if (!ret) throw new PgpException(101, ArmorUtil.GetErrorMessage(101));
             state = 5; // that should be the end...
             // firstLine goes false only when cleartext was read, so in that case the whole block
             // is reported as a signed message even though the END line belongs to the signature.
@@ -765,7 +765,7 @@ using System;
       out1.L("-----BEGIN ");
       out1.L(GetArmorTitle(Type));
       out1.L("-----");
-      out1.L(ArmorConstants.Q);
+      out1.L(ArmorConstants.CrLf);
       bool ret;
 	  ByteBuffer2 K, R;
 	  int i;
@@ -782,7 +782,7 @@ using System;
           ret = out1.Lv(out1.C() - 1) != '\n';
           if (ret)
           {
-            out1.L(ArmorConstants.Q);
+            out1.L(ArmorConstants.CrLf);
           }
         }
       }
@@ -795,16 +795,16 @@ using System;
           K.W(GetHeaderName(i));
           R.W(GetHeaderValue(i));
           // long header lines are only split when wrapping is enabled
-          while (wrapLines && (R.C() + K.C() + ArmorUtil.EJ(": ") > lineLength)) {
+          while (wrapLines && (R.C() + K.C() + ArmorUtil.GetStringLength(": ") > lineLength)) {
             out1.L(K.r());
             out1.L(": ");
-            out1.L(R.r(), lineLength - K.C() - ArmorUtil.EJ(": ")); // add just a part
+            out1.L(R.r(), lineLength - K.C() - ArmorUtil.GetStringLength(": ")); // add just a part
             ret = out1.Lv(out1.C() - 1) != '\n';
             if (ret)
             {
-              out1.L(ArmorConstants.Q);
+              out1.L(ArmorConstants.CrLf);
             };
-            R.b(lineLength - K.C() - ArmorUtil.EJ(": ")); // remove the text just printed
+            R.b(lineLength - K.C() - ArmorUtil.GetStringLength(": ")); // remove the text just printed
           }
           out1.L(K.r());
           out1.L(": ");
@@ -812,12 +812,12 @@ using System;
           ret = out1.Lv(out1.C() - 1) != '\n';
           if (ret)
           {
-            out1.L(ArmorConstants.Q);
+            out1.L(ArmorConstants.CrLf);
           };
         } // for end
       } // if else end
       // A blank line separates the headers from the body, as the parser expects.
-      out1.L(ArmorConstants.Q);
+      out1.L(ArmorConstants.CrLf);
     }
     
     private void WriteOutput(byte[] p0, int Off, int Len) {
@@ -879,7 +879,7 @@ using System;
         } else { // no left over, just EOL   
           ret = !Multi;
           if (ret) {
-            WriteOutput(ArmorConstants.Y, 0, 2);
+            WriteOutput(ArmorConstants.CrLfBytes, 0, 2);
           }
         }
       }
@@ -906,7 +906,7 @@ using System;
         // in swap until FinishWriting adds the newline and writes it.
         while (Len >= lineLength) {
           WriteOutput(Buff2, Lm, lineLength); // base64 data
-          WriteOutput(ArmorConstants.Y, 0, 2); // EOL
+          WriteOutput(ArmorConstants.CrLfBytes, 0, 2); // EOL
           Lm += lineLength;
           Len -= lineLength;
         }
@@ -923,7 +923,7 @@ using System;
         Tmp.L(buff.r()); // prepend "- "
         buff.W(Tmp.r());
       }
-      buff.L(ArmorConstants.Q);
+      buff.L(ArmorConstants.CrLf);
     }
     
     private void ReportProgress(long Offs) {

@@ -9,29 +9,9 @@ namespace PgpPackets {
 	/// </summary>
 	internal sealed partial class ArmorUtil {
 		// ---- names of codes
-		public static string ER(int code) { return GetErrorMessage(code); }
 		public static string m(int code, string message) { return FormatErrorMessage(code, message); }
-		public static string yC(int hash) { return GetHashAlgorithmName(hash); }
-		public static string FormatCode(int hash) { return GetHashAlgorithmName(hash); }
-		public static string yg(int symmetric) { return GetSymmetricAlgorithmName(symmetric); }
-		public static string yn(int publicKey) { return GetPublicKeyAlgorithmName(publicKey); }
-		public static string FormatNumber(int publicKey) { return GetPublicKeyAlgorithmName(publicKey); }
-		public static string yo(int compression) { return GetCompressionName(compression); }
-		public static string GetCompressionAlgorithmName(int compression) { return GetCompressionName(compression); }
-		public static string yy(int curve) { return GetCurveName(curve); }
-		public static string yw(int format) { return GetLiteralFormatName(format); }
-		public static string El(int type) { return GetSignatureTypeName(type); }
-		public static string EX(int tag) { return GetPacketTypeName(tag); }
-		public static string Ep(int tag) { return GetSubpacketTypeName(tag); }
-		public static string FormatAlgorithms(int type, byte[] preferences) { return GetPreferenceNames(type, preferences); }
 
 		// ---- names to codes
-		public static byte ET(string hash) { return ParseHashAlgorithm(hash); }
-		public static byte GetHashAlgorithmId(string hash) { return ParseHashAlgorithm(hash); }
-		public static byte yf(string symmetric) { return ParseSymmetricAlgorithm(symmetric); }
-		public static byte yq(string compression) { return ParseCompressionAlgorithm(compression); }
-		public static byte yU(string publicKey) { return ParsePublicKeyAlgorithm(publicKey); }
-		public static byte GetPublicKeyAlgorithmId(string publicKey) { return ParsePublicKeyAlgorithm(publicKey); }
 		public static int Es(byte algorithm, string curve) { return ValidateCurve(algorithm, curve); }
 		public static int GetCurveId(byte algorithm, string curve) { return ValidateCurve(algorithm, curve); }
 		public static int j(byte algorithm, string curve, string subkeyAlgorithm, string subkeyCurve) { return GetCurveId(algorithm, curve, subkeyAlgorithm, subkeyCurve); }
@@ -39,26 +19,12 @@ namespace PgpPackets {
 		public static byte o(string algorithm, int keyLength, byte hash) { return SelectHashAlgorithm(algorithm, keyLength, hash); }
 
 		// ---- sizes, bits and tests
-		public static int EK(int symmetric) { return GetSymmetricKeySize(symmetric); }
-		public static int Em(int curve) { return GetEccKeyBits(curve); }
-		public static int GetCurveHashSize(int curve) { return GetEccKeyBits(curve); }
-		public static int EB(byte[] oid) { return GetEccAlgorithmId(oid); }
-		public static byte[] EA(int curve) { return GetEccAlgorithmOid(curve); }
-		public static int En(byte tag) { return GetPacketTagLength(tag); }
 		public static int Es(byte[] array) { return SafeLength(array); }
-		public static bool Ez(int algorithm) { return IsRsaAlgorithm(algorithm); }
 		public static bool n(int algorithm, int usage, bool encrypt, bool sign) { return IsValidKeyUsage(algorithm, usage, encrypt, sign); }
 		public static bool Ey(byte value, int bit) { return IsBitSet(value, bit); }
 		public static bool Ey(string userId) { return IsValidUserId(userId); }
 		public static bool EC(byte first) { return IsSingleOctetLength(first); }
-		public static bool Ed(char value) { return IsAlphanumeric(value); }
-		public static bool EH(string value) { return IsNullOrEmpty(value); }
-		public static bool IsEmpty(string value) { return IsNullOrEmpty(value); }
-		public static int EJ(string value) { return GetStringLength(value); }
-		public static int Ef(int a, int b) { return MinInt(a, b); }
-		public static int Min(int a, int b) { return MinInt(a, b); }
 		public static bool K(byte[] array, int count, byte value) { return ContainsByte(array, count, value); }
-		public static bool ContainsAlgorithm(byte[] array, int count, byte value) { return ContainsByte(array, count, value); }
 		public static uint n(int days) { return DaysToSeconds(days); }
 		public static int q(uint seconds) { return SecondsToDays(seconds); }
 		public static int D(byte[] bytes, int index, int length) { return ReadUnsigned(bytes, index, length); }
@@ -72,11 +38,9 @@ namespace PgpPackets {
 		// ---- settings
 		public static string y() { return GetProductName(); }
 		public static void y(string value) { SetProductName(value); }
-		public static string GetVersionHeader() { return GetProductName(); }
 		public static void SetVersionHeader(string value) { SetProductName(value); }
 		public static bool i() { return IsFipsMode(); }
 		public static void f(bool value) { SetFipsMode(value); }
-		public static bool IsFipsCompliant() { return IsFipsMode(); }
 		public static void SetFipsCompliant(bool value) { SetFipsMode(value); }
 		public static bool K() { return IsNonFipsAllowed(); }
 		public static void s(bool value) { SetNonFipsAllowed(value); }
@@ -86,16 +50,12 @@ namespace PgpPackets {
 		public static int n() { return CountHashDefaults(); }
 		public static byte[] q() { return GetCompressionDefaults(); }
 		public static int o() { return CountCompressionDefaults(); }
-		public static byte[] GetPreferredSymmetricAlgorithms() { return GetSymmetricDefaults(); }
 		public static void SetPreferredSymmetricAlgorithms(byte[] values, int count) { AppendSymmetricDefaults(values, count); }
-		public static byte[] GetPreferredHashAlgorithms() { return GetHashDefaults(); }
 		public static void SetPreferredHashAlgorithms(byte[] values, int count) { AppendHashDefaults(values, count); }
-		public static byte[] GetPreferredCompressionAlgorithms() { return GetCompressionDefaults(); }
 		public static void SetPreferredCompressionAlgorithms(byte[] values, int count) { AppendCompressionDefaults(values, count); }
 
 		// ---- time
 		public static long A() { return GetCurrentTimestamp(); }
-		public static long CurrentTimeMillis() { return GetCurrentTimestamp(); }
 		public static void C(long time, string format, ByteBuffer2 value) { AppendFormattedTime(time, format, value); }
 		public static void FormatDate(long time, string format, ByteBuffer2 value) { AppendFormattedTime(time, format, value); }
 		public static void f(uint seconds, long time, ByteBuffer2 value) { AppendCreationTime(seconds, time, value); }
@@ -129,7 +89,6 @@ namespace PgpPackets {
 		// ---- files
 		/// <summary>True when the path names an existing file or directory.</summary>
 		public static bool Eg(string path) { return !IsNullOrEmpty(path) && (System.IO.File.Exists(path) || System.IO.Directory.Exists(path)); }
-		public static bool Eo(string path) { return IsUriString(path); }
 		public static void EV(string file) { DeleteFileIfExists(file); }
 		public static void K(string file, ByteBuffer2 output) { ReadKeyFile(file, output); }
 		public static void EE(string file, ByteBuffer2 name) { AppendFileName(file, name); }

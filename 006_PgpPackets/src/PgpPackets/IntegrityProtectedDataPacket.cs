@@ -106,11 +106,11 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
                     }
                     read = total;
                 }
-                headerLength = ArmorUtil.Ef(headerLength, read);
+                headerLength = ArmorUtil.MinInt(headerLength, read);
             }
             else
             {
-                headerLength = ArmorUtil.Ef(headerLength, this.GetLength2());
+                headerLength = ArmorUtil.MinInt(headerLength, this.GetLength2());
                 ArmorUtil.w(GetDeclaredLength(), 0, header, 0, headerLength);
             }
             if (headerLength < prefixLength) throw new PgpException(130, "Not enough data.");
@@ -138,7 +138,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -163,7 +163,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -189,7 +189,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         catch (CryptographicException ee)
         {
-            throw new PgpException(ee, 130, ArmorUtil.ER(130));
+            throw new PgpException(ee, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -218,7 +218,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -244,7 +244,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
                 }
                 catch (Exception e)
                 {
-                    throw new PgpException(e, 130, ArmorUtil.ER(130));
+                    throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
                 }
                 // Strips the 0xD3 0x14 header so only the 20 stored hash bytes remain for the
                 // comparison.
@@ -270,7 +270,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         else
         {
-            throw new PgpException(113, ArmorUtil.ER(113));
+            throw new PgpException(113, ArmorUtil.GetErrorMessage(113));
         }
     }
 
@@ -354,7 +354,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
                 }
                 catch (Exception e)
                 {
-                    throw new PgpException(e, 130, ArmorUtil.ER(130));
+                    throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
                 }
             }
         } while (!last && !(this.decryptedData.C() > 22));
@@ -371,7 +371,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
             }
             catch (CryptographicException ea)
             {
-                throw new PgpException(ea, 130, ArmorUtil.ER(130));
+                throw new PgpException(ea, 130, ArmorUtil.GetErrorMessage(130));
             }
             this.decryptedData.LW(this.decryptedData.C() - 22);
         }
@@ -407,7 +407,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
             }
             catch (Exception e)
             {
-                throw new PgpException(e, 123, ArmorUtil.ER(123));
+                throw new PgpException(e, 123, ArmorUtil.GetErrorMessage(123));
             }
             this.WritePacketData(output, blocks);
         }
@@ -443,7 +443,7 @@ internal sealed class IntegrityProtectedDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 123, ArmorUtil.ER(123));
+            throw new PgpException(e, 123, ArmorUtil.GetErrorMessage(123));
         }
         this.WritePacketData(output.m(), output.C());
     }

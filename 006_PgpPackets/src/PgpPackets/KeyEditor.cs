@@ -63,7 +63,7 @@ namespace PgpPackets
 		public void LoadKeyring(string path)
 		{
 			keyRing.ClearKeys();
-			if (ArmorUtil.IsEmpty(path) && publicKeyringFile.Matches("pubring.gpg") && secretKeyringFile.Matches("secring.gpg")) {
+			if (ArmorUtil.IsNullOrEmpty(path) && publicKeyringFile.Matches("pubring.gpg") && secretKeyringFile.Matches("secring.gpg")) {
 				this.SetCurrentKey(null);
 			} else {
 				keyRing.LoadKeyring(path, publicKeyringFile.GetString(), secretKeyringFile.GetString());
@@ -244,7 +244,7 @@ namespace PgpPackets
 				secretKeyringFile.SetString(setting.GetStringValue());
 			} else if (setting.IsName("VersionHeader")) {
 				if (setting.IsQuery()) {
-					return ArmorUtil.GetVersionHeader();
+					return ArmorUtil.GetProductName();
 				}
 				ArmorUtil.SetVersionHeader(setting.GetStringValue());
 			} else if (setting.IsName("KeyIdLength")) {
@@ -255,15 +255,15 @@ namespace PgpPackets
 			} else if (setting.IsName("KeyPreferredSymmetricAlgorithms") && setting.IsQuery()) {
 				ByteBuffer2 symmetricPrefs = new ByteBuffer2();
 				GetCurrentKey().WriteKeyMaterial(symmetricPrefs);
-				return ArmorUtil.FormatAlgorithms(11, symmetricPrefs.GetBytes());
+				return ArmorUtil.GetPreferenceNames(11, symmetricPrefs.GetBytes());
 			} else if (setting.IsName("KeyPreferredHashAlgorithms") && setting.IsQuery()) {
 				ByteBuffer2 hashPrefs = new ByteBuffer2();
 				GetCurrentKey().WriteSubkeyData(hashPrefs);
-				return ArmorUtil.FormatAlgorithms(21, hashPrefs.GetBytes());
+				return ArmorUtil.GetPreferenceNames(21, hashPrefs.GetBytes());
 			} else if (setting.IsName("KeyPreferredCompressionAlgorithms") && setting.IsQuery()) {
 				ByteBuffer2 compressionPrefs = new ByteBuffer2();
 				GetCurrentKey().WriteHeaders(compressionPrefs);
-				return ArmorUtil.FormatAlgorithms(22, compressionPrefs.GetBytes());
+				return ArmorUtil.GetPreferenceNames(22, compressionPrefs.GetBytes());
 			} else if (setting.IsName("LogLevel")) {
 				if (setting.IsQuery()) {
 					return logLevel + "";
@@ -271,19 +271,19 @@ namespace PgpPackets
 				logLevel = setting.GetIntValue();
 			} else if (setting.IsName("PreferredSymmetricAlgorithms")) {
 				if (setting.IsQuery()) {
-					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetPreferredSymmetricAlgorithms()));
+					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetSymmetricDefaults()));
 				}
 				byte[] symmetricAlgorithms = StringUtil.FromValues(8, StringUtil.SplitValues(setting.GetStringValue()));
 				ArmorUtil.SetPreferredSymmetricAlgorithms(symmetricAlgorithms, symmetricAlgorithms.Length);
 			} else if (setting.IsName("PreferredHashAlgorithms")) {
 				if (setting.IsQuery()) {
-					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetPreferredHashAlgorithms()));
+					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetHashDefaults()));
 				}
 				byte[] hashAlgorithms = StringUtil.FromValues(8, StringUtil.SplitValues(setting.GetStringValue()));
 				ArmorUtil.SetPreferredHashAlgorithms(hashAlgorithms, hashAlgorithms.Length);
 			} else if (setting.IsName("PreferredCompressionAlgorithms")) {
 				if (setting.IsQuery()) {
-					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetPreferredCompressionAlgorithms()));
+					return StringUtil.JoinValues(StringUtil.ToValues(8, ArmorUtil.GetCompressionDefaults()));
 				}
 				byte[] compressionAlgorithms = StringUtil.FromValues(8, StringUtil.SplitValues(setting.GetStringValue()));
 				ArmorUtil.SetPreferredCompressionAlgorithms(compressionAlgorithms, compressionAlgorithms.Length);
@@ -322,10 +322,10 @@ namespace PgpPackets
 				revocationReason.SetString(setting.GetStringValue());
 			} else if (setting.IsName("UseFipsCompliantAlgorithms")) {
 				if (setting.IsQuery()) {
-					return ArmorUtil.IsFipsCompliant() + "";
+					return ArmorUtil.IsFipsMode() + "";
 				}
 				ArmorUtil.SetFipsCompliant(setting.GetBoolValue());
-				if (ArmorUtil.IsFipsCompliant() && keyEncryptionAlgorithm.MatchesIgnoreCase("CAST5")) {
+				if (ArmorUtil.IsFipsMode() && keyEncryptionAlgorithm.MatchesIgnoreCase("CAST5")) {
 					keyEncryptionAlgorithm.SetString("AES128");
 				}
 			} else if (setting.IsName("ContinueOnInvalidKey")) {
@@ -498,15 +498,15 @@ namespace PgpPackets
 			hashAlgorithm.Assign(signatureHashAlgorithm);
 			if (autoSelectHash) {
 				int hashBits = 160;
-				byte algorithmId = ArmorUtil.GetPublicKeyAlgorithmId(publicKeyAlgorithm.GetString());
+				byte algorithmId = ArmorUtil.ParsePublicKeyAlgorithm(publicKeyAlgorithm.GetString());
 				if (algorithmId == 19 || algorithmId == 22) {
 					int curveId = ArmorUtil.GetCurveId(algorithmId, curve.GetString());
-					hashBits = ArmorUtil.GetCurveHashSize(curveId);
+					hashBits = ArmorUtil.GetEccKeyBits(curveId);
 				} else if (publicKeyLength >= 2048) {
 					hashBits = 256;
 				}
 
-				hashAlgorithm.SetString(ArmorUtil.GetHashAlgorithmName(ArmorUtil.SelectHashAlgorithm(publicKeyAlgorithm.GetString(), hashBits, ArmorUtil.GetHashAlgorithmId(hashAlgorithm.GetString()))));
+				hashAlgorithm.SetString(ArmorUtil.GetHashAlgorithmName(ArmorUtil.SelectHashAlgorithm(publicKeyAlgorithm.GetString(), hashBits, ArmorUtil.ParseHashAlgorithm(hashAlgorithm.GetString()))));
 				if (!hashAlgorithm.MatchesIgnoreCase(signatureHashAlgorithm.GetString())) {
 					ByteBuffer2 message = new ByteBuffer2();
 					message.SetString("Auto change signature hash algorithm to \"");
@@ -648,7 +648,7 @@ namespace PgpPackets
 		}
 		private void DoSetPassphrase(string passphrase)
 		{
-			if (!allowEmptyPassword && ArmorUtil.IsEmpty(passphrase)) {
+			if (!allowEmptyPassword && ArmorUtil.IsNullOrEmpty(passphrase)) {
 				throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
 			} else if (currentKey == null) {
 				throw new PgpException(114, "The key is empty.");
@@ -841,7 +841,7 @@ namespace PgpPackets
 		}
 		private byte SelectSignatureHash(ByteBuffer2 message)
 		{
-			byte hashAlgorithm = ArmorUtil.GetHashAlgorithmId(signatureHashAlgorithm.GetString());
+			byte hashAlgorithm = ArmorUtil.ParseHashAlgorithm(signatureHashAlgorithm.GetString());
 			if (autoSelectHash) {
 				byte selected = ArmorUtil.SelectHashAlgorithm(currentKey.GetFingerprint(), currentKey.GetKeyCreationTime(), hashAlgorithm);
 				if (selected != hashAlgorithm) {
@@ -852,7 +852,7 @@ namespace PgpPackets
 					LogMessage(message.GetString());
 				}
 			}
-			if (!ArmorUtil.ContainsAlgorithm(AlgorithmTables.PreferredCiphers, 7, hashAlgorithm)) {
+			if (!ArmorUtil.ContainsByte(AlgorithmTables.PreferredCiphers, 7, hashAlgorithm)) {
 				message.SetString("Unsupported hash: ");
 				message.Append(ArmorUtil.GetHashAlgorithmName(hashAlgorithm));
 				message.Append(".");

@@ -59,7 +59,7 @@ namespace PgpPackets {
 
         // A path that exists but for which Eo is true is treated the same as a missing file and is
         // logged rather than read.
-        if (ArmorUtil.Eg(dir.r()) && !ArmorUtil.Eo(dir.r())) {
+        if (ArmorUtil.Eg(dir.r()) && !ArmorUtil.IsUriString(dir.r())) {
           tmpData1.W("Starting to load all public keys from \"");
           tmpData1.L(dir.r());
           tmpData1.L("\"");
@@ -77,7 +77,7 @@ namespace PgpPackets {
 
         ArmorUtil.j(pathName, secretKeyFileName, dir);
 
-        if (ArmorUtil.Eg(dir.r()) && !ArmorUtil.Eo(dir.r())) {
+        if (ArmorUtil.Eg(dir.r()) && !ArmorUtil.IsUriString(dir.r())) {
           tmpData1.W("Starting to load all secret keys from \"");
           tmpData1.L(dir.r());
           tmpData1.L("\"");
@@ -157,7 +157,7 @@ namespace PgpPackets {
         // specified by directory, try to check public keys file & secret keys file
         ArmorUtil.j(pathName, publicKeyFileName, dir);
 
-        if (!ArmorUtil.Eg(dir.r()) || ArmorUtil.Eo(dir.r())) {
+        if (!ArmorUtil.Eg(dir.r()) || ArmorUtil.IsUriString(dir.r())) {
           needs_publicKey = true;
         }
 
@@ -169,7 +169,7 @@ namespace PgpPackets {
 
         ArmorUtil.j(pathName, secretKeyFileName, dir);
 
-        if (!ArmorUtil.Eg(dir.r()) || ArmorUtil.Eo(dir.r())) {
+        if (!ArmorUtil.Eg(dir.r()) || ArmorUtil.IsUriString(dir.r())) {
           needs_secretKey = true;
         }
 
@@ -333,7 +333,7 @@ namespace PgpPackets {
       // FindKey with an empty name or "*" returns the first key, so that input deletes the first
       // key in the ring.
       PgpKey key = FindKey(name);
-      if (key == null) throw new PgpException(114, ArmorUtil.ER(114));
+      if (key == null) throw new PgpException(114, ArmorUtil.GetErrorMessage(114));
 
       NotifyKeyImported(key, true, true);
       keys.Remove(key);
@@ -380,11 +380,11 @@ namespace PgpPackets {
       InfoMessage(tmpData.r());
 
       if (!ArmorUtil.Ey(name)) {
-        throw new PgpException(121, ArmorUtil.ER(121));
+        throw new PgpException(121, ArmorUtil.GetErrorMessage(121));
       }
 
-      if (!allowEmptyPassword && ArmorUtil.EH(password)) {
-        throw new PgpException(122, ArmorUtil.ER(122));
+      if (!allowEmptyPassword && ArmorUtil.IsNullOrEmpty(password)) {
+        throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
       }
 
       // Bit 0x02 of keyFlags is required; other flag bits are passed through unchecked.
@@ -392,14 +392,14 @@ namespace PgpPackets {
         throw new PgpException(124, "Key must support signing. KeyUsage flag must include 0x02.");
       }
 
-      if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, ArmorUtil.ET(signatureHash))) {
+      if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, ArmorUtil.ParseHashAlgorithm(signatureHash))) {
         tmpData.W("Unsupported hash: ");
         tmpData.L(signatureHash);
         tmpData.L(".");
         throw new PgpException(126, tmpData.r());
       }
 
-      if (!ArmorUtil.K(AlgorithmTables.PreferredHashes, 8, ArmorUtil.yf(keyEncAlgorithm))) {
+      if (!ArmorUtil.K(AlgorithmTables.PreferredHashes, 8, ArmorUtil.ParseSymmetricAlgorithm(keyEncAlgorithm))) {
         tmpData.W("Unsupported symmetric algorithm: ");
         tmpData.L(keyEncAlgorithm);
         tmpData.L(".");
@@ -415,7 +415,7 @@ namespace PgpPackets {
         legacyRsa = true;
       }
 
-      if (!ArmorUtil.K(AlgorithmTables.PublicKeyAlgorithms, 5, ArmorUtil.yU(pubKeyAlgorithm))) {
+      if (!ArmorUtil.K(AlgorithmTables.PublicKeyAlgorithms, 5, ArmorUtil.ParsePublicKeyAlgorithm(pubKeyAlgorithm))) {
         tmpData.W("Unsupported public key algorithm: ");
         tmpData.L(pubKeyAlgorithm);
         tmpData.L(".");
@@ -424,7 +424,7 @@ namespace PgpPackets {
 
       // SUBKEY
 
-      byte pka = ArmorUtil.yU(pubKeyAlgorithm);
+      byte pka = ArmorUtil.ParsePublicKeyAlgorithm(pubKeyAlgorithm);
       byte subKeyValueType = ArmorUtil.A(pka, subKeyAlgorithm, subPubKeyLength);
 
       int subKeyCurveOID = 0;
@@ -442,7 +442,7 @@ namespace PgpPackets {
       }
 
       try {
-        PgpKey key = PgpKey.CreateKey(name, password, keyFlags, ArmorUtil.ET(signatureHash), ArmorUtil.yf(keyEncAlgorithm),
+        PgpKey key = PgpKey.CreateKey(name, password, keyFlags, ArmorUtil.ParseHashAlgorithm(signatureHash), ArmorUtil.ParseSymmetricAlgorithm(keyEncAlgorithm),
             pka, subKeyCurveOID, subKeyValueType, subKeyEdDSAKey, keyLength, subKeyLength, validityTime, legacyRsa, algMigrationSupport);
 
         DebugInfo("The key is created");
@@ -704,7 +704,7 @@ namespace PgpPackets {
 
       if (keys == null || keys.r() <= 0) return null;
 
-      if (ArmorUtil.EH(name)) name = "*";
+      if (ArmorUtil.IsNullOrEmpty(name)) name = "*";
 
       ByteBuffer2 temp = new ByteBuffer2();
       temp.W(name);

@@ -57,7 +57,7 @@ namespace PgpPackets {
 			return primaryKey==null&&FindRevocationIndex ()>=0;
 		}
 		public string GetFingerprint() {
-			return ArmorUtil.yy (primaryKey.GetCurveId ());
+			return ArmorUtil.GetCurveName (primaryKey.GetCurveId ());
 		}
 		public void WriteCreationTime(ByteBuffer2 output) {
 			ArmorUtil.C (primaryKey.GetCreationTime (),"dd-MMM-yyyy HH:mm:ss",output);
@@ -102,9 +102,9 @@ namespace PgpPackets {
 		}
 		public string GetAlgorithmName() {
 			if(primaryKey.GetLength()<=3) {
-				return ArmorUtil.yn (255);
+				return ArmorUtil.GetPublicKeyAlgorithmName (255);
 			}
-			return ArmorUtil.yn (primaryKey.StartBody ());
+			return ArmorUtil.GetPublicKeyAlgorithmName (primaryKey.StartBody ());
 		}
 		public int GetKeySize() {
 			return primaryKey.GetKeyBitLength ();
@@ -115,7 +115,7 @@ namespace PgpPackets {
 		/// </summary>
 		public int GetKeyBitStrength() {
 			if(primaryKey.StartBody()==19||primaryKey.StartBody()==22) {
-				return ArmorUtil.Em (primaryKey.GetCurveId ());
+				return ArmorUtil.GetEccKeyBits (primaryKey.GetCurveId ());
 			}
 			return primaryKey.GetPrimeQLength()*8;
 		}
@@ -270,7 +270,7 @@ namespace PgpPackets {
 		/// the copy carries the binding.
 		/// </summary>
 		public void AddSubkey(string passphrase,string algorithmName,string curve,int keySize,int flags,uint expiration,byte hashAlgorithm,KeyRing2 publicRing) {
-			byte primaryAlgorithm=ArmorUtil.yU (GetAlgorithmName());
+			byte primaryAlgorithm=ArmorUtil.ParsePublicKeyAlgorithm (GetAlgorithmName());
 			byte algorithm=ArmorUtil.A(primaryAlgorithm,algorithmName,flags);
 			int curveId=-1;
 			switch(algorithm) {
@@ -310,7 +310,7 @@ namespace PgpPackets {
 			signer.CheckNotRevoked(0);
 			SecretKeyPacket signingKey=(SecretKeyPacket)signer.primaryKey;
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			for(int i=0;i<userIds.r();i++) {
 				TransferableKey userId=(TransferableKey)userIds.W (i);
@@ -328,7 +328,7 @@ namespace PgpPackets {
 			CheckNotRevoked(0);
 			SecretKeyPacket signingKey=(SecretKeyPacket)FindKey(keyId,false,true,usage);
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			ByteBuffer2 keyIdBuffer=new ByteBuffer2();
 			onePass.SetHashAlgorithm(hashAlgorithm);
@@ -345,7 +345,7 @@ namespace PgpPackets {
 			CheckNotRevoked (0);
 			signingKey=(SecretKeyPacket)FindKey(keyId,false,true,usage);
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			signature.SetSignatureType(0);
 			signature.AddDefaultSubpackets(0);
@@ -357,7 +357,7 @@ namespace PgpPackets {
 			CheckNotRevoked(signature.GetCreationTime ());
 			PublicKeyPacket key=FindKey(keyId,false,true,99);
 			if(key==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			bool valid=signature.VerifyWithHashAlgorithm(key,hash);
 			return valid;
@@ -366,7 +366,7 @@ namespace PgpPackets {
 			CheckNotRevoked (0);
 			PublicKeyPacket key=FindKey (keyId,true,false,usage);
 			if(key==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			ByteBuffer2 keyIdBuffer=new ByteBuffer2();
 			key.WriteKeyId (keyIdBuffer);
@@ -397,7 +397,7 @@ namespace PgpPackets {
 			CheckNotRevoked (0);
 			SecretKeyPacket secretKey=(SecretKeyPacket)FindKey(keyId.r(),true,false,99);
 			if(secretKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			ByteBuffer2 fingerprint=new ByteBuffer2();
 			ByteBuffer2 kdfParameters=new ByteBuffer2();
@@ -435,7 +435,7 @@ namespace PgpPackets {
 			signer.CheckNotRevoked (0);
 			SecretKeyPacket signingKey=(SecretKeyPacket)signer.FindKey(keyId,false,true,usage);
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			while(first<end) {
 				TransferableKey target=(TransferableKey)userIds.W (first);
@@ -503,7 +503,7 @@ namespace PgpPackets {
 			}
 			SecretKeyPacket signingKey=(SecretKeyPacket)revoker.FindKey(signingKeyId,false,true,usage);
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			SignaturePacket signature=new SignaturePacket();
 			int index=FindKeyIndex (keyId);
@@ -562,7 +562,7 @@ namespace PgpPackets {
 			if(signer==null||!signer.HasSecretKey()) {
 				throw new PgpException(508,"No secret key, should not happen!");
 			}
-			if(ArmorUtil.EH(revoker)) {
+			if(ArmorUtil.IsNullOrEmpty(revoker)) {
 				throw new PgpException(508,"Revoker is empty, should not happen!");
 			}
 			if(IsRevoker (revoker)) {
@@ -571,7 +571,7 @@ namespace PgpPackets {
 			signer.CheckNotRevoked (0);
 			SecretKeyPacket signingKey=(SecretKeyPacket)signer.FindKey(keyId,false,true,usage);
 			if(signingKey==null) {
-				throw new PgpException(128,ArmorUtil.ER (128));
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 			}
 			SignaturePacket signature=new SignaturePacket();
 			ByteBuffer2 fingerprint=new ByteBuffer2();
@@ -592,7 +592,7 @@ namespace PgpPackets {
 			directSignatures.Add(revocation);
 		}
 		public bool IsRevoker(string fingerprint) {
-			if(ArmorUtil.EH(fingerprint)) return false;
+			if(ArmorUtil.IsNullOrEmpty(fingerprint)) return false;
 			ByteBuffer2 current=new ByteBuffer2();
 			for(int i=0;i<directSignatures.r();i++) {
 				KeyRevocation revocation=(KeyRevocation)directSignatures.W (i);
@@ -704,7 +704,7 @@ namespace PgpPackets {
 			// An expired primary blocks every lookup that checks expiry, even when a subkey is
 			// still valid.
 			if(checkExpiry&&expired) {
-				message.W (ArmorUtil.ER(128));
+				message.W (ArmorUtil.GetErrorMessage(128));
 				message.L (" The primary key is expired.");
 				AppendExpirationInfo (message);
 				throw new PgpException(128,message.r ());
@@ -749,7 +749,7 @@ namespace PgpPackets {
 			// The message collects why each candidate was rejected, so the thrown error lists
 			// every expired key.
 			if(found==null) {
-				throw new PgpException(128,ArmorUtil.ER (128)+" "+message.r ());
+				throw new PgpException(128,ArmorUtil.GetErrorMessage (128)+" "+message.r ());
 			}
 			return found;
 		}
@@ -789,7 +789,7 @@ namespace PgpPackets {
 				// The back signature needs the subkey's secret half, so a subkey that is not tag 7
 				// is rejected here.
 				if(subkeyPacket.GetTag()!=7) {
-					throw new PgpException(128,ArmorUtil.ER (128));
+					throw new PgpException(128,ArmorUtil.GetErrorMessage (128));
 				}
 				SecretKeyPacket secretSubkey=(SecretKeyPacket)subkeyPacket;
 				SignaturePacket backSignature=new SignaturePacket();
@@ -853,7 +853,7 @@ namespace PgpPackets {
 		/// ID containing "&lt;query&gt;".
 		/// </summary>
 		private int FindUserIdIndex(string userId) {
-			if(ArmorUtil.EH(userId)) return-1;
+			if(ArmorUtil.IsNullOrEmpty(userId)) return-1;
 			ByteBuffer2 bracketed=new ByteBuffer2();
 			bracketed.T ('<');
 			bracketed.L(userId);
@@ -878,7 +878,7 @@ namespace PgpPackets {
 		/// subkey i, and -1 for an empty or unknown ID.
 		/// </summary>
 		private int FindKeyIndex(string keyId) {
-			if(ArmorUtil.EH(keyId)) return -1;
+			if(ArmorUtil.IsNullOrEmpty(keyId)) return -1;
 			ByteBuffer2 fingerprint=new ByteBuffer2();
 			ExportPublicKey (fingerprint);
 			ByteBuffer2 shortId=new ByteBuffer2();

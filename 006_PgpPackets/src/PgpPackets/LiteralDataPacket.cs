@@ -52,7 +52,7 @@ namespace PgpPackets {
     public void SetFilename(String fileName) {
       // Skips the change only when the name is non-empty and equal to the current one; an empty
       // name always rewrites the body.
-      if (!ArmorUtil.EH(fileName) && literalString.R(fileName)) {
+      if (!ArmorUtil.IsNullOrEmpty(fileName) && literalString.R(fileName)) {
         return;
       }
 
@@ -162,7 +162,7 @@ namespace PgpPackets {
 
       // format
       this.body.L("\r\n\tFormat: ");
-      this.body.L(ArmorUtil.yw(GetTag()));
+      this.body.L(ArmorUtil.GetLiteralFormatName(GetTag()));
       // OriginalFileName
       this.body.L("\r\n\tFilename: ");
       this.body.L(IsReady());

@@ -119,7 +119,7 @@ namespace PgpPackets {
 
       // Write key id value
       if (keyId.C() <= 0) {
-        throw new PgpException(114, ArmorUtil.ER(114));
+        throw new PgpException(114, ArmorUtil.GetErrorMessage(114));
       }
 
       PgpPacketBase.WriteFingerprint(packet, keyId.m(), keyId.C());
@@ -162,15 +162,15 @@ namespace PgpPackets {
       this.body.L("\r\n\tSignature Type: ");
       this.body.f(this.HasMoreBytes());
       this.body.L(", ");
-      this.body.L(ArmorUtil.El(this.HasMoreBytes()));
+      this.body.L(ArmorUtil.GetSignatureTypeName(this.HasMoreBytes()));
 
       // HashAlgorithm
       this.body.L("\r\n\tHash Algorithm: ");
-      this.body.L(ArmorUtil.yC(this.MarkBodyReady()));
+      this.body.L(ArmorUtil.GetHashAlgorithmName(this.MarkBodyReady()));
 
       // Public key Algorithm.
       this.body.L("\r\n\tPublic-key Algorithm: ");
-      this.body.L(ArmorUtil.yn(this.GetTag()));
+      this.body.L(ArmorUtil.GetPublicKeyAlgorithmName(this.GetTag()));
 
       // Key Id
       this.body.L("\r\n\tKeyId: ");

@@ -7,7 +7,7 @@ namespace PgpPackets {
     public static PgpPacketBase CreatePacket(byte tag) {
 
       bool newFormat = ArmorUtil.Ey(tag, 6);
-      int t = ArmorUtil.En(tag);
+      int t = ArmorUtil.GetPacketTagLength(tag);
 
       // Only tags 1 to 19 are accepted; any other tag returns null, which callers turn into error
       // 107.
@@ -124,18 +124,18 @@ namespace PgpPackets {
         bool hasTagBit = ArmorUtil.Ey(tag, 7);
 
         if (!hasTagBit)
-          throw new PgpException(105, ArmorUtil.ER(105));
+          throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
         // Create a packet of the specified type.
         PgpPacketBase packet = CreatePacket(tag);
 
         if (packet == null) {
-          throw new PgpException(107, ArmorUtil.ER(107));
+          throw new PgpException(107, ArmorUtil.GetErrorMessage(107));
         }
 
         do {
           if (packet.IsNewFormat() && offset >= end)
-            throw new PgpException(105, ArmorUtil.ER(105));
+            throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
           header[0] = packet.IsNewFormat() ? data[offset++] : tag;
 
@@ -143,7 +143,7 @@ namespace PgpPackets {
           // Rejects length headers that would overflow the 5-byte header array or run past the end
           // of the data. An old-format packet of indeterminate length (-1) has no length bytes.
           if ((headerLength < 0 && packet.IsNewFormat()) || headerLength >= header.Length || headerLength > end - offset)
-            throw new PgpException(105, ArmorUtil.ER(105));
+            throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
           int idx;
           // Get the remaining packet length.
@@ -160,7 +160,7 @@ namespace PgpPackets {
           }
           else {
             if (dataLength < 0 || dataLength > end - offset)
-              throw new PgpException(105, ArmorUtil.ER(105));
+              throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
             tmpData.P(StringUtil.s(data, offset, dataLength));
 
@@ -196,12 +196,12 @@ namespace PgpPackets {
         byte tag = (byte)(hdrByte & 0xFF);
         bool hasTagBit = ArmorUtil.Ey(tag, 7);
 
-        if (!hasTagBit) throw new PgpException(105, ArmorUtil.ER(105));
+        if (!hasTagBit) throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
         // Create packet by type.
         packet = CreatePacket(tag);
         if (packet == null) {
-          throw new PgpException(107, ArmorUtil.ER(107));
+          throw new PgpException(107, ArmorUtil.GetErrorMessage(107));
         }
 
         // The packet is added before its body is read, so if reading throws, the list keeps an
@@ -212,7 +212,7 @@ namespace PgpPackets {
           if (packet.IsNewFormat()) {
             // Read the first length byte.
             hdrByte = reader.ReadByte();
-            if (hdrByte < 0) throw new PgpException(105, ArmorUtil.ER(105));
+            if (hdrByte < 0) throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
             hdrBytes[0] = (byte)hdrByte;
           }
@@ -228,7 +228,7 @@ namespace PgpPackets {
           for (l = 0; l < hdrLen; l++) {
             // read the remaining packet header bytes
             hdrByte = reader.ReadByte();
-            if (hdrByte < 0) throw new PgpException(105, ArmorUtil.ER(105));
+            if (hdrByte < 0) throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
 
             hdrBytes[l + 1] = (byte)hdrByte;
@@ -258,7 +258,7 @@ namespace PgpPackets {
                 if (nConsumed == 0) {
                   hdrByte = reader.ReadBytes(buffer, streamPacket.GetFormatVersion());
                   if (hdrByte != streamPacket.GetFormatVersion())
-                    throw new PgpException(105, ArmorUtil.ER(105));
+                    throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
                   body.k(buffer, streamPacket.GetFormatVersion());
                 }
                 else {
@@ -281,7 +281,7 @@ namespace PgpPackets {
               else {
                 hdrByte = reader.ReadBytes(buffer, streamPacket.GetFormatVersion());
                 if (hdrByte < streamPacket.GetFormatVersion())
-                  throw new PgpException(105, ArmorUtil.ER(105));
+                  throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 
                 // Declared length = chunk length - 2 - header length. Example: a 100-byte chunk
                 // with an 8-byte name gives 100 - 2 - 12 = 86.
@@ -299,7 +299,7 @@ namespace PgpPackets {
               hdrByte = reader.ReadBytes(buffer,
                   (int)(dataLen != -1 && dataLen < (1024 * 128) ? dataLen : (1024 * 128)));
               if (hdrByte <= 0) {
-                throw new PgpException(105, ArmorUtil.ER(105));
+                throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
               }
 
               body.k(buffer, hdrByte);
@@ -322,7 +322,7 @@ namespace PgpPackets {
                   break;
                 }
 
-                throw new PgpException(105, ArmorUtil.ER(105));
+                throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
               }
             }
           }

@@ -431,7 +431,7 @@ namespace PgpPackets {
 				ArmorUtil.AppendNumber(subkey.GetPrimaryKeyVersion(), version);
 				ArmorUtil.FormatDate(createTime, "dd-MMM-yyyy HH:mm:ss", created);
 				ArmorUtil.FormatExpiration(subkey.GetKeyId(), createTime, expires);
-				monitor.ReportUserId(subkey.GetPacketHex(), subkey.GetSignatureHex(), ArmorUtil.FormatNumber(subkey.GetSignatureAlgorithm()),
+				monitor.ReportUserId(subkey.GetPacketHex(), subkey.GetSignatureHex(), ArmorUtil.GetPublicKeyAlgorithmName(subkey.GetSignatureAlgorithm()),
 					subkey.GetHashAlgorithm(), subkey.GetFingerprint(), subkey.GetPrimaryKeyVersion(),
 					version.GetString(), created.GetString(), expires.GetString(), subkey.HasMarkedSubkey());
 			}
@@ -477,8 +477,8 @@ namespace PgpPackets {
 				created.Clear();
 				ArmorUtil.FormatDate(revocation.GetCreationTime(), "dd-MMM-yyyy HH:mm:ss", created);
 				WriteCertifications(ownerId);
-				monitor.ReportSubkey(ownerId.GetString(), issuerId.GetString(), ownerId.GetString(), ArmorUtil.FormatNumber(revocation.GetKeyBits()),
-					issuerText.GetString(), ArmorUtil.FormatCode(revocation.GetKeyAlgorithm()), created.GetString(),
+				monitor.ReportSubkey(ownerId.GetString(), issuerId.GetString(), ownerId.GetString(), ArmorUtil.GetPublicKeyAlgorithmName(revocation.GetKeyBits()),
+					issuerText.GetString(), ArmorUtil.GetHashAlgorithmName(revocation.GetKeyAlgorithm()), created.GetString(),
 					revocation.GetKeyFlags(), revocation.GetRevocationState());
 			}
 
@@ -493,8 +493,8 @@ namespace PgpPackets {
 					WriteCertifications(ownerId);
 					created.Clear();
 					ArmorUtil.FormatDate(userId.GetCreationTime(), "dd-MMM-yyyy HH:mm:ss", created);
-					monitor.ReportSubkey(userIdText, issuerId.GetString(), ownerId.GetString(), ArmorUtil.FormatNumber(userId.GetKeySize()),
-						key.GetFingerprint(), ArmorUtil.FormatCode(userId.GetKeyLifetime()), created.GetString(), 19, 2);
+					monitor.ReportSubkey(userIdText, issuerId.GetString(), ownerId.GetString(), ArmorUtil.GetPublicKeyAlgorithmName(userId.GetKeySize()),
+						key.GetFingerprint(), ArmorUtil.GetHashAlgorithmName(userId.GetKeyLifetime()), created.GetString(), 19, 2);
 				}
 				for (int j = 0; j < userId.GetSubkeyCount(); j++) {
 					if (userId.GetSubkeyFlag(j) == 0) {
@@ -520,8 +520,8 @@ namespace PgpPackets {
 					}
 					created.Clear();
 					ArmorUtil.FormatDate(userId.GetSubkeyCreationTime(j), "dd-MMM-yyyy HH:mm:ss", created);
-					monitor.ReportSubkey(userIdText, userId.GetSubkeyKeyId(j), userId.GetUserId(j), ArmorUtil.FormatNumber(userId.GetSubkeyBits(j)),
-						issuerText.GetString(), ArmorUtil.FormatCode(userId.GetSubkeyValidityDays(j)), created.GetString(),
+					monitor.ReportSubkey(userIdText, userId.GetSubkeyKeyId(j), userId.GetUserId(j), ArmorUtil.GetPublicKeyAlgorithmName(userId.GetSubkeyBits(j)),
+						issuerText.GetString(), ArmorUtil.GetHashAlgorithmName(userId.GetSubkeyValidityDays(j)), created.GetString(),
 						userId.GetSubkeyAlgorithm(j), userId.GetSubkeyFlag(j));
 				}
 			}

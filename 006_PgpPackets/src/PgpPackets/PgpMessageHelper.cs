@@ -278,7 +278,7 @@ internal sealed class PgpMessageHelper
                 flag = data.Length == 0 || ArmorUtil.EC(data[0]);
                 if (!flag)
                 {
-                    packetTag = ArmorUtil.En(data[0]);
+                    packetTag = ArmorUtil.GetPacketTagLength(data[0]);
                     flag = packetTag != 2 || !name.q(".sig");
                     if (!flag) return (2);
                     bool notPgp = true;

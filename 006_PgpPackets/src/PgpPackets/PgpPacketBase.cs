@@ -235,7 +235,7 @@ namespace PgpPackets {
 		/// <param name="length"> The number of bytes read. </param>
 		/// <returns> The integer. </returns>
 		protected internal int ReadBytes(int length) {
-			if (length < 1 || length > 4) throw new PgpException(105, ArmorUtil.ER(105));
+			if (length < 1 || length > 4) throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 			this.RequireBytes(length);
 			int val = length == 1 ? (content.m()[readPos] & 0xff) : ArmorUtil.D(content.m(), readPos, length);
 			readPos += length;
@@ -249,7 +249,7 @@ namespace PgpPackets {
 		/// <param name="value"> The value to be added. </param>
 		/// <param name="length"> The number of bytes to write. </param>
 		protected internal static void WriteNumber(ByteBuffer2 packet, int value, int length) {
-			if (length < 1 || length > 4) throw new PgpException(106, ArmorUtil.ER(106));
+			if (length < 1 || length > 4) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			if (length == 1) {
 					packet.j((byte) (value & 0xFF));
 			} else {
@@ -293,7 +293,7 @@ namespace PgpPackets {
 		/// <param name="packet">The packet to add the byte[] to.</param>
 		/// <param name="b">The byte[] to add.</param>
 		protected internal static void WriteLengthPrefixed(ByteBuffer2 packet, byte[] b) {
-			if (b == null || b.Length == 0) throw new PgpException(106, ArmorUtil.ER(106));
+			if (b == null || b.Length == 0) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			int len = b.Length;
 			WriteNumber(packet, len, 1);
 			packet.k(b, len);
@@ -334,7 +334,7 @@ namespace PgpPackets {
 		/// <param name="o">The MPI to count.</param>
 		/// <param name="lenBytes">The length of the MPI in bytes, the amount of zero-bytes to assume in o.</param>
 		protected internal static void WriteMpiBitCount(ByteBuffer2 packet, byte[] o, int lenBytes)  {
-			if (o == null) throw new PgpException(106, ArmorUtil.ER(106));
+			if (o == null) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			
 			int firstBit = lenBytes * 8;
 			int i = 0;
@@ -346,7 +346,7 @@ namespace PgpPackets {
 		}
 
 		protected internal static void WriteMpiPadded(ByteBuffer2 packet, byte[] o, int lenBytes) {
-			if (o == null) throw new PgpException(106, ArmorUtil.ER(106));
+			if (o == null) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			int firstBit = lenBytes * 8;
 
 			int i = 0;
@@ -406,7 +406,7 @@ namespace PgpPackets {
 		/// <param name="packet">The packet to add the key ID to.</param>
 		/// <param name="d"> The byte array to add. </param>
 		protected internal static void WriteFingerprint(ByteBuffer2 packet, byte[] d, int len) {
-			if (d == null || len != 8) throw new PgpException(106, ArmorUtil.ER(106));
+			if (d == null || len != 8) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			packet.k(d, len);
 		}
 
@@ -425,7 +425,7 @@ namespace PgpPackets {
 		/// <param name="packet">The packet to add the specifier to.</param>
 		/// <param name="alg">The specifier being added.</param>
 		protected internal static void WriteTo(ByteBuffer2 packet, S2KSpecifier alg) {
-			if (alg == null ) throw new PgpException(106, ArmorUtil.ER(106));
+			if (alg == null ) throw new PgpException(106, ArmorUtil.GetErrorMessage(106));
 			alg.WriteHeader(packet);
 		}
 
@@ -434,7 +434,7 @@ namespace PgpPackets {
 		/// </summary>
 		/// <param name="size"> The number of bytes to ensure at least. </param>
 		protected internal void RequireBytes(int size) {
-			if (readPos + size > content.C()) throw new PgpException(105, ArmorUtil.ER(105));
+			if (readPos + size > content.C()) throw new PgpException(105, ArmorUtil.GetErrorMessage(105));
 		}
 
 		/// <summary>
@@ -538,7 +538,7 @@ namespace PgpPackets {
 				body.L(critical ? "True" : "False");
 				body.L(",\t");
 			}
-			body.L(subpacket ? ArmorUtil.Ep(this.tag) : ArmorUtil.EX(this.tag));
+			body.L(subpacket ? ArmorUtil.GetSubpacketTypeName(this.tag) : ArmorUtil.GetPacketTypeName(this.tag));
 			body.L(",\tlen: ");
 			body.f(s2.C());
 			return body.r();

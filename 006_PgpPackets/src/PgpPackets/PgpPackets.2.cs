@@ -216,14 +216,14 @@ internal sealed class SignaturePacket : PgpPacketBase {
    }
    /// <summary>
    /// Version 3 keeps the issuer key ID in the body. Version 4 reads it from subpacket 16, and
-   /// returns ArmorConstants.r when that subpacket is absent.
+   /// returns ArmorConstants.EmptyBytes when that subpacket is absent.
    /// </summary>
    public byte[] GetIssuerKeyId() {
       if (this.GetVersion() == 3) {
          return  this.issuerKeyId.m();
       }
       IssuerSubpacket issuer =  (IssuerSubpacket)this.FindSubpacket(16);
-      return issuer == null ? ArmorConstants.r : issuer.ResetReadPos();
+      return issuer == null ? ArmorConstants.EmptyBytes : issuer.ResetReadPos();
    }
    /// <summary>
    /// The key ID is kept both in subpacket 16 and in the version 3 field, so it is correct
@@ -355,14 +355,14 @@ internal sealed class SignaturePacket : PgpPacketBase {
       base.StartBody();
    }
    /// <summary>
-   /// Version 3, and a signature with no revocation key subpacket, return ArmorConstants.r.
+   /// Version 3, and a signature with no revocation key subpacket, return ArmorConstants.EmptyBytes.
    /// </summary>
    public byte[] GetRevocationKeyFingerprint() {
       if (this.GetVersion() == 3) {
-         return  ArmorConstants.r;
+         return  ArmorConstants.EmptyBytes;
       }
       RevocationKeySubpacket revocationKey =  (RevocationKeySubpacket)this.FindSubpacket(12);
-      return revocationKey == null ? ArmorConstants.r : revocationKey.StartBody();
+      return revocationKey == null ? ArmorConstants.EmptyBytes : revocationKey.StartBody();
    }
    public void SetRevocationKeyFingerprint(byte[] fingerprint, int length) {
       RevocationKeySubpacket existing =  (RevocationKeySubpacket)this.FindSubpacket(12);
@@ -571,7 +571,7 @@ internal sealed class SignaturePacket : PgpPacketBase {
 
         object publicKey = key.GetPublicKey();
       bool verified = false;
-      verified = ArmorUtil.D(publicKey, this.HasMoreBytes(), (int)this.GetSignedData1Length(), this.IsNewFormat(), (int)this.GetSignedData2Length(), digest, (int)length, ArmorUtil.yC( this.IsCritical()));
+      verified = ArmorUtil.D(publicKey, this.HasMoreBytes(), (int)this.GetSignedData1Length(), this.IsNewFormat(), (int)this.GetSignedData2Length(), digest, (int)length, ArmorUtil.GetHashAlgorithmName( this.IsCritical()));
 
       return  verified;
    }
@@ -587,7 +587,7 @@ internal sealed class SignaturePacket : PgpPacketBase {
          object keyParameters = secretKey.ExtractKeyParameters( passphrase);
          int algorithm = this.Complete();
          ByteBuffer2 signature =  new ByteBuffer2();
-         ArmorUtil.y( keyParameters, digest, (int)length, ArmorUtil.yC( this.IsCritical()), signature);
+         ArmorUtil.y( keyParameters, digest, (int)length, ArmorUtil.GetHashAlgorithmName( this.IsCritical()), signature);
          // Algorithms 17, 19 and 22 give a two-part signature that is split into two equal halves.
          // For example, a 64-byte result becomes two 32-byte values. Other algorithms store one
          // value and clear signedData2.
@@ -602,7 +602,7 @@ internal sealed class SignaturePacket : PgpPacketBase {
          }
       }
       catch ( CryptographicException ex) {
-         throw  new PgpException( ex, 120, ArmorUtil.ER( 120));
+         throw  new PgpException( ex, 120, ArmorUtil.GetErrorMessage( 120));
       }
 
       ByteBuffer2 keyId =  new ByteBuffer2();
@@ -924,7 +924,7 @@ internal sealed class SignaturePacket : PgpPacketBase {
       for (j = 0; list != null && j < list.r(); j = checked((int)(unchecked((long)j) + 1L))) {
          PgpPacketBase subpacket = (PgpPacketBase)list.W(j);
          if (!subpacket.IsSubpacket()) {
-            throw  new PgpException( 106, ArmorUtil.ER( 106));
+            throw  new PgpException( 106, ArmorUtil.GetErrorMessage( 106));
          }
 
          content.X( subpacket.GetBytes(), (int)subpacket.GetLength());
@@ -1115,11 +1115,11 @@ internal sealed class SignaturePacket : PgpPacketBase {
         body.L("\r\n\tSignature Type: ");
         body.f(this.GetSignatureType());
         body.L(", ");
-        body.L(ArmorUtil.El(this.GetSignatureType()));
+        body.L(ArmorUtil.GetSignatureTypeName(this.GetSignatureType()));
         body.L("\r\n\tPublic-key Algorithm: ");
-        body.L(ArmorUtil.yn(this.Complete()));
+        body.L(ArmorUtil.GetPublicKeyAlgorithmName(this.Complete()));
         body.L("\r\n\tHash Algorithm: ");
-        body.L(ArmorUtil.yC(this.IsCritical()));
+        body.L(ArmorUtil.GetHashAlgorithmName(this.IsCritical()));
         if (this.GetVersion() == 4) {
             PgpPacketBase.WriteHeader("Hashed Subpacket", this.GetReadPos(), body);
             PgpPacketBase.WriteHeader("Unhashed Subpacket", this.GetUnhashedSubpackets(), body);
@@ -1241,7 +1241,7 @@ internal sealed class RevocationKeySubpacket : PgpPacketBase {
       this.body.L("\r\n\t\t\tClass: ");
       this.body.f( this.GetKeyClass());
       this.body.L("\r\n\t\t\tPublic-key Algorithm: ");
-      this.body.L(ArmorUtil.yn(this.IsBuilding()));
+      this.body.L(ArmorUtil.GetPublicKeyAlgorithmName(this.IsBuilding()));
       this.body.L("\r\n\t\t\tFingerprint: ");
       ArmorUtil.L(this.StartBody(), this.GetFingerprintLength(), this.body);
       return  this.body.r();
@@ -1398,9 +1398,9 @@ internal sealed class IntendedRecipientSubpacket : PgpPacketBase {
    public override string ToString() {
       base.ToString();
       this.body.L("\r\n\t\t\tPublic-key Algorithm: ");
-      this.body.L(ArmorUtil.yn(this.GetLength()));
+      this.body.L(ArmorUtil.GetPublicKeyAlgorithmName(this.GetLength()));
       this.body.L("\r\n\t\t\tHash Algorithm: ");
-      this.body.L(ArmorUtil.yC(this.IsCritical()));
+      this.body.L(ArmorUtil.GetHashAlgorithmName(this.IsCritical()));
       this.body.L("\r\n\t\t\tHash: ");
       ArmorUtil.L(this.GetFingerprint(), this.Reset(), this.body);
       return this.body.r();
@@ -1461,7 +1461,7 @@ internal sealed class PreferredSymmetricAlgorithmsSubpacket : ValuePacket {
 
       for (int i = 0; i < checked((int)this.GetBytes()); i = checked((int)(unchecked((long)i) + 1L))) {
          this.body.L(", ");
-         this.body.L(ArmorUtil.yg( arr[i]));
+         this.body.L(ArmorUtil.GetSymmetricAlgorithmName( arr[i]));
       }
 
       return  this.body.r();
@@ -1479,7 +1479,7 @@ internal sealed class PreferredHashAlgorithmsSubpacket : ValuePacket {
 
       for (int i = 0; i < checked((int)this.GetBytes()); i = checked((int)(unchecked((long)i) + 1L))) {
          this.body.L(", ");
-         this.body.L(ArmorUtil.yC( arr[i]));
+         this.body.L(ArmorUtil.GetHashAlgorithmName( arr[i]));
       }
 
       return  this.body.r();
@@ -1497,7 +1497,7 @@ internal sealed class PreferredCompressionSubpacket : ValuePacket {
 
       for (int i = 0; i < checked((int)this.GetBytes()); i = checked((int)(unchecked((long)i) + 1L))) {
          this.body.L(", ");
-         this.body.L(ArmorUtil.yo( arr[i]));
+         this.body.L(ArmorUtil.GetCompressionName( arr[i]));
       }
 
       return  this.body.r();

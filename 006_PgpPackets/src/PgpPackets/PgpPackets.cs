@@ -150,7 +150,7 @@ namespace PgpPackets {
 					this.FlushOutput();
 				}
 
-				int u = ArmorUtil.Min(k, (131072 - bufferedCount));
+				int u = ArmorUtil.MinInt(k, (131072 - bufferedCount));
 
 				ArmorUtil.CopyBytes( d, p, inputBuffer, bufferedCount, u );
 
@@ -221,7 +221,7 @@ namespace PgpPackets {
 			// A negative declared length means no limit is known, so the request size is left as
 			// given; otherwise a read never crosses the end of the current chunk.
 			if (GetDeclaredLength() >= 0 ) {
-				k = ArmorUtil.Min(k, GetDeclaredLength());
+				k = ArmorUtil.MinInt(k, GetDeclaredLength());
 			}
 
 			// Returns -1 both for a zero request and for a drained final chunk, so callers see end
@@ -605,7 +605,7 @@ namespace PgpPackets {
 		public override String ToString() {
 			base.ToString();
 			base.body.AppendString("\r\n\tCompression Algorithm: ");
-			base.body.AppendString(ArmorUtil.GetCompressionAlgorithmName(GetAlgorithm()));
+			base.body.AppendString(ArmorUtil.GetCompressionName(GetAlgorithm()));
 			base.body.AppendString("\r\n\tCompressed Data: ");
 
 			if (HasInputSource() || this.GetReadPos()) {
@@ -979,7 +979,7 @@ namespace PgpPackets {
 		}
 
 		public long GetCreationTime() {
-			return (!PacketCodec.IsEmptyPacket(primarySignature) ? primarySignature.GetCreationTime() : ArmorUtil.CurrentTimeMillis());
+			return (!PacketCodec.IsEmptyPacket(primarySignature) ? primarySignature.GetCreationTime() : ArmorUtil.GetCurrentTimestamp());
 		}
 
 		public int GetKeySize() {
@@ -1281,7 +1281,7 @@ namespace PgpPackets {
 			long b = GetSignatureCreationTime();
 			long d = GetKeyId();
 
-			return d > 0 && ArmorUtil.CurrentTimeMillis() > b + d * 1000L;
+			return d > 0 && ArmorUtil.GetCurrentTimestamp() > b + d * 1000L;
 		}
 
 		/// <summary>
@@ -1419,7 +1419,7 @@ namespace PgpPackets {
 		}
 
 		public long GetCreationTime() {
-			return (!PacketCodec.IsEmptyPacket(revocationSignature) ? revocationSignature.GetCreationTime() : (ArmorUtil.CurrentTimeMillis()));
+			return (!PacketCodec.IsEmptyPacket(revocationSignature) ? revocationSignature.GetCreationTime() : (ArmorUtil.GetCurrentTimestamp()));
 		}
 
 		public int GetKeyBits() {

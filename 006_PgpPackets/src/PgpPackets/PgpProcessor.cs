@@ -291,7 +291,7 @@ namespace PgpPackets
 		public void AppendDetachedSignatureData(String value)
 		{
 			this.detachedSignatureData.W(value);
-			if (this.detachedSignatureData.C() >= 2 && ArmorUtil.Ed(this.detachedSignatureData.Lv(0)) && ArmorUtil.Ed(this.detachedSignatureData.Lv(1)) && !ArmorUtil.Eg(this.detachedSignatureData.r()))
+			if (this.detachedSignatureData.C() >= 2 && ArmorUtil.IsAlphanumeric(this.detachedSignatureData.Lv(0)) && ArmorUtil.IsAlphanumeric(this.detachedSignatureData.Lv(1)) && !ArmorUtil.Eg(this.detachedSignatureData.r()))
 			{
 				this.detachedSignatureData.j();
 				ArmorUtil.EC(value, this.detachedSignatureData);
@@ -590,7 +590,7 @@ namespace PgpPackets
 			PgpException error = null;
 			if (this.currentOperation != 0)
 			{
-				throw new PgpException(129, ArmorUtil.ER(129));
+				throw new PgpException(129, ArmorUtil.GetErrorMessage(129));
 			}
 			try
 			{
@@ -949,10 +949,10 @@ namespace PgpPackets
 			this.selectedCompression.LP(this.compressionName);
 			this.selectedSymmetric.LP(this.symmetricAlgorithmName);
 			ByteBuffer2 message = new ByteBuffer2();
-			byte compression = ArmorUtil.yq(this.GetDefaultCompressionName());
+			byte compression = ArmorUtil.ParseCompressionAlgorithm(this.GetDefaultCompressionName());
 			bool signing = this.currentOperation == 3 || this.currentOperation == 4;
 			bool encrypting = this.currentOperation == 2 || this.currentOperation == 4;
-			if (encrypting && ArmorUtil.yf(this.GetDefaultSymmetricName()) == 0)
+			if (encrypting && ArmorUtil.ParseSymmetricAlgorithm(this.GetDefaultSymmetricName()) == 0)
 			{
 				encrypting = false;
 			}
@@ -985,14 +985,14 @@ namespace PgpPackets
 					{
 						if (hash == 0)
 						{
-							hash = ArmorUtil.ET(this.GetHashAlgorithmName());
+							hash = ArmorUtil.ParseHashAlgorithm(this.GetHashAlgorithmName());
 						}
 						hash = ArmorUtil.o(key.GetFingerprint(), key.GetKeyCreationTime(), hash);
 					}
 				}
 				if ((this.autoSelectDsaHash || this.autoSelectHash) && found)
 				{
-					this.selectedHash.W(ArmorUtil.yC(hash));
+					this.selectedHash.W(ArmorUtil.GetHashAlgorithmName(hash));
 					message.W("Automatically selected signature hash algorithm: \"");
 					message.L(this.selectedHash.r());
 					message.L("\"");
@@ -1032,7 +1032,7 @@ namespace PgpPackets
 				}
 				if (this.autoSelectEncryption)
 				{
-					this.selectedSymmetric.W(ArmorUtil.yg(symmetric));
+					this.selectedSymmetric.W(ArmorUtil.GetSymmetricAlgorithmName(symmetric));
 					message.W("Automatically selected encryption algorithm: \"");
 					message.L(this.selectedSymmetric.r());
 					message.L("\"");
@@ -1041,7 +1041,7 @@ namespace PgpPackets
 			}
 			if (this.autoSelectCompression)
 			{
-				this.selectedCompression.W(ArmorUtil.yo(compression));
+				this.selectedCompression.W(ArmorUtil.GetCompressionName(compression));
 				message.W("Automatically selected compression method: \"");
 				message.L(this.selectedCompression.r());
 				message.L("\"");
@@ -1208,7 +1208,7 @@ namespace PgpPackets
 						PublicKeyEncryptedSessionPacket session = (PublicKeyEncryptedSessionPacket)packet;
 						keyId.j();
 						ArmorUtil.L(session.IsReady(), 8, keyId);
-						this.OnRecipientFound(keyId.r(), ArmorUtil.yn(session.MarkIdle()));
+						this.OnRecipientFound(keyId.r(), ArmorUtil.GetPublicKeyAlgorithmName(session.MarkIdle()));
 					}
 					else if (tag == 9 || tag == 18)
 					{
@@ -1376,7 +1376,7 @@ namespace PgpPackets
 				}
 				else if (packet.GetTag() == 3)
 				{
-					if (!ArmorUtil.EH(this.GetRecipientKeyId()))
+					if (!ArmorUtil.IsNullOrEmpty(this.GetRecipientKeyId()))
 					{
 						SymmetricKeyEncryptedSessionKeyPacket symmetricSession = (SymmetricKeyEncryptedSessionKeyPacket)packet;
 						symmetricSession.Decrypt(this.GetRecipientKeyId(), sessionKey);
@@ -1386,7 +1386,7 @@ namespace PgpPackets
 			}
 			ByteBuffer2 message = new ByteBuffer2();
 			message.W("Symmetric algorithm is: ");
-			message.L(ArmorUtil.yg(algorithm));
+			message.L(ArmorUtil.GetSymmetricAlgorithmName(algorithm));
 			this.LogInfo(message.r());
 			for (int i = 0; sessionKey.C() <= 0 && i < packets.r(); i++)
 			{
@@ -1413,7 +1413,7 @@ namespace PgpPackets
 			{
 				ByteBuffer2 error = new ByteBuffer2();
 				error.W("Unsupported symmetric algorithm: ");
-				error.L(ArmorUtil.yg(algorithm));
+				error.L(ArmorUtil.GetSymmetricAlgorithmName(algorithm));
 				error.L(".");
 				throw new PgpException(125, error.r());
 			}
@@ -1456,8 +1456,8 @@ namespace PgpPackets
 					end = ((end < 0) ? hashNames.C() : end);
 					name.S(hashNames.Lk(start), end - start);
 					name.q();
-					hashIds.j(ArmorUtil.ET(name.r()));
-					HashAlgorithm hash = ArmorUtil.o((int)ArmorUtil.ET(name.r()));
+					hashIds.j(ArmorUtil.ParseHashAlgorithm(name.r()));
+					HashAlgorithm hash = ArmorUtil.o((int)ArmorUtil.ParseHashAlgorithm(name.r()));
 					hashes.Add(hash);
 					end++;
 				}
@@ -1545,7 +1545,7 @@ namespace PgpPackets
 		{
 			ByteBuffer2 keyId = new ByteBuffer2();
 			ArmorUtil.L(signature.GetIssuerKeyId(), 8, keyId);
-			this.OnSignatureFound(keyId.r(), ArmorUtil.yC(signature.IsCritical()), ArmorUtil.yn(signature.Complete()));
+			this.OnSignatureFound(keyId.r(), ArmorUtil.GetHashAlgorithmName(signature.IsCritical()), ArmorUtil.GetPublicKeyAlgorithmName(signature.Complete()));
 			int status = 2;
 			PgpKey key = this.FindVerificationKey(keyId.r());
 			if (key != null)
@@ -1608,7 +1608,7 @@ namespace PgpPackets
 				}
 				if (!this.allowEmptyInput && !hasData)
 				{
-					throw new PgpException(141, ArmorUtil.ER(141));
+					throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 				}
 			}
 			catch (IOException ex)
@@ -1658,7 +1658,7 @@ namespace PgpPackets
 				ReadAll(this.inputStream, data);
 				if (!this.allowEmptyInput && data.C() <= 0)
 				{
-					throw new PgpException(141, ArmorUtil.ER(141));
+					throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 				}
 			}
 			if (data.C() <= 0)
@@ -2010,7 +2010,7 @@ namespace PgpPackets
 					PublicKeyEncryptedSessionPacket session = (PublicKeyEncryptedSessionPacket)packet;
 					keyId.j();
 					ArmorUtil.L(session.IsReady(), 8, keyId);
-					this.OnRecipientFound(keyId.r(), ArmorUtil.yn(session.MarkIdle()));
+					this.OnRecipientFound(keyId.r(), ArmorUtil.GetPublicKeyAlgorithmName(session.MarkIdle()));
 				}
 			}
 			if (infoOnly)
@@ -2038,7 +2038,7 @@ namespace PgpPackets
 				}
 				else if (packet.GetTag() == 3)
 				{
-					if (!ArmorUtil.EH(this.GetRecipientKeyId()))
+					if (!ArmorUtil.IsNullOrEmpty(this.GetRecipientKeyId()))
 					{
 						SymmetricKeyEncryptedSessionKeyPacket symmetricSession = (SymmetricKeyEncryptedSessionKeyPacket)packet;
 						symmetricSession.Decrypt(this.GetRecipientKeyId(), sessionKey);
@@ -2048,7 +2048,7 @@ namespace PgpPackets
 			}
 			ByteBuffer2 message = new ByteBuffer2();
 			message.W("Symmetric algorithm is: ");
-			message.L(ArmorUtil.yg(algorithm));
+			message.L(ArmorUtil.GetSymmetricAlgorithmName(algorithm));
 			this.LogInfo(message.r());
 			for (int i = start; sessionKey.C() <= 0 && i < end; i++)
 			{
@@ -2075,7 +2075,7 @@ namespace PgpPackets
 			{
 				ByteBuffer2 error = new ByteBuffer2();
 				error.W("Unsupported symmetric algorithm: ");
-				error.L(ArmorUtil.yg(algorithm));
+				error.L(ArmorUtil.GetSymmetricAlgorithmName(algorithm));
 				error.L(".");
 				throw new PgpException(125, error.r());
 			}
@@ -2127,9 +2127,9 @@ namespace PgpPackets
 				armor.SetWrapLines(this.splitHeaders);
 				armor.SetArmorType(this.GetArmorOutput() ? 0 : 99);
 				armor.StartWriting(this.outputStream);
-				bool compress = ArmorUtil.yq(this.GetCompressionName()) != 0;
+				bool compress = ArmorUtil.ParseCompressionAlgorithm(this.GetCompressionName()) != 0;
 				bool encrypt = this.currentOperation == 2 || this.currentOperation == 4;
-				if (encrypt && ArmorUtil.yf(this.GetDefaultSymmetricName()) == 0)
+				if (encrypt && ArmorUtil.ParseSymmetricAlgorithm(this.GetDefaultSymmetricName()) == 0)
 				{
 					encrypt = false;
 				}
@@ -2163,7 +2163,7 @@ namespace PgpPackets
 					this.LogInfo(message.r());
 					compressed.SetOutputSink(writer);
 					compressed.SetCompressionLevel(this.compressionLevel);
-					compressed.SetAlgorithm(ArmorUtil.yq(this.GetCompressionName()));
+					compressed.SetAlgorithm(ArmorUtil.ParseCompressionAlgorithm(this.GetCompressionName()));
 					this.LogPacket(compressed);
 					writer = compressed;
 				}
@@ -2174,7 +2174,7 @@ namespace PgpPackets
 					message.W("Starting one pass signature, signing algorithm is ");
 					message.L(this.GetSigningAlgorithmName());
 					this.LogInfo(message.r());
-					byte hashId = ArmorUtil.ET(this.GetSigningAlgorithmName());
+					byte hashId = ArmorUtil.ParseHashAlgorithm(this.GetSigningAlgorithmName());
 					if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, hashId))
 					{
 						ByteBuffer2 error = new ByteBuffer2();
@@ -2238,7 +2238,7 @@ namespace PgpPackets
 				while (read >= 0);
 				if (!this.allowEmptyInput && !hasData)
 				{
-					throw new PgpException(141, ArmorUtil.ER(141));
+					throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 				}
 				literal.FinishStream(false);
 				this.LogInfo("Finished writing PGPLiteralDataPacket");
@@ -2268,7 +2268,7 @@ namespace PgpPackets
 		}
 		private void StartEncryption(IArmorWriter writer, CompressionStreamBase stream)
 		{
-			byte algorithm = ArmorUtil.yf(this.GetEncryptionName());
+			byte algorithm = ArmorUtil.ParseSymmetricAlgorithm(this.GetEncryptionName());
 			if (algorithm != 0)
 			{
 				if (!ArmorUtil.K(AlgorithmTables.PreferredHashes, 8, algorithm))
@@ -2298,7 +2298,7 @@ namespace PgpPackets
 		}
 		private void EncodeClearSignedStreaming()
 		{
-			byte hashId = ArmorUtil.ET(this.GetSigningAlgorithmName());
+			byte hashId = ArmorUtil.ParseHashAlgorithm(this.GetSigningAlgorithmName());
 			if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, hashId))
 			{
 				ByteBuffer2 error = new ByteBuffer2();
@@ -2370,7 +2370,7 @@ namespace PgpPackets
 			while (read >= 0);
 			if (!this.allowEmptyInput && !hasData)
 			{
-				throw new PgpException(141, ArmorUtil.ER(141));
+				throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 			}
 			this.LogInfo("Finished writing message");
 			ByteBuffer2 message = new ByteBuffer2();
@@ -2396,7 +2396,7 @@ namespace PgpPackets
 			{
 				throw new PgpException(508, "Should not happen!");
 			}
-			byte hashId = ArmorUtil.ET(this.GetSigningAlgorithmName());
+			byte hashId = ArmorUtil.ParseHashAlgorithm(this.GetSigningAlgorithmName());
 			int signers = 0;
 			for (int i = 0; i < keys.r(); i++)
 			{
@@ -2451,9 +2451,9 @@ namespace PgpPackets
 			}
 			else
 			{
-				bool compress = ArmorUtil.yq(this.GetCompressionName()) != 0;
+				bool compress = ArmorUtil.ParseCompressionAlgorithm(this.GetCompressionName()) != 0;
 				bool encrypt = this.currentOperation == 2 || this.currentOperation == 4;
-				if (encrypt && ArmorUtil.yf(this.GetDefaultSymmetricName()) == 0)
+				if (encrypt && ArmorUtil.ParseSymmetricAlgorithm(this.GetDefaultSymmetricName()) == 0)
 				{
 					encrypt = false;
 				}
@@ -2463,7 +2463,7 @@ namespace PgpPackets
 				ReadAll(this.inputStream, data);
 				if (!this.allowEmptyInput && data.C() <= 0)
 				{
-					throw new PgpException(141, ArmorUtil.ER(141));
+					throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 				}
 				if (this.filename.C() > 0)
 				{
@@ -2500,7 +2500,7 @@ namespace PgpPackets
 					CompressedDataPacket compressed = new CompressedDataPacket();
 					ByteBuffer2 encoded = new ByteBuffer2();
 					compressed.SetCompressionLevel(this.compressionLevel);
-					compressed.SetAlgorithm(ArmorUtil.yq(this.GetCompressionName()));
+					compressed.SetAlgorithm(ArmorUtil.ParseCompressionAlgorithm(this.GetCompressionName()));
 					PacketCodec.WritePackets(packets, encoded);
 					compressed.Compress(encoded.m(), encoded.C());
 					packets.Clear();
@@ -2564,7 +2564,7 @@ namespace PgpPackets
 		}
 		private void CreateDetachedSignature(PacketList output)
 		{
-			byte hashId = ArmorUtil.ET(this.GetSigningAlgorithmName());
+			byte hashId = ArmorUtil.ParseHashAlgorithm(this.GetSigningAlgorithmName());
 			if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, hashId))
 			{
 				ByteBuffer2 error = new ByteBuffer2();
@@ -2617,7 +2617,7 @@ namespace PgpPackets
 				}
 				if (!this.allowEmptyInput && !hasData)
 				{
-					throw new PgpException(141, ArmorUtil.ER(141));
+					throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 				}
 			}
 			catch (IOException ex)
@@ -2651,7 +2651,7 @@ namespace PgpPackets
 			ArmorUtil.A(text, canonical);
 			if (!this.allowEmptyInput && canonical.C() <= 0)
 			{
-				throw new PgpException(141, ArmorUtil.ER(141));
+				throw new PgpException(141, ArmorUtil.GetErrorMessage(141));
 			}
 			literal.Append(canonical.m(), canonical.C());
 			literal.SetFormat(116);
@@ -2692,7 +2692,7 @@ namespace PgpPackets
 		}
 		private void SignLiteral(LiteralDataPacket literal, PacketList packets)
 		{
-			byte hashId = ArmorUtil.ET(this.GetSigningAlgorithmName());
+			byte hashId = ArmorUtil.ParseHashAlgorithm(this.GetSigningAlgorithmName());
 			if (!ArmorUtil.K(AlgorithmTables.PreferredCiphers, 7, hashId))
 			{
 				ByteBuffer2 error = new ByteBuffer2();
@@ -2748,7 +2748,7 @@ namespace PgpPackets
 		}
 		private void EncryptPackets(PacketList packets)
 		{
-			byte algorithm = ArmorUtil.yf(this.GetEncryptionName());
+			byte algorithm = ArmorUtil.ParseSymmetricAlgorithm(this.GetEncryptionName());
 			if (algorithm != 0)
 			{
 				if (!ArmorUtil.K(AlgorithmTables.PreferredHashes, 8, algorithm))
@@ -2780,8 +2780,8 @@ namespace PgpPackets
 		}
 		private void CreateSessionKeyPackets(PacketList packets, ByteBuffer2 sessionKey)
 		{
-			byte algorithm = ArmorUtil.yf(this.GetEncryptionName());
-			if (!ArmorUtil.EH(this.GetRecipientKeyId()))
+			byte algorithm = ArmorUtil.ParseSymmetricAlgorithm(this.GetEncryptionName());
+			if (!ArmorUtil.IsNullOrEmpty(this.GetRecipientKeyId()))
 			{
 				SymmetricKeyEncryptedSessionKeyPacket symmetricSession = new SymmetricKeyEncryptedSessionKeyPacket();
 				symmetricSession.SetAlgorithm(algorithm);
@@ -2790,7 +2790,7 @@ namespace PgpPackets
 			}
 			else
 			{
-				int keyLength = ArmorUtil.EK(algorithm) / 8;
+				int keyLength = ArmorUtil.GetSymmetricKeySize(algorithm) / 8;
 				sessionKey.j();
 				ArmorUtil.o(sessionKey, keyLength);
 				PacketList keys = this.encryptionKeys;

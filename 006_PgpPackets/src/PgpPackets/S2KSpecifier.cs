@@ -37,23 +37,23 @@ using nsoftware.MeltaBex;
       public int ReadHeader(byte[] data, int offset) {
         int length = 1;
 
-        if (data == null || data.Length <= offset) throw (new PgpException(105, ArmorUtil.ER(105)));
+        if (data == null || data.Length <= offset) throw (new PgpException(105, ArmorUtil.GetErrorMessage(105)));
         s2kType = data[offset++] & 0xFF;
         if (s2kType >= 0) {
-          if (data.Length <= offset) throw (new PgpException(105, ArmorUtil.ER(105)));
+          if (data.Length <= offset) throw (new PgpException(105, ArmorUtil.GetErrorMessage(105)));
           length++;
           hashAlgorithm = data[offset++] & 0xFF;
         }
 
         if (s2kType >= 1) {
-          if (data.Length - offset < 8) throw (new PgpException(105, ArmorUtil.ER(105)));
+          if (data.Length - offset < 8) throw (new PgpException(105, ArmorUtil.GetErrorMessage(105)));
           length += 8;
           salt.X(StringUtil.s(data, offset, 8), 8);
           offset += 8;
         }
 
         if (s2kType == 3) {
-          if (data.Length <= offset) throw (new PgpException(105, ArmorUtil.ER(105)));
+          if (data.Length <= offset) throw (new PgpException(105, ArmorUtil.GetErrorMessage(105)));
           length++;
           encodedCount = data[offset] & 0xFF;
         }
@@ -102,7 +102,7 @@ using nsoftware.MeltaBex;
                remaining -= input.C();
              }
            }
-           ArmorUtil.h(hash, ArmorConstants.r, 0);   //finish up
+           ArmorUtil.h(hash, ArmorConstants.EmptyBytes, 0);   //finish up
            ArmorUtil.C(hash, digest);
         }
         // Output is rounded up to whole bytes, e.g. 128 bits gives 16 bytes and 129 gives 17.
@@ -124,7 +124,7 @@ using nsoftware.MeltaBex;
 
         if (s2kType >= 0) {
           text.L(", Hash: ");
-          text.L(ArmorUtil.yC(hashAlgorithm));
+          text.L(ArmorUtil.GetHashAlgorithmName(hashAlgorithm));
         }
         if (s2kType >= 1) {
           text.L(", Salt: ");

@@ -208,7 +208,7 @@ namespace PgpPackets
 
             ByteBuffer2 message = new ByteBuffer2();
             message.W("Unsupport public-key algorithms: ");
-            message.L(ArmorUtil.yn(StartBody()));
+            message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
             throw new PgpException(109, message.r());
         }
 
@@ -270,7 +270,7 @@ namespace PgpPackets
             {
                 ByteBuffer2 message = new ByteBuffer2();
                 message.W("Unsupport public-key algorithms: ");
-                message.L(ArmorUtil.yn(StartBody()));
+                message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
                 throw new PgpException(109, message.r());
             }
         }
@@ -291,8 +291,8 @@ namespace PgpPackets
             {
                 // A version 3 key cannot be left unencrypted. An empty passphrase is refused
                 // unless the usage is already 0.
-                if (ArmorUtil.EH(d) && Reset() != 0)
-                    throw new PgpException(122, ArmorUtil.ER(122));
+                if (ArmorUtil.IsNullOrEmpty(d) && Reset() != 0)
+                    throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
 
                 EncryptV3SecretData(d);
             }
@@ -300,7 +300,7 @@ namespace PgpPackets
             {
                 // An empty passphrase switches to usage 0, with no encryption. A non-empty
                 // passphrase on an unencrypted key upgrades it to usage 254.
-                if (ArmorUtil.EH(d))
+                if (ArmorUtil.IsNullOrEmpty(d))
                 {
                     SetS2kUsage(0);
                 }
@@ -350,7 +350,7 @@ namespace PgpPackets
                         default:
                             ByteBuffer2 message = new ByteBuffer2();
                             message.W("Unsupport public-key algorithms: ");
-                            message.L(ArmorUtil.yn(StartBody()));
+                            message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
                             throw new PgpException(109, message.r());
                     }
 
@@ -377,7 +377,7 @@ namespace PgpPackets
                         // nonzero usages hash the encoded passphrase directly.
                         if (Reset() == 254 || Reset() == 255)
                         {
-                            GetCreationTime().DeriveKey(passphraseData, d, ArmorUtil.EK(IsCritical()));
+                            GetCreationTime().DeriveKey(passphraseData, d, ArmorUtil.GetSymmetricKeySize(IsCritical()));
                         }
                         else
                         {
@@ -425,8 +425,8 @@ namespace PgpPackets
                 throw new PgpException(508, "No secret key data, should not happen!");
 
             // An empty passphrase is only acceptable for a key stored with usage 0.
-            if (ArmorUtil.EH(d) && Reset() != 0)
-                throw new PgpException(122, ArmorUtil.ER(122));
+            if (ArmorUtil.IsNullOrEmpty(d) && Reset() != 0)
+                throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
 
             if (base.GetLength() == 3)
             {
@@ -450,7 +450,7 @@ namespace PgpPackets
                     ByteBuffer2 passphraseData = new ByteBuffer2();
                     if (Reset() == 254 || Reset() == 255)
                     {
-                        GetCreationTime().DeriveKey(passphraseData, d, ArmorUtil.EK(IsCritical()));
+                        GetCreationTime().DeriveKey(passphraseData, d, ArmorUtil.GetSymmetricKeySize(IsCritical()));
                     }
                     else
                     {
@@ -481,7 +481,7 @@ namespace PgpPackets
                     ByteBuffer2 calcCheckSum = new ByteBuffer2();
                     ArmorUtil.v(secKeyData.m(), secKeyData.C(), calcCheckSum);
                     if (difference.e(calcCheckSum.m(), calcCheckSum.C()) == false)
-                        throw new PgpException(122, ArmorUtil.ER(122));
+                        throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
                 }
                 else
                 {
@@ -490,7 +490,7 @@ namespace PgpPackets
                     ByteBuffer2 calcCheckSum = new ByteBuffer2();
                     ArmorUtil.C(h, calcCheckSum);
                     if (calcCheckSum.e(difference.m(), difference.C()) == false)
-                        throw new PgpException(122, ArmorUtil.ER(122));
+                        throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
                 }
 
                 // Existing private fields are cleared before reading, so ReadMpi fills them from
@@ -528,7 +528,7 @@ namespace PgpPackets
                     default:
                         ByteBuffer2 message = new ByteBuffer2();
                         message.W("Unsupport public-key algorithms: ");
-                        message.L(ArmorUtil.yn(StartBody()));
+                        message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
                         throw new PgpException(109, message.r());
                 }
             }
@@ -536,7 +536,7 @@ namespace PgpPackets
             {
                 // Every failure, including a bad checksum or bad parsing, is reported as a
                 // wrong-passphrase error.
-                throw new PgpException(exp, 122, ArmorUtil.ER(122));
+                throw new PgpException(exp, 122, ArmorUtil.GetErrorMessage(122));
             }
         }
 
@@ -619,7 +619,7 @@ namespace PgpPackets
                         p.j(); q.j(); u.j();
                     }
                     else
-                        throw new PgpException(122, ArmorUtil.ER(122));
+                        throw new PgpException(122, ArmorUtil.GetErrorMessage(122));
                 }
 
                 primeP.LP(p);
@@ -629,7 +629,7 @@ namespace PgpPackets
             }
             catch (Exception exp)
             {
-                throw new PgpException(exp, 122, ArmorUtil.ER(122));
+                throw new PgpException(exp, 122, ArmorUtil.GetErrorMessage(122));
             }
         }
 
@@ -742,7 +742,7 @@ namespace PgpPackets
             }
             catch (Exception exp)
             {
-                throw new PgpException(exp, 123, ArmorUtil.ER(123));
+                throw new PgpException(exp, 123, ArmorUtil.GetErrorMessage(123));
             }
         }
 
@@ -800,7 +800,7 @@ namespace PgpPackets
             // A packet cannot be written before EncryptSecretData or a parse has filled
             // secretData.
             if (secretData.C() <= 0)
-                throw new PgpException(113, ArmorUtil.ER(113));
+                throw new PgpException(113, ArmorUtil.GetErrorMessage(113));
             
             d.k(secretData.m(), secretData.C());
         }
@@ -850,14 +850,14 @@ namespace PgpPackets
             else if (Reset() == 254 || Reset() == 255)
             {
                 this.body.L("\r\n\t\tSymmetric Alg: ");
-                this.body.L(ArmorUtil.yg(IsCritical()));
+                this.body.L(ArmorUtil.GetSymmetricAlgorithmName(IsCritical()));
                 this.body.L("\r\n\t\tS2K: ");
                 this.body.L(s2kSpecifier.ToString());
             }
             else
             {
                 this.body.L("\r\n\t\tSymmetric Alg: ");
-                this.body.L(ArmorUtil.yg(IsCritical()));
+                this.body.L(ArmorUtil.GetSymmetricAlgorithmName(IsCritical()));
             }
 
             // The MPIs are printed only when already decrypted; otherwise only the encrypted

@@ -61,11 +61,11 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
             {
                 read = 0;
                 read = ReadFromSource(header, headerLength);
-                headerLength = ArmorUtil.Ef(headerLength, read);
+                headerLength = ArmorUtil.MinInt(headerLength, read);
             }
             else
             {
-                headerLength = ArmorUtil.Ef(headerLength, GetLength());
+                headerLength = ArmorUtil.MinInt(headerLength, GetLength());
                 ArmorUtil.w(GetBytes(), (int)(0), header,(int) (0), headerLength);
             }
             // Fewer bytes than the prefix means the check bytes cannot be compared, so the packet
@@ -98,7 +98,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -114,7 +114,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -141,7 +141,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -153,7 +153,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -203,7 +203,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
             }
             catch (Exception e)
             {
-                throw new PgpException(e, 130, ArmorUtil.ER(130));
+                throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
             }
         }
     }
@@ -234,7 +234,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
             }
             catch (Exception e)
             {
-                throw new PgpException(e, 123, ArmorUtil.ER(123));
+                throw new PgpException(e, 123, ArmorUtil.GetErrorMessage(123));
             }
             this.WritePacketData(output, length);
         }
@@ -261,7 +261,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 123, ArmorUtil.ER(123));
+            throw new PgpException(e, 123, ArmorUtil.GetErrorMessage(123));
         }
         this.WritePacketData(output.m(), output.C());
     }
@@ -272,7 +272,7 @@ internal sealed class SymmetricDataPacket : CompressionStreamBase
         // otherwise there is nothing to output.
         if (!((this.GetReadPos() || (encryptedData.C() > 0))))
         {
-            throw new PgpException(113, ArmorUtil.ER(113));
+            throw new PgpException(113, ArmorUtil.GetErrorMessage(113));
         }
         else
         {

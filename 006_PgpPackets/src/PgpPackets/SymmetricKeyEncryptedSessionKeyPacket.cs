@@ -72,7 +72,7 @@ internal sealed class SymmetricKeyEncryptedSessionKeyPacket : PgpPacketBase
     {
         try
         {
-            this.GetStringToKey().DeriveKey(key, passphrase, ArmorUtil.EK(this.algorithm));
+            this.GetStringToKey().DeriveKey(key, passphrase, ArmorUtil.GetSymmetricKeySize(this.algorithm));
             // With no encrypted key bytes, the derived key itself is used as the session key.
             if ((!((this.GetEncryptedKey() == null) || (this.GetTag() <= 0))))
             {
@@ -86,7 +86,7 @@ internal sealed class SymmetricKeyEncryptedSessionKeyPacket : PgpPacketBase
         }
         catch (Exception e)
         {
-            throw new PgpException(e, 130, ArmorUtil.ER(130));
+            throw new PgpException(e, 130, ArmorUtil.GetErrorMessage(130));
         }
     }
 
@@ -130,7 +130,7 @@ internal sealed class SymmetricKeyEncryptedSessionKeyPacket : PgpPacketBase
         this.body.L("\r\n\tVersion: ");
         this.body.f(this.IsNewFormat());
         this.body.L("\r\n\tSymmetric Algorithm: ");
-        this.body.L(ArmorUtil.yg(this.IsSubpacket()));
+        this.body.L(ArmorUtil.GetSymmetricAlgorithmName(this.IsSubpacket()));
         this.body.L("\r\n\tS2K: ");
         this.body.L(this.stringToKey.ToString());
         this.body.L("\r\n\tEncrypted Session Key: ");

@@ -130,7 +130,7 @@ namespace PgpPackets
 				decrypted.e(elGamal.J(new byte[][] {
 					ResetReadPos(), GetBytes() }));
 			}
-			else if(ArmorUtil.Ez(MarkIdle()))
+			else if(ArmorUtil.IsRsaAlgorithm(MarkIdle()))
 			{
 				if(!(key is RSAParameters))
 					throw new PgpException(508, "Mismatch key and algorithm, should not happen!");
@@ -207,7 +207,7 @@ namespace PgpPackets
 				SetFirstEncryptedValue(values[0], values[0].Length);
 				SetSecondEncryptedValue(values[1], values[1].Length);
 			}
-			else if(ArmorUtil.Ez(MarkIdle()))
+			else if(ArmorUtil.IsRsaAlgorithm(MarkIdle()))
 			{
 				if(!(key is RSAParameters))
 					throw new PgpException(508, "Mismatch key and algorithm, should not happen!");
@@ -224,7 +224,7 @@ namespace PgpPackets
 				}
 				SetFirstEncryptedValue(encrypted.m(), encrypted.C());
 				// RSA produces a single value, so the second value is cleared to zero length.
-				SetSecondEncryptedValue(ArmorConstants.r, 0);
+				SetSecondEncryptedValue(ArmorConstants.EmptyBytes, 0);
 			}
 			else if(MarkIdle() == 18)
 			{
@@ -267,8 +267,8 @@ namespace PgpPackets
 			PgpPacketBase.WriteNumber(output, publicKeyAlgorithm, 1);
 			// An empty first value cannot be serialized for any algorithm.
 			if(firstEncryptedValue.C() <= 0)
-				throw new PgpException(113, ArmorUtil.ER(113));
-			if(ArmorUtil.Ez(publicKeyAlgorithm))
+				throw new PgpException(113, ArmorUtil.GetErrorMessage(113));
+			if(ArmorUtil.IsRsaAlgorithm(publicKeyAlgorithm))
 			{
 				PgpPacketBase.WriteMpiPadded(output, firstEncryptedValue.m(), firstEncryptedValue.C());
 			}
@@ -288,7 +288,7 @@ namespace PgpPackets
 			{
 				ByteBuffer2 message = new ByteBuffer2();
 				message.W("Unsupport public-key algorithms: ");
-				message.L(ArmorUtil.yn(publicKeyAlgorithm));
+				message.L(ArmorUtil.GetPublicKeyAlgorithmName(publicKeyAlgorithm));
 				throw new PgpException(109, message.r());
 			}
 		}
@@ -304,7 +304,7 @@ namespace PgpPackets
 			secondEncryptedValue.j();
 			// For an unrecognised algorithm no encrypted values are read; both values stay empty
 			// after being cleared.
-			if(ArmorUtil.Ez(publicKeyAlgorithm))
+			if(ArmorUtil.IsRsaAlgorithm(publicKeyAlgorithm))
 			{
 				ReadMpi(firstEncryptedValue);
 			}
@@ -334,10 +334,10 @@ namespace PgpPackets
 			body.L("\r\n\tKeyId: ");
 			ArmorUtil.L(IsReady(), 8, body);
 			body.L("\r\n\tPublic-key algorithm: ");
-			body.L(ArmorUtil.yn(MarkIdle()));
+			body.L(ArmorUtil.GetPublicKeyAlgorithmName(MarkIdle()));
 			body.L("\r\n\tSymmetric algorithm: ");
-			body.L(ArmorUtil.yg(Complete()));
-			if(ArmorUtil.Ez(MarkIdle()))
+			body.L(ArmorUtil.GetSymmetricAlgorithmName(Complete()));
+			if(ArmorUtil.IsRsaAlgorithm(MarkIdle()))
 			{
 				body.L("\r\n\tField1: ");
 				ArmorUtil.L(ResetReadPos(), StartBody(), body);
@@ -370,18 +370,18 @@ namespace PgpPackets
 			{
 				throw new PgpException(errorCode, "Unsupported KDF Hash algorithm.");
 			}
-			byte[] oid = ArmorUtil.EA(remoteKey.AlgorithmId);
+			byte[] oid = ArmorUtil.GetEccAlgorithmOid(remoteKey.AlgorithmId);
 			PgpPacketBase.WriteLengthPrefixed(buffer, oid);
 			// The sender identifier string is fixed and fed into the key derivation, so both ends
 			// must use exactly these bytes.
 			byte[] algorithmId = new byte[] { 18 }, senderId = StringUtil.Dt("Anonymous Sender    ");
-			string hashName = ArmorUtil.yC(hashAlgorithm);
+			string hashName = ArmorUtil.GetHashAlgorithmName(hashAlgorithm);
 			ByteBuffer2 kek = new ByteBuffer2();
 			EcDhKeyAgreement agreement = (EcDhKeyAgreement)CryptoHelper.U("ECDH");
 			agreement.J(localKey);
 			kek.e(agreement.l(remoteKey, hashName, buffer.m(), algorithmId, kdfParams.m(), senderId, fingerprint.m()));
 			// The derived key is cut to the key size of the chosen symmetric algorithm, in bytes.
-			kek.LY(ArmorUtil.EK(symAlgorithm) / 8);
+			kek.LY(ArmorUtil.GetSymmetricKeySize(symAlgorithm) / 8);
 			if(wrap)
 			{
 				// Padding is always added, from 1 to 8 bytes, each holding the pad count. Example:
@@ -703,7 +703,7 @@ namespace PgpPackets
 				{
 					ByteBuffer2 message = new ByteBuffer2();
 					message.W("Unsupport public-key algorithms: ");
-					message.L(ArmorUtil.yn(StartBody()));
+					message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
 					throw new PgpException(109, message.r());
 				}
 			}
@@ -765,7 +765,7 @@ namespace PgpPackets
 			{
 				ByteBuffer2 message = new ByteBuffer2();
 				message.W("Unsupport public-key algorithms: ");
-				message.L(ArmorUtil.yn(StartBody()));
+				message.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
 				throw new PgpException(109, message.r());
 			}
 		}
@@ -873,7 +873,7 @@ namespace PgpPackets
 				case 18:
 				case 19:
 				case 22:
-					byte[] oid = ArmorUtil.EA(GetCurveId());
+					byte[] oid = ArmorUtil.GetEccAlgorithmOid(GetCurveId());
 					PgpPacketBase.WriteLengthPrefixed(output, oid);
 					PgpPacketBase.WriteMpiPadded(output,ecPoint.m(),ecPoint.C());
 					if(algorithm == 18)
@@ -891,7 +891,7 @@ namespace PgpPackets
 				default:
 					ByteBuffer2 message = new ByteBuffer2();
 					message.L("Unsupport public-key algorithms: ");
-					message.L(ArmorUtil.yn(algorithm));
+					message.L(ArmorUtil.GetPublicKeyAlgorithmName(algorithm));
 					throw new PgpException(109, message.r());
 			}
 		}
@@ -941,7 +941,7 @@ namespace PgpPackets
 					ecPoint.j();
 					ReadLengthPrefixed(oid);
 					ReadMpi(ecPoint);
-					curveId = ArmorUtil.EB(oid.m());
+					curveId = ArmorUtil.GetEccAlgorithmId(oid.m());
 					if(algorithm == 18)
 					{
 						int kdfLength = ReadBytes(1);
@@ -985,7 +985,7 @@ namespace PgpPackets
 				body.f(MarkBodyReady());
 			}
 			body.L("\r\n\tAlgorithm: ");
-			body.L(ArmorUtil.yn(StartBody()));
+			body.L(ArmorUtil.GetPublicKeyAlgorithmName(StartBody()));
 			switch(StartBody())
 			{
 				case 1:
@@ -1018,7 +1018,7 @@ namespace PgpPackets
 				case 19:
 				case 22:
 					body.L("\r\n\tCurve name: ");
-					body.L(ArmorUtil.yy(GetCurveId()));
+					body.L(ArmorUtil.GetCurveName(GetCurveId()));
 					body.L("\r\n\tEC point: ");
 					ArmorUtil.L(GetEcPoint(), GetEcPointLength(), body);
 					break;
