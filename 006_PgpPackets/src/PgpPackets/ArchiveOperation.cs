@@ -307,8 +307,6 @@ namespace PgpPackets
                 // PrepareOutputFile may have swapped the name through the overwrite prompt, so the
                 // possibly new name is stored back.
                 ArchiveName = fileArray[0];
-                if (isOutFile)
-                    CreateOutputDirectories(ArchiveName);
 				return isOutFile;
 			}
 			catch (System.IO.IOException e)
@@ -400,9 +398,9 @@ namespace PgpPackets
 					else
 						BytesProcessed += count;
 					if (EnableStreaming)
-						ReportProgress(buffer, count, entryName, BytesProcessed);
+						ReportProgress(buffer, 0, count, entryName, BytesProcessed);
 					else
-						ReportProgress(null, 0, entryName, BytesProcessed);
+						ReportProgress(null, 0, 0, entryName, BytesProcessed);
 					total += count;
 					if (output != null)
 						output.Write(buffer, 0, count);
@@ -589,19 +587,19 @@ namespace PgpPackets
 			return base.GetSetting(ctx);
 		}
 		
-		public void  ReportProgress(byte[] data, int length, string destination, long position)
+		public void  ReportProgress(byte[] data, int offset, int length, string destination, long position)
 		{
             // Percent is position * 100 / TotalBytes in integer math, for example 2048 of 8192
             // gives 25. It stays 0 when TotalBytes is 0.
             long p = 0;
             if (TotalBytes != 0)
                 p = (100 * position) / TotalBytes;
-            // A partly filled buffer is copied to an array of the exact length, so listeners never
-            // see stale bytes past the count.
-            if (length != 0 && length < data.Length)
+            // A slice at an offset or a partly filled buffer is copied to an array of the exact
+            // length, so listeners see only the bytes written.
+            if (offset != 0 || (length != 0 && length < data.Length))
             {
                 byte[] nwSrc = new byte[length];
-                ArrayUtil.Copy(data, 0, nwSrc, 0, length);
+                ArrayUtil.Copy(data, offset, nwSrc, 0, length);
                 OnProgress(nwSrc, destination, position, (int) p);
             }
             else

@@ -151,13 +151,7 @@ namespace PgpPackets
 
         public void WriteBytes(byte[] buffer, int offset, int length)
         {
-            byte[] data = buffer;
-            if (offset != 0)
-            {
-                data = new byte[length];
-                Array.Copy(buffer, offset, data, 0, length);
-            }
-            this.ReportProgress(data, length, ArchiveName, BytesProcessed);
+            this.ReportProgress(buffer, offset, length, ArchiveName, BytesProcessed);
         }
 
         private void ExtractCurrentEntry()

@@ -36,13 +36,7 @@ namespace PgpPackets
 
 		public void WriteInput(byte[] data, int offset, int count)
 		{
-			if (offset != 0)
-			{
-				byte[] slice = new byte[count];
-				Array.Copy(data, offset, slice, 0, count);
-				data = slice;
-			}
-			this.ReportProgress(data, count, ArchiveName, BytesProcessed);
+			this.ReportProgress(data, offset, count, ArchiveName, BytesProcessed);
 		}
 
 		public string GetOutputPath()
