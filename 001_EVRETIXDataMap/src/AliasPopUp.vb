@@ -34,6 +34,7 @@ Public Class AliasPopUp
     Private Sub SaveBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveBtn.Click
         Logger.log.Debug("Enter:" & System.Reflection.MethodInfo.GetCurrentMethod.name)
         SaveAlias()
+        If Not mSaved Then Exit Sub
 
         ' The combos are cleared after SaveAlias returns; the values handlers need were already
         ' copied into the public fields, so clearing here does not change what they saw.
@@ -51,6 +52,7 @@ Public Class AliasPopUp
         Logger.log.Debug("Enter:" & System.Reflection.MethodInfo.GetCurrentMethod.name)
         Dim iCompare As String
         Dim iValueCorrect As Boolean = False
+        mSaved = False
         If tbmemo.Text = "" Then
             MsgBox("You must enter something in the contains field.", MsgBoxStyle.Exclamation)
             Exit Sub
@@ -73,6 +75,7 @@ Public Class AliasPopUp
         Me.CustomerJob = ucbCustomerJob.Text
         ' Handlers get Nothing as EventArgs and must read the public fields instead; those fields
         ' are filled just above, so the order here matters.
+        mSaved = True
         RaiseEvent DataSaved(Me, Nothing)
         Logger.log.Debug("Exit:" & System.Reflection.MethodInfo.GetCurrentMethod.name)
     End Sub
@@ -268,6 +271,7 @@ Public Class AliasPopUp
     Public Memo As String
     Public TranClass As String
     Public CustomerJob As String
+    Private mSaved As Boolean
 
 
 End Class
