@@ -41,6 +41,7 @@ Public Class DataFilesForm
             ' Choosing Cancel in the prompt leaves the form open with edits kept.
             If MsgBox("Mappings have changed.  Your changes will be lost.  Do you want to continue?", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                 p_DataMap.DataMap_TB.RejectChanges()
+                p_DataMap.DataMapFile_TB.RejectChanges()
                 ' Hide keeps this form instance undisposed.
                 Me.Hide()
             End If
