@@ -128,12 +128,15 @@ Public Class DataMapperForm
     End Sub
 
     ''' <summary>
-    ''' FormClosed fires after the form has already closed, so the OK/Cancel answer cannot keep it
-    ''' open. It only decides whether pending edits are rejected; on Cancel they stay pending in the
-    ''' mapper's table.
+    ''' A close by the user is cancelled, so the same instance is hidden and can be shown again. On
+    ''' OK pending edits are rejected and the form hides; on Cancel the form stays open and the edits
+    ''' stay pending in the mapper's table.
     ''' </summary>
-    Private Sub DataMapperForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub DataMapperForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Logger.log.Debug("Enter:" & Reflection.MethodBase.GetCurrentMethod.Name)
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+        End If
         If p_DataMap.DataMap_TB.GetChanges Is Nothing = False Then
             If MsgBox("Mappings have changed.  Your changes will be lost.  Do you want to continue?", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                 p_DataMap.DataMap_TB.RejectChanges()

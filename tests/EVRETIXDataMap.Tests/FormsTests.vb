@@ -45,4 +45,16 @@ Public Class FormsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClosingTheRuleFormHidesItSoItCanBeShownAgain()
+        Dim tables As New CommonTables
+        Using form As New DataMapperForm(_mapper, True, True, True, True, tables.ComboDisplay, tables.Accounts, tables.Classes, tables.Customers)
+            form.ShowForm()
+            form.Close()
+            Assert.False(form.Visible)
+            form.ShowForm()
+            Assert.True(form.Visible)
+        End Using
+    End Sub
+
 End Class
