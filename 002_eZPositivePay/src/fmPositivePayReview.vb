@@ -430,9 +430,10 @@ Public Class fmPositivePayReview
                     Logger.log.Info(String.Format("export:{0}|, status:{1}|, filter:{2}|, name:{3}|, amount:{4}| accountId:{5}", gRow.Cells("Export").Value, gRow.Cells("Status").Value.ToString, gRow.IsFilteredOut, gRow.Cells("Payee").Value.ToString, gRow.Cells("Amount").Value.ToString, _acctId))
 
                     ' A row goes to the file only when Export is checked, its status is not
-                    ' "Ignore Check", and the grid's column filter shows it. Rows marked "Already
-                    ' Exported" and checked through Check All are written again.
-                    If gRow.Cells("Export").Value And Not gRow.Cells("Status").Value.ToString.Equals("Ignore Check") And Not gRow.IsFilteredOut Then
+                    ' "Ignore Check" or "Already Ignored", and the grid's column filter shows it.
+                    ' Rows marked "Already Exported" and checked through Check All are written
+                    ' again.
+                    If gRow.Cells("Export").Value And Not gRow.Cells("Status").Value.ToString.Equals("Ignore Check") And Not gRow.Cells("Status").Value.ToString.Equals("Already Ignored") And Not gRow.IsFilteredOut Then
                         ' If the format contains any mapping row named "fixed", the fixed-width
                         ' builder is used. Otherwise the delimited builder is used.
                         If acctExportFormat(_acctId).Select("mappingname='fixed'").Length > 0 Then
@@ -504,8 +505,11 @@ Public Class fmPositivePayReview
                         ' those lines.
                         AddHeaderAndTrailer(acctExportFile(gLocalAppRow.Id), acctExportFormat(gLocalAppRow.Id), gLocalAppRow, acctjtransCount(gLocalAppRow.Id), acctTotalAmount(gLocalAppRow.Id), acctjtransCount(gLocalAppRow.Id) - acctjIgnoreCount(gLocalAppRow.Id))
 
-                        ' When no endpoint name matches the account's EndPoint, nothing is written
-                        ' and no error is recorded for the account.
+                        ' When no endpoint name matches the account's EndPoint and there is content,
+                        ' nothing is written and an error is recorded for the account.
+                        If theEndpointSetting Is Nothing And acctExportFile(gLocalAppRow.Id).ToString.Length > 0 Then
+                            Throw New Exception($"No endpoint named {gLocalAppRow.EndPoint} is configured.")
+                        End If
                         If theEndpointSetting IsNot Nothing And acctExportFile(gLocalAppRow.Id).ToString.Length > 0 Then
                             If theEndpointSetting.ExportType = "File" Then
                                 ExportToFile(acctExportFile(gLocalAppRow.Id).ToString, acctFileName(gLocalAppRow.Id), StartUp.GApplicationSettings.DefaultFileLocation, theEndpointSetting)
@@ -622,11 +626,15 @@ Public Class fmPositivePayReview
                 ' through StreamWriter's default UTF-8, so a payee with non-ASCII characters is
                 ' encoded differently on the two paths.
                 Dim filestream As New System.IO.MemoryStream(System.Text.Encoding.Default.GetBytes(fileContents))
-                If Not String.IsNullOrEmpty(endpoint.FtpUploadFolder) Then
-                    CType(ftpTransfer.FTPSession, ComponentPro.IO.IFileSystem).SetCurrentDirectory(endpoint.FtpUploadFolder)
-                End If
-                ftpTransfer.FTPSession.UploadFile(filestream, filename)
-                ftpTransfer.FTPSession.Disconnect()
+                Try
+                    If Not String.IsNullOrEmpty(endpoint.FtpUploadFolder) Then
+                        CType(ftpTransfer.FTPSession, ComponentPro.IO.IFileSystem).SetCurrentDirectory(endpoint.FtpUploadFolder)
+                    End If
+                    ftpTransfer.FTPSession.UploadFile(filestream, filename)
+                Finally
+                    ftpTransfer.FTPSession.Disconnect()
+                    ftpTransfer.Dispose()
+                End Try
                 Logger.log.Info("File (" & filename & ") uploaded to " & endpoint.FtpUploadServer)
             Else
                 Throw New Exception($"Login Failed to {endpoint.FtpUploadServer}")
@@ -653,9 +661,9 @@ Public Class fmPositivePayReview
         End If
         Dim fullPath As String = $"{exportlocation}//{filename}"
         ' StreamWriter overwrites any existing file with the same name.
-        Dim excelExport As New System.IO.StreamWriter(fullPath)
-        excelExport.Write(fileContents)
-        excelExport.Close()
+        Using excelExport As New System.IO.StreamWriter(fullPath)
+            excelExport.Write(fileContents)
+        End Using
         Logger.log.Info("File " & fullPath & " saved. ")
         Logger.log.Debug("Exit Export to File")
     End Sub
@@ -670,8 +678,7 @@ Public Class fmPositivePayReview
         Dim exportMappingFiles As New Dictionary(Of String, String)
         Try
             ' The first pass reads named settings (rows with a MappingName). A duplicate name
-            ' makes Add throw, and the empty catch then stops reading, so later settings such as
-            ' the separator keep their defaults.
+            ' makes Add throw, and the error is logged and passed to the caller.
             For Each row As BankAccount.TranMappings.ExcelCSVMappingRow In excelformat.Rows
                 If Not String.IsNullOrEmpty(row("MappingName").ToString) Then
                     exportMappingFiles.Add(row("MappingName").ToString, row("Value").ToString)
@@ -681,7 +688,8 @@ Public Class fmPositivePayReview
                 End If
             Next
         Catch ex As Exception
-
+            Logger.log.Error("Error reading the named mapping settings. Exception: " & ex.Message)
+            Throw
         End Try
 
         Try
@@ -890,7 +898,8 @@ Public Class fmPositivePayReview
                 End If
             Next
         Catch ex As Exception
-
+            Logger.log.Error("Error reading the named mapping settings. Exception: " & ex.Message)
+            Throw
         End Try
         ' The total in cents, e.g. 1234.56 gives 123456. Totals above 21,474,836.47 overflow Int32
         ' and throw.
@@ -1025,7 +1034,8 @@ Public Class fmPositivePayReview
                 End If
             Next
         Catch ex As Exception
-
+            Logger.log.Error("Error reading the named mapping settings. Exception: " & ex.Message)
+            Throw
         End Try
         Try
 
@@ -1035,9 +1045,8 @@ Public Class fmPositivePayReview
 
                 checkIssueDT.RowFilter = filterdate
                 If checkIssueDT.Count > 0 Then
-                    ' The replacement date always uses MMddyyyy, whatever the dateformat setting
-                    ' says.
-                    transDate = DateTime.Parse(CStr(checkIssueDT.Item(0)("CheckDate").ToString)).ToString("MMddyyyy")
+                    ' The replacement date uses the dateformat setting.
+                    transDate = DateTime.Parse(CStr(checkIssueDT.Item(0)("CheckDate").ToString)).ToString(dateFormat)
                 End If
             End If
             If exportrow.Cells("Amount").Value > 0 Then

@@ -92,6 +92,10 @@ Public Class ExportFormatTests
         Assert.Equal("I000123456789000010010000012550|125.50|260105|01052026|ON  S I|O'NEIL & SONS, INC.|021000021|Operating".PadRight(120),
                      _review.CreateFixedRow(GridRow("CHK001001"), fmt, _prefs(0)))
         Assert.StartsWith("V000123456789000010020000000000|0.00|260203|", _review.CreateFixedRow(GridRow("1002"), fmt, _prefs(0)))
+        ' A void that takes the date of its earlier export still writes it in the format's dateformat.
+        _prefs(0).UseExportDateForVoid = "Yes"
+        _review.AddToExports(GridRow("1002"), "PP-Operating")
+        Assert.StartsWith("V000123456789000010020000000000|0.00|260203|", _review.CreateFixedRow(GridRow("1002"), fmt, _prefs(0)))
     End Sub
 
     <Fact>
@@ -129,6 +133,16 @@ Public Class ExportFormatTests
                      StoredChecks(_folder).Select(Function(r) $"{r.CheckNumber} {r.ExportFileName.Split("."c)(0)}").OrderBy(Function(s) s))
         Assert.Contains("Operating account exported 2 and ignored 1 checks", PPImportUIProcess.AuditLog.Last().Details)
         Assert.Equal({"0", "0"}, {_review.lblIssuedChecksNumber.Text, _review.lblVoidedCheckNumber.Text})
+    End Sub
+
+    <Fact>
+    Public Sub ACheckedAlreadyIgnoredCheckIsIgnoredAgainAndNotWritten()
+        GridRow("1003").Cells("Status").Value = "Already Ignored"
+        GridRow("1003").Cells("Export").Value = True
+        RunUnattended(Sub() _review.btnExport_Click(_review.btnExport, EventArgs.Empty))
+
+        Assert.DoesNotContain(File.ReadAllLines(Directory.GetFiles(StartUp.GApplicationSettings.DefaultFileLocation, "PP-Operating.*.csv").Single()), Function(l) l.Contains(",1003,"))
+        Assert.Contains("Operating account exported 2 and ignored 1 checks", PPImportUIProcess.AuditLog.Last().Details)
     End Sub
 
     <Fact>
