@@ -224,6 +224,7 @@ Public Class fmRegistration
                 oBusinessReg.Email = EmailTB.Text
             Else
                 missingData = True
+                RegistrationEP.SetError(EmailTB, "")
                 RegistrationEP.SetError(VerifyEmailTB, "The verify email address does not match the email address.")
             End If
         End If
