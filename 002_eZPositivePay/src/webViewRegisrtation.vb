@@ -31,6 +31,10 @@ Public Class webViewRegisrtation
         Logger.log.Debug("Enter WebViewRegisration InstalledRegistered")
 
         Dim RetVal As Boolean = False
+        Dim prevCountry = StartUp._AcctingSoftwareCountry
+        Dim prevVersion = StartUp._AcctingSoftwareVersion
+        Dim prevYear = StartUp._AcctingSoftwareYear
+        Dim prevRegConfig = StartUp.GRegConfig
 
         Try
 
@@ -94,7 +98,11 @@ Public Class webViewRegisrtation
 
             RetVal = True
         Catch ex As Exception
-
+            Logger.log.Error("Error saving registration information.", ex)
+            StartUp._AcctingSoftwareCountry = prevCountry
+            StartUp._AcctingSoftwareVersion = prevVersion
+            StartUp._AcctingSoftwareYear = prevYear
+            StartUp.GRegConfig = prevRegConfig
         End Try
 
         Return RetVal
