@@ -102,8 +102,12 @@ Module StartUp
 
         _MyAppDataPath = Directory.GetParent(Directory.GetParent(appdatapath).ToString).ToString '- SetUp in the StartUp File
 
-        'Create the Audit Log
-        G_AuditLog = New AuditLog.AuditLogger(_MyAppDataPath, "AuditLog.log")
+        'Create the Audit Log. An unreadable log is left as it is, and audit rows are then not saved.
+        Try
+            G_AuditLog = New AuditLog.AuditLogger(_MyAppDataPath, "AuditLog.log")
+        Catch ex As Exception
+            Logger.log.Error("Error opening the audit log.", ex)
+        End Try
 
         'Set Config file name for FSPID
         Dim appcfg As AppConfig = New AppConfig

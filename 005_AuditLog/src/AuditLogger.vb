@@ -24,9 +24,10 @@ Public Class AuditLogger
             ' A missing file is created empty.
             P_AuditLog.WriteXml(P_Path & "\" & P_File)
         Catch ex As Exception
-            ' Any other read error starts an empty log, and the next Flush overwrites the file
-            ' with it.
+            ' Any other read error starts an empty log and is passed to the caller, so the
+            ' existing file is not overwritten with it.
             P_AuditLog = New AuditLogDataTable
+            Throw
         End Try
     End Sub
 
@@ -45,6 +46,7 @@ Public Class AuditLogger
             P_AuditLog.AddAuditLogRow(iSessionID, iUserID, iSeverity, iMachineName, iTimeStamp, iAction, iTitle, iBusinessid, iFSPID, iMessage, iFK_TRNID)
             Flush()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

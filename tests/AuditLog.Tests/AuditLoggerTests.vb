@@ -41,4 +41,13 @@ Public Class AuditLoggerTests
         Assert.Equal("msg", reopened.Read().Single().Details)
     End Sub
 
+    <Fact>
+    Public Sub AnUnreadableLogIsReportedAndLeftAsItIs()
+        Dim folder = NewFolder()
+        File.WriteAllText(Path.Combine(folder, "AuditLog.log"), "<AuditLogDS><AuditLog><Title>kept")
+
+        Assert.ThrowsAny(Of Exception)(Function() New AuditLogger(folder, "AuditLog.log"))
+        Assert.Equal("<AuditLogDS><AuditLog><Title>kept", File.ReadAllText(Path.Combine(folder, "AuditLog.log")))
+    End Sub
+
 End Class
