@@ -347,7 +347,7 @@ Public Class fmPositivePayReview
         Logger.log.Debug("Enter:" & MethodInfo.GetCurrentMethod().Name)
         Dim acctTable As DataTable = DirectCast(AcctTransactions, DataTable).DefaultView.ToTable(True, "Message")
         Dim acctjtransCount As New Dictionary(Of String, Integer)
-        Dim acctjIgnoreCount As New Dictionary(Of String, Integer)
+        Dim acctVoidCount As New Dictionary(Of String, Integer)
         Dim acctIgnoreCount As New Dictionary(Of String, Integer)
         Dim acctTotalAmount As New Dictionary(Of String, Decimal)
         Dim acctExportFile As New Dictionary(Of Integer, StringBuilder)
@@ -373,7 +373,7 @@ Public Class fmPositivePayReview
             ' Otherwise dvAppPref(0) throws here, before the export Try block.
             Dim gLocalAppRow As CommonTables.PositivePayPreferencesRow = dvAppPref(0).Row
             acctjtransCount(gLocalAppRow.Id) = 0
-            acctjIgnoreCount(gLocalAppRow.Id) = 0
+            acctVoidCount(gLocalAppRow.Id) = 0
             acctIgnoreCount(gLocalAppRow.Id) = 0
             acctTotalAmount(gLocalAppRow.Id) = 0.0
             acctExportRows(gLocalAppRow.Id) = New List(Of IsssedChecksRow)
@@ -454,7 +454,7 @@ Public Class fmPositivePayReview
                         ' receive count minus these as the issued count, e.g. 5 rows with 2 voids
                         ' gives 3.
                         If gRow.Cells("Amount").Value <= 0 Then
-                            acctjIgnoreCount(_acctId) += 1
+                            acctVoidCount(_acctId) += 1
                         End If
                         acctTotalAmount(_acctId) += gRow.Cells("Amount").Value
                         acctExportFile(_acctId).AppendLine(_line)
@@ -503,7 +503,7 @@ Public Class fmPositivePayReview
                         ' An account with no exported rows still gets a file when its format
                         ' defines a header or trailer, because the length check below then sees
                         ' those lines.
-                        AddHeaderAndTrailer(acctExportFile(gLocalAppRow.Id), acctExportFormat(gLocalAppRow.Id), gLocalAppRow, acctjtransCount(gLocalAppRow.Id), acctTotalAmount(gLocalAppRow.Id), acctjtransCount(gLocalAppRow.Id) - acctjIgnoreCount(gLocalAppRow.Id))
+                        AddHeaderAndTrailer(acctExportFile(gLocalAppRow.Id), acctExportFormat(gLocalAppRow.Id), gLocalAppRow, acctjtransCount(gLocalAppRow.Id), acctTotalAmount(gLocalAppRow.Id), acctjtransCount(gLocalAppRow.Id) - acctVoidCount(gLocalAppRow.Id))
 
                         ' When no endpoint name matches the account's EndPoint and there is content,
                         ' nothing is written and an error is recorded for the account.
@@ -524,8 +524,8 @@ Public Class fmPositivePayReview
                         ' This account's file failed, so its ExportedChecks rows are deleted and
                         ' its grid edits cancelled. Other accounts keep their results, and the
                         ' summary reports the error for this account only.
-                        For Each income As IsssedChecksRow In acctExportRows(gLocalAppRow.Id)
-                            income.Delete()
+                        For Each exportedCheck As IsssedChecksRow In acctExportRows(gLocalAppRow.Id)
+                            exportedCheck.Delete()
                         Next
 
                         For Each gRow As UltraGridRow In acctExportGridRow(gLocalAppRow.Id)
