@@ -21,13 +21,9 @@ Public Class AuditLogger
             Loop
             Flush()
         Catch fe As System.IO.FileNotFoundException
-            ' A missing file is created empty.
+            ' A missing file is created empty. Any other read error goes to the caller, so the
+            ' existing file is not overwritten.
             P_AuditLog.WriteXml(P_Path & "\" & P_File)
-        Catch ex As Exception
-            ' Any other read error starts an empty log and is passed to the caller, so the
-            ' existing file is not overwritten with it.
-            P_AuditLog = New AuditLogDataTable
-            Throw
         End Try
     End Sub
 
@@ -42,12 +38,8 @@ Public Class AuditLogger
                      ByVal iFSPID As Integer,
                      ByVal iMessage As String,
                      ByVal iFK_TRNID As String)
-        Try
-            P_AuditLog.AddAuditLogRow(iSessionID, iUserID, iSeverity, iMachineName, iTimeStamp, iAction, iTitle, iBusinessid, iFSPID, iMessage, iFK_TRNID)
-            Flush()
-        Catch ex As Exception
-            Throw
-        End Try
+        P_AuditLog.AddAuditLogRow(iSessionID, iUserID, iSeverity, iMachineName, iTimeStamp, iAction, iTitle, iBusinessid, iFSPID, iMessage, iFK_TRNID)
+        Flush()
     End Sub
 
     Public Function Read() As AuditLogDataTable
