@@ -532,11 +532,11 @@ internal sealed class SignaturePacket : PgpPacketBase {
    }
 
    /// <summary>
-   /// Searches the unhashed area before the hashed one, so a duplicate tag in the unhashed list
-   /// hides the hashed one. Returns null when neither list has the tag.
+   /// Searches the hashed area before the unhashed one, so a duplicate tag added to the unhashed
+   /// list after signing cannot hide the signed one. Returns null when neither list has the tag.
    /// </summary>
    private PgpPacketBase FindSubpacket(int tag) {
-      PacketList list =  this.GetUnhashedSubpackets();
+      PacketList list =  this.GetReadPos();
 
       int i;
       for (i = 0; i < list.r(); i = checked((int)(unchecked((long)i) + 1L))) {
@@ -545,7 +545,7 @@ internal sealed class SignaturePacket : PgpPacketBase {
             return  subpacket;
          }
       }
-        list = this.GetReadPos();
+        list = this.GetUnhashedSubpackets();
         for (i = 0; i < list.r(); i = checked((int)(unchecked((long)i) + 1L))) {
             PgpPacketBase subpacket = (PgpPacketBase)list.W(i);
             if (subpacket.GetTag() == tag) {
@@ -1203,10 +1203,11 @@ internal sealed class RevocationKeySubpacket : PgpPacketBase {
       base.StartBody();
    }
    /// <summary>
-   /// Sensitive selects class 64, otherwise class 128. This replaces the whole class byte.
+   /// Sensitive selects class 192 (0x80 with the sensitive bit 0x40), otherwise class 128. This
+   /// replaces the whole class byte.
    /// </summary>
    public void SetSensitive(bool sensitive) {
-      this.SetKeyClass( sensitive ? 64 : 128);
+      this.SetKeyClass( sensitive ? 192 : 128);
    }
    public int IsBuilding() {
       this.Complete();
@@ -1417,15 +1418,19 @@ internal sealed class IssuerFingerprintSubpacket : ValuePacket {
    }
    public void SetVersion(int value) {
       this.version = value;
+      ((PgpPacketBase)this).StartBody();
    }
    public byte[] GetBool() {
+      this.Complete();
       return this.fingerprint.m();
    }
    public int GetFingerprintLength() {
+      this.Complete();
       return this.fingerprint.C();
    }
    public void AppendFingerprint(byte[] data, int length) {
       this.fingerprint.X( data, length);
+      ((PgpPacketBase)this).StartBody();
    }
    /// <summary>
    /// The version is written as a single byte, the low eight bits of version, followed by the raw
