@@ -27,6 +27,7 @@ namespace PgpPackets.Tests {
 			editor.ImportKeys(pgp.SecretKey, "");
 			string shortId = new Key(pgp.PublicKey).Id;
 			Assert.Equal(8, shortId.Length);
+			Assert.Equal(2048, new Key(pgp.PublicKey).PublicKeyLength);
 			Assert.StartsWith("-----BEGIN PGP", editor.RevokeKey(shortId));
 		}
 
@@ -45,6 +46,38 @@ namespace PgpPackets.Tests {
 			var info = new Events();
 			Pgp.Run(8, message, info);
 			Assert.Equal(new[] { events.Recipients[0] }, info.Recipients.ToArray());
+		}
+
+		[Fact]
+		public void TheSignatureNamingARevokerIsListedUnderTheKeysOwnUserId() {
+			var events = new Events { Passphrase = Pgp.Passphrase };
+			var editor = new KeyEditor(events, new object());
+			editor.ImportKeys(pgp.PublicKey, "");
+			editor.ImportKeys(pgp.OtherSecretKey, Pgp.OtherUserId);
+			editor.AddRevoker(Pgp.UserId);
+			editor.ListSignatures();
+			// the key's direct signature naming the revoker (made by the key itself), then the user id's self-signature
+			string own = Pgp.OtherUserId + " | " + Pgp.OtherUserId;
+			Assert.Equal(new[] { own, own }, events.Signatures);
+		}
+
+		[Fact]
+		public void EncryptionIgnoresTheDetachedSignatureFlagAndAnyKeyOfTheRingDecrypts() {
+			var encrypt = Pgp.Armored(new Events());
+			encrypt.SetIsDetachedSignature(true);
+			encrypt.GetConfig("UseMemoryMode=true");
+			encrypt.GetEncryptionKeys().Add(new PgpKey(pgp.PublicKey));
+			encrypt.SetInputMessageBytes(Text);
+			encrypt.EncodeMessage();
+			byte[] message = encrypt.GetOutputMessageBytes();
+			Assert.StartsWith("-----BEGIN PGP MESSAGE-----", Encoding.ASCII.GetString(message));
+
+			// the recipient's key is the second in the file, so only the search of the whole ring finds it
+			string both = Path.Combine(pgp.Folder, "both-sec.asc");
+			File.WriteAllText(both, File.ReadAllText(pgp.OtherSecretKey) + "\n" + File.ReadAllText(pgp.SecretKey));
+			var events = new Events { Passphrase = Pgp.Passphrase };
+			Assert.Equal(Text, Pgp.Run(5, message, events, null, both, "UseMemoryMode=false"));
+			Assert.Equal(Text, Pgp.Run(5, message, events, null, both, "UseMemoryMode=true"));
 		}
 
 		[Fact]

@@ -10,6 +10,7 @@ namespace PgpPackets.Tests {
 		public string Passphrase = "";
 		public readonly List<int> Verifications = new List<int>();
 		public readonly List<string> Recipients = new List<string>();
+		public readonly List<string> Signatures = new List<string>();
 		public void FireError(int code, string description) {}
 		public void FireKeyPassphrase(string userId, string keyId, string[] passphrase) { passphrase[0] = Passphrase; }
 		public void FireProgress(long bytes, int percent, int operation, bool[] eof) {}
@@ -18,28 +19,30 @@ namespace PgpPackets.Tests {
 		public void FireStatus(string message) {}
 		public void FireVerificationStatus(string keyId, int status) { Verifications.Add(status); }
 		public void FireKeyList(string userId, string keyId, string fingerprint, bool hasSecretKey, string algorithm, int length, string curve) {}
-		public void FireSignatureList(string userId, string issuerKeyId, string issuerUserId, string algorithm, string curve, string hash, string date, int signatureClass, int validity) {}
+		public void FireSignatureList(string userId, string issuerKeyId, string issuerUserId, string algorithm, string curve, string hash, string date, int signatureClass, int validity) { Signatures.Add(userId + " | " + issuerUserId); }
 		public void FireSubkeyList(string keyId, string fingerprint, string algorithm, int length, string curve, int flags, string usage, string date, string expires, bool revoked) {}
 	}
 
 	/// <summary>
-	/// An RSA key pair made once by the key editor (the engine of Keymgr) and exported armored
-	/// to temporary files, plus helpers that run the engine of Openpgp.
+	/// Two RSA key pairs made once by the key editor (the engine of Keymgr), at its default length,
+	/// and exported armored to temporary files, plus helpers that run the engine of Openpgp.
 	/// </summary>
 	public sealed class Pgp : IDisposable {
 		public readonly string Folder = Path.Combine(Path.GetTempPath(), "PgpPacketsTests", Guid.NewGuid().ToString("N"));
-		public readonly string PublicKey, SecretKey;
-		public const string UserId = "Bank Test <pgp@bank.test>", Passphrase = "correct horse";
+		public readonly string PublicKey, SecretKey, OtherSecretKey;
+		public const string UserId = "Bank Test <pgp@bank.test>", OtherUserId = "Other Test <other@bank.test>", Passphrase = "correct horse";
 
 		public Pgp() {
 			Directory.CreateDirectory(Folder);
 			PublicKey = Path.Combine(Folder, "pub.asc");
 			SecretKey = Path.Combine(Folder, "sec.asc");
+			OtherSecretKey = Path.Combine(Folder, "other-sec.asc");
 			var editor = new KeyEditor(new Events { Passphrase = Passphrase }, new object());
-			editor.GetConfig("PublicKeyLength=2048");
 			editor.CreateKey(UserId, Passphrase);
 			editor.ExportPublicKey(PublicKey, true);
 			editor.ExportSecretKey(SecretKey, true);
+			editor.CreateKey(OtherUserId, Passphrase);
+			editor.ExportSecretKey(OtherSecretKey, true);
 		}
 
 		/// <summary>Runs one Openpgp job (2 encrypt, 3 sign, 4 sign and encrypt, 5 decrypt, 6 verify, 7 decrypt and verify, 8 recipient info).</summary>

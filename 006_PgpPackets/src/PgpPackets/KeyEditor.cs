@@ -825,7 +825,7 @@ namespace PgpPackets
 			revocationOutput.Clear();
 			publicKeyringFile.SetString("pubring.gpg");
 			secretKeyringFile.SetString("secring.gpg");
-			publicKeyLength = 1024;
+			publicKeyLength = 2048;
 			subkeyLength = 0;
 			keyUsage = 15;
 			subkeyUsage = 12;

@@ -444,6 +444,7 @@ namespace PgpPackets {
 			ByteBuffer2 ownerId = new ByteBuffer2();
 			ByteBuffer2 issuerId = new ByteBuffer2();
 			ByteBuffer2 issuerText = new ByteBuffer2();
+			ByteBuffer2 issuerUserId = new ByteBuffer2();
 			KeyRing2 key = GetActiveKey(false);
 			PgpKey issuer;
 			SignaturePacket signature;
@@ -452,6 +453,7 @@ namespace PgpPackets {
 			for (int i = 0; i < revocations.GetCount(); i++) {
 				ownerId.Clear();
 				issuerId.Clear();
+				issuerUserId.Clear();
 				KeyRevocation revocation = (KeyRevocation)revocations.Get(i);
 				issuer = monitor.FindKeyRing(revocation.GetKeyIdHex());
 				if (issuer == null && keyRing != null) {
@@ -461,7 +463,7 @@ namespace PgpPackets {
 					issuerId.Set(revocation.GetKeyIdHex());
 					revocation.SetRevocationState(3);
 				} else {
-					issuer.WriteCertifications(ownerId);
+					issuer.WriteCertifications(issuerUserId);
 					issuer.WriteSignatures(issuerId);
 					issuerText.Set(issuer.ExportPublicKeyText());
 					if (revocation.GetRevocationState() != 2 && revocation.GetRevocationState() != 4) {
@@ -477,7 +479,7 @@ namespace PgpPackets {
 				created.Clear();
 				ArmorUtil.FormatDate(revocation.GetCreationTime(), "dd-MMM-yyyy HH:mm:ss", created);
 				WriteCertifications(ownerId);
-				monitor.ReportSubkey(ownerId.GetString(), issuerId.GetString(), ownerId.GetString(), ArmorUtil.GetPublicKeyAlgorithmName(revocation.GetKeyBits()),
+				monitor.ReportSubkey(ownerId.GetString(), issuerId.GetString(), issuerUserId.GetString(), ArmorUtil.GetPublicKeyAlgorithmName(revocation.GetKeyBits()),
 					issuerText.GetString(), ArmorUtil.GetHashAlgorithmName(revocation.GetKeyAlgorithm()), created.GetString(),
 					revocation.GetKeyFlags(), revocation.GetRevocationState());
 			}

@@ -931,6 +931,7 @@ namespace PgpPackets
 				}
 				catch (PgpException)
 				{
+					throw;
 				}
 				if (prepared)
 				{
@@ -1402,6 +1403,7 @@ namespace PgpPackets
 						key.SetPassphraseProvider(this);
 						key.ApplyCertification(session);
 						sessionKey.X(session.IsCritical(), session.GetSessionKeyLength());
+						algorithm = session.Complete();
 					}
 				}
 			}
@@ -2064,6 +2066,7 @@ namespace PgpPackets
 						key.SetPassphraseProvider(this);
 						key.ApplyCertification(session);
 						sessionKey.X(session.IsCritical(), session.GetSessionKeyLength());
+						algorithm = session.Complete();
 					}
 				}
 			}
@@ -2444,7 +2447,7 @@ namespace PgpPackets
 				return;
 			}
 			PacketList packets = new PacketList();
-			if (this.isDetachedSignature)
+			if (signing && this.isDetachedSignature)
 			{
 				this.LogInfo("Detached signature selected, encryption and compression will be ignored");
 				this.CreateDetachedSignature(packets);
@@ -2528,7 +2531,7 @@ namespace PgpPackets
 				ArmorStream armor = new ArmorStream();
 				this.CopyHeaders(armor);
 				armor.SetWrapLines(this.splitHeaders);
-				armor.SetArmorType(this.isDetachedSignature ? 5 : 0);
+				armor.SetArmorType(signing && this.isDetachedSignature ? 5 : 0);
 				armor.SetBinaryData(output.m(), output.C());
 				output.j();
 				armor.WriteArmor(output);
