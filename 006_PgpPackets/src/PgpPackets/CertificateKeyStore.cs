@@ -463,14 +463,14 @@ namespace PgpPackets {
 					privateBlob.QJ(rsa.Prime2.H());
 				}
 				else if (keyType == 2) {
-					publicBlob.Qx("");
+					publicBlob.Qx("ssh-dss");
 					DsaKeyBuilder dsa = (DsaKeyBuilder)key;
 					publicBlob.QJ(dsa.Prime.H());
 					publicBlob.QJ(dsa.SubPrime.H());
 					publicBlob.QJ(dsa.Generator.H());
 					publicBlob.QJ(dsa.PublicValue.H());
 					writer.QJ(publicBlob.y());
-					privateBlob.Qx("");
+					privateBlob.Qx("ssh-dss");
 					privateBlob.QJ(dsa.Prime.H());
 					privateBlob.QJ(dsa.SubPrime.H());
 					privateBlob.QJ(dsa.Generator.H());

@@ -5,7 +5,7 @@ namespace PgpPackets {
 	/// <summary>
 	/// The engine's stream: a System.IO.Stream with java-style calls (reads return -1 at the end
 	/// of data). It either wraps another stream or is subclassed. Openpgp.SetInputStream and
-	/// SetOutputStream take one; wrap any stream with new ContentStream(stream).
+	/// SetOutputStream wrap any other stream in one.
 	/// Short names: X = ReadRange, IN = ReadBuffer, B = WriteRange, Il = WriteByte/WriteBytes,
 	/// IS = Flush, IY = Close, Id = length of the data.
 	/// </summary>

@@ -32,14 +32,13 @@ namespace PgpPackets {
 
 
     /// <summary>
-    /// IOException from the pipeline is swallowed, so a failed block write is not reported to the
-    /// caller.
+    /// IOException from the pipeline is reported to the caller as PgpException 116.
     /// </summary>
     public void TryWriteBlock(byte[] data, int offset, int count) {
 	  try {
 		pipeline.IX(data, offset, count);
 	  }
-	  catch(IOException) { }
+	  catch(IOException) { throw new PgpException(116, "Error writing data."); }
 	}
   };
 }

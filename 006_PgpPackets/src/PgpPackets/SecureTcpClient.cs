@@ -2925,10 +2925,8 @@ namespace PgpPackets {
 
             responseBuffer.b();
 
-            firewallState = 6;
-            socketConnection.SetSecureFlag(savedSecureFlag);
-            socketConnection.SetDelimiter(savedDelimiter);
-            OnTunnelEstablished();
+            // The rest of the reply headers, up to the blank line, are read in state 9.
+            firewallState = 9;
             break;
           case 9:
             line = responseBuffer.P();

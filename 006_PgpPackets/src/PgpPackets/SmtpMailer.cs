@@ -688,6 +688,7 @@ namespace PgpPackets
                     }
                     catch (System.Exception)
                     {
+                        throw;
                     }
                 }
                 OnEndTransfer(0);

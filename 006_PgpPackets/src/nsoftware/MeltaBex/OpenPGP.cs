@@ -955,10 +955,8 @@ namespace nsoftware.MeltaBex {
     public void SetInputStream(System.IO.Stream inputStream) {
       RTKCheck();
       try {
-        // This is a reference cast, so a stream that is not a ContentStream throws
-        // InvalidCastException, which is not wrapped like a PgpException. Null passes through the
-        // cast.
-        obj.SetInputStream((ContentStream) inputStream);
+        // A stream that is not a ContentStream is wrapped in one. Null passes through.
+        obj.SetInputStream(inputStream == null || inputStream is ContentStream ? (ContentStream) inputStream : new ContentStream(inputStream));
       } catch (PgpException ex) {
         throw new MeltaBexOpenpgpException(ex);
       }
@@ -971,8 +969,8 @@ namespace nsoftware.MeltaBex {
     public void SetOutputStream(System.IO.Stream outputStream) {
       RTKCheck();
       try {
-        // The same cast rule as SetInputStream applies to output streams.
-        obj.SetOutputStream((ContentStream) outputStream);
+        // The same wrapping rule as SetInputStream applies to output streams.
+        obj.SetOutputStream(outputStream == null || outputStream is ContentStream ? (ContentStream) outputStream : new ContentStream(outputStream));
       } catch (PgpException ex) {
         throw new MeltaBexOpenpgpException(ex);
       }
