@@ -60,7 +60,7 @@ Public Class webUpdate
         ' so any page without them falls back to a scrollable 800x600 window.
         Try
             If doc.GetElementById("hdnStatus").GetAttribute("Value") = "Success" Then
-                If doc.GetElementById("hdnAction").GetAttribute("Value") = "DontShow" Then My.Settings.Save()
+                If doc.GetElementById("hdnAction").GetAttribute("Value") = "DontShow" Then My.Settings.DontShowUpdate = True : My.Settings.Save()
                 MyBase.Dispose()
             End If
         Catch ex As Exception
@@ -77,7 +77,7 @@ Public Class webUpdate
         If wbImport.Document IsNot Nothing Then
             If wbImport.Document.GetElementById("cbxDontShow") IsNot Nothing Then
                 ' The Document null check covers closing before any page has loaded.
-                If wbImport.Document.GetElementById("cbxDontShow").GetAttribute("Value") = "on" Then My.Settings.Save()
+                If wbImport.Document.GetElementById("cbxDontShow").GetAttribute("Value") = "on" Then My.Settings.DontShowUpdate = True : My.Settings.Save()
             End If
         End If
     End Sub

@@ -67,6 +67,18 @@ Namespace My
                 Me("fmPPExportSize") = value
             End Set
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property DontShowUpdate() As Boolean
+            Get
+                Return CType(Me("DontShowUpdate"),Boolean)
+            End Get
+            Set
+                Me("DontShowUpdate") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
