@@ -27,8 +27,8 @@ namespace PgpPackets
             keyPair.SetCurveByOid(oid);
             // Both coordinates are padded to the curve's key size so the point encodes at a fixed
             // width.
-            keyPair.SignatureR = CurveKeyPair.PadToLength(publicPoint.r().H(), keyPair.GetKeySize());
-            keyPair.SignatureS = CurveKeyPair.PadToLength(publicPoint.G().H(), keyPair.GetKeySize());
+            keyPair.SignatureR = CurveKeyPair.PadToLength(publicPoint.X().H(), keyPair.GetKeySize());
+            keyPair.SignatureS = CurveKeyPair.PadToLength(publicPoint.Y().H(), keyPair.GetKeySize());
             // The false argument is used for the public point; PublicKeyBytes is never set in this
             // path.
             byte[] point = keyPair.EncodeSignature(false);
@@ -49,7 +49,7 @@ namespace PgpPackets
                 return false;
             }
             EcPublicKey other = (EcPublicKey)obj;
-            return publicPoint.r().Equals((object)other.publicPoint.r()) && publicPoint.G().Equals((object)other.publicPoint.G()) && oid.Equals(other.oid);
+            return publicPoint.X().Equals((object)other.publicPoint.X()) && publicPoint.Y().Equals((object)other.publicPoint.Y()) && oid.Equals(other.oid);
         }
         /// <summary>
         /// The hash comes from the base type while Equals compares values, so equal keys may hash
